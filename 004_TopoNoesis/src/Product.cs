@@ -1,0 +1,11 @@
+namespace TopoNoesis
+{
+    public enum Product
+    {
+        TopoNoesis,
+        TopoNoesisPro
+
+    }
+
+
+}
