@@ -1,5 +1,5 @@
 Imports ExternalProcessDriver
-Imports GeoAPI.Geometries
+Imports NetTopologySuite.Geometries
 
 Public Class GdalUtil
     Public Shared Function FromGdalDataset(ByVal file As String) As Envelope

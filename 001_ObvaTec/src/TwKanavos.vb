@@ -131,13 +131,13 @@ Public Class TwKanavos
         textHeight = scale * textHeight / 1000
         textBorderDist = scale * textBorderDist / 1000
         Dim dReader As New Sydevex.Maps.Dwg.DwgToGeom
-        Dim boundaryGeom As GeoAPI.Geometries.IPolygon
+        Dim boundaryGeom As NetTopologySuite.Geometries.Polygon
         Using objTrans As dbsrv.Transaction = db.TransactionManager.StartTransaction()
             Dim obr As dbsrv.Curve = boundary
             Dim line = dReader.GetGeometry(obr)
             Dim coords = line.Coordinates.ToList()
             ' A LinearRing must end on its first coordinate, so an open outline is closed here.
-            If Not coords.First().Equals2D(coords.Last()) Then coords.Add(DirectCast(coords.First().Clone(), GeoAPI.Geometries.Coordinate))
+            If Not coords.First().Equals2D(coords.Last()) Then coords.Add(DirectCast(coords.First().Clone(), NetTopologySuite.Geometries.Coordinate))
             boundaryGeom = New NetTopologySuite.Geometries.Polygon(New NetTopologySuite.Geometries.LinearRing(coords.ToArray()))
             objTrans.Commit()
         End Using
@@ -177,25 +177,25 @@ Public Class TwKanavos
                         ' A cross is drawn only where its centre lies inside the boundary. Each
                         ' arm is then drawn only if its far end is also inside, so crosses near
                         ' the edge keep just the arms that fit.
-                        If dist2 >= ext.MinPoint.Y AndAlso boundaryGeom.Contains(fact.CreatePoint(New GeoAPI.Geometries.Coordinate(dist, dist2))) Then
-                            If boundaryGeom.Contains(fact.CreatePoint(New GeoAPI.Geometries.Coordinate(dist + crosSize, dist2))) Then
+                        If dist2 >= ext.MinPoint.Y AndAlso boundaryGeom.Contains(fact.CreatePoint(New NetTopologySuite.Geometries.Coordinate(dist, dist2))) Then
+                            If boundaryGeom.Contains(fact.CreatePoint(New NetTopologySuite.Geometries.Coordinate(dist + crosSize, dist2))) Then
                                 Dim objLine As New dbsrv.Line(New geom.Point3d(dist, dist2, 0), New geom.Point3d(dist + crosSize, dist2, 0))
                                 btr.AppendEntity(objLine)
                                 objTrans.AddNewlyCreatedDBObject(objLine, True)
                             End If
-                            If boundaryGeom.Contains(fact.CreatePoint(New GeoAPI.Geometries.Coordinate(dist, dist2 + crosSize))) Then
+                            If boundaryGeom.Contains(fact.CreatePoint(New NetTopologySuite.Geometries.Coordinate(dist, dist2 + crosSize))) Then
                                 Dim objLine As New dbsrv.Line(New geom.Point3d(dist, dist2, 0),
                                                               New geom.Point3d(dist, dist2 + crosSize, 0))
                                 btr.AppendEntity(objLine)
                                 objTrans.AddNewlyCreatedDBObject(objLine, True)
                             End If
-                            If boundaryGeom.Contains(fact.CreatePoint(New GeoAPI.Geometries.Coordinate(dist - crosSize, dist2))) Then
+                            If boundaryGeom.Contains(fact.CreatePoint(New NetTopologySuite.Geometries.Coordinate(dist - crosSize, dist2))) Then
                                 Dim objLine As New dbsrv.Line(New geom.Point3d(dist, dist2, 0),
                                                               New geom.Point3d(dist - crosSize, dist2, 0))
                                 btr.AppendEntity(objLine)
                                 objTrans.AddNewlyCreatedDBObject(objLine, True)
                             End If
-                            If boundaryGeom.Contains(fact.CreatePoint(New GeoAPI.Geometries.Coordinate(dist, dist2 - crosSize))) Then
+                            If boundaryGeom.Contains(fact.CreatePoint(New NetTopologySuite.Geometries.Coordinate(dist, dist2 - crosSize))) Then
                                 Dim objLine As New dbsrv.Line(New geom.Point3d(dist, dist2, 0),
                                                               New geom.Point3d(dist, dist2 - crosSize, 0))
                                 btr.AppendEntity(objLine)

@@ -11,7 +11,6 @@ Imports ZwSoft.ZwCAD.Geometry
 Imports ZwSoft.ZwCAD.Runtime
 Imports ZwSoft.ZwCAD.Colors
 Imports Sydevex.Maps.Transforms
-Imports GeoAPI.Geometries
 Imports NetTopologySuite.Geometries
 Imports BelreZo
 Imports SydevexCadLoader.Attributes
@@ -138,7 +137,7 @@ Public Class clsObvaTec
                 Using t = db.TransactionManager.StartTransaction
                     Dim bound As Polyline = per.ObjectId.GetObject(OpenMode.ForRead)
                     Dim d As New Sydevex.Maps.Dwg.DwgToGeom
-                    Dim boundrr As IGeometry = d.GetGeometry(bound)
+                    Dim boundrr As Geometry = d.GetGeometry(bound)
                     ' A closed polyline becomes a polygon, so Intersects tests its area. An open
                     ' one stays a line, so only images that cross the line itself are inserted.
                     If boundrr.Coordinates.First.Equals(boundrr.Coordinates.Last) Then boundrr = d.GeometryFactory.CreatePolygon(d.GeometryFactory.CreateLinearRing(boundrr.Coordinates))
@@ -213,7 +212,7 @@ Public Class clsObvaTec
                     Dim ht As New HelpingTools
                     For Each f In files
                         Dim genv As Envelope = GdalUtil.FromGdalDataset(f)
-                        Dim rectfoundpolygon As IGeometry = New Polygon(New LinearRing(New Coordinate() {New Coordinate(genv.MinX, genv.MinY), New Coordinate(genv.MinX, genv.MaxY), New Coordinate(genv.MaxX, genv.MaxY), New Coordinate(genv.MaxX, genv.MinY), New Coordinate(genv.MinX, genv.MinY)}))
+                        Dim rectfoundpolygon As Geometry = New Polygon(New LinearRing(New Coordinate() {New Coordinate(genv.MinX, genv.MinY), New Coordinate(genv.MinX, genv.MaxY), New Coordinate(genv.MaxX, genv.MaxY), New Coordinate(genv.MaxX, genv.MinY), New Coordinate(genv.MinX, genv.MinY)}))
                         If boundrr.Intersects(rectfoundpolygon) Then
                             ht.ImageImport(f, True)
                             countimages += 1

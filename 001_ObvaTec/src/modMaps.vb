@@ -3,7 +3,7 @@ Imports ZwSoft.ZwCAD.ApplicationServices
 Imports ZwSoft.ZwCAD.EditorInput
 Imports ZwSoft.ZwCAD.DatabaseServices
 Imports ZwSoft.ZwCAD.Runtime
-Imports GeoAPI.Geometries
+Imports NetTopologySuite.Geometries
 
 Module modMaps
 
@@ -14,7 +14,7 @@ Module modMaps
         ' 58,594.
         Dim fac As Double = 60000000 / 2 ^ ViewZoom
 
-        Dim c = New GeoAPI.Geometries.Coordinate(pPoint.X, pPoint.Y)
+        Dim c = New NetTopologySuite.Geometries.Coordinate(pPoint.X, pPoint.Y)
         ' After the transform X holds longitude and Y holds latitude, matching the placeholders
         ' below.
         c = Sydevex.Maps.Transforms.Predefined.Egsa2Wgs.MathTransform.Transform(c)
