@@ -1,0 +1,209 @@
+// Part of the plain stand-in for ZwCAD's .NET API: Database, DBObject and transactions. Transactions do not roll back:
+// every change is made on the objects at once; Commit, Abort and Dispose only end the transaction.
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using Newtonsoft.Json;
+using ZwSoft.ZwCAD.Runtime;
+
+namespace ZwSoft.ZwCAD.DatabaseServices
+{
+    /// <summary>
+    /// A drawing: its objects in a handle-keyed dictionary. new Database(true, true) is a new drawing with layer 0,
+    /// model space and one layout; Database.ReadJson(path) opens a drawing file; WriteJson / SaveAs write one.
+    /// </summary>
+    public partial class Database : IDisposable
+    {
+        internal readonly Dictionary<long, DBObject> objects = new Dictionary<long, DBObject>();
+        internal long handseed = 1;
+        internal string clayer = "0";
+        internal string currentLayout = "Model";
+        internal const long BlockTableHandle = 1, LayerTableHandle = 2, LinetypeTableHandle = 5, NamedObjectsHandle = 0xC;
+
+        public Database() : this(true, true) { }
+        public Database(bool buildDefaultDrawing, bool noDocument)
+        {
+            TransactionManager = new TransactionManager(this);
+            Register(new BlockTable(), BlockTableHandle);
+            Register(new LayerTable(), LayerTableHandle);
+            Register(new LinetypeTable(), LinetypeTableHandle);
+            Register(new DBDictionary(), NamedObjectsHandle);
+            handseed = 0x10;
+            if (buildDefaultDrawing) AddDefaults();
+        }
+
+        /// <summary>Adds what a drawing always has, where missing: layer 0, the standard linetypes, model and paper space, the group and layout dictionaries and their layouts.</summary>
+        internal void AddDefaults()
+        {
+            var nod = (DBDictionary)Lookup(NamedObjectsHandle);
+            if (!nod.Contains("ACAD_GROUP")) nod.SetAt("ACAD_GROUP", new DBDictionary());
+            if (!nod.Contains("ACAD_LAYOUT")) nod.SetAt("ACAD_LAYOUT", new DBDictionary());
+            var lt = (LinetypeTable)Lookup(LinetypeTableHandle);
+            foreach (var n in new[] { "ByBlock", "ByLayer", "Continuous" })
+                if (!lt.Has(n)) lt.Add(new LinetypeTableRecord { Name = n });
+            var layers = (LayerTable)Lookup(LayerTableHandle);
+            if (!layers.Has("0")) layers.Add(new LayerTableRecord { Name = "0" });
+            if (!layers.Has(clayer)) clayer = "0";
+            var bt = (BlockTable)Lookup(BlockTableHandle);
+            var layouts = (DBDictionary)nod.GetAt("ACAD_LAYOUT").GetObject(OpenMode.ForRead);
+            foreach (var (space, layout, order) in new[] { (BlockTableRecord.ModelSpace, "Model", 0), (BlockTableRecord.PaperSpace, "Layout1", 1) })
+            {
+                if (!bt.Has(space)) bt.Add(new BlockTableRecord { Name = space });
+                if (!layouts.Entries.Values.OfType<Layout>().Any(l => l.BlockTableRecordId == bt[space]))
+                    layouts.SetAt(layout, new Layout { LayoutName = layout, TabOrder = order, BlockTableRecordId = bt[space] });
+            }
+            if (!layouts.Contains(currentLayout)) currentLayout = "Model";
+        }
+
+        public TransactionManager TransactionManager { get; }
+        public string Filename { get; internal set; } = "";
+        public ObjectId BlockTableId => new ObjectId(this, BlockTableHandle);
+        public ObjectId LayerTableId => new ObjectId(this, LayerTableHandle);
+        public ObjectId LinetypeTableId => new ObjectId(this, LinetypeTableHandle);
+        public ObjectId NamedObjectsDictionaryId => new ObjectId(this, NamedObjectsHandle);
+        public ObjectId GroupDictionaryId => NamedEntry("ACAD_GROUP");
+        public ObjectId LayoutDictionaryId => NamedEntry("ACAD_LAYOUT");
+        ObjectId NamedEntry(string key) { var nod = (DBDictionary)Lookup(NamedObjectsHandle); return nod.Contains(key) ? nod.GetAt(key) : ObjectId.Null; }
+        public ObjectId LayerZero => ((LayerTable)Lookup(LayerTableHandle))["0"];
+        public ObjectId ContinuousLinetype => ((LinetypeTable)Lookup(LinetypeTableHandle))["Continuous"];
+        public ObjectId ByLayerLinetype => ((LinetypeTable)Lookup(LinetypeTableHandle))["ByLayer"];
+
+        /// <summary>The current layer; setting it to a frozen layer or a missing one throws, as the host does.</summary>
+        public ObjectId Clayer
+        {
+            get => ((LayerTable)Lookup(LayerTableHandle))[clayer];
+            set
+            {
+                var l = value.GetObject(OpenMode.ForRead) as LayerTableRecord ?? throw new Runtime.Exception(ErrorStatus.InvalidInput);
+                if (l.IsFrozen) throw new Runtime.Exception(ErrorStatus.InvalidInput, "eInvalidLayer");
+                clayer = l.Name;
+            }
+        }
+
+        /// <summary>Model space while the Model layout is current, else the current layout's paper space.</summary>
+        public ObjectId CurrentSpaceId => CurrentLayoutObject?.BlockTableRecordId ?? ((BlockTable)Lookup(BlockTableHandle))[BlockTableRecord.ModelSpace];
+        internal Layout CurrentLayoutObject
+        {
+            get
+            {
+                var d = (DBDictionary)LayoutDictionaryId.GetObject(OpenMode.ForRead);
+                return d.Contains(currentLayout) ? (Layout)d.GetAt(currentLayout).GetObject(OpenMode.ForRead) : null;
+            }
+        }
+        public bool TileMode => currentLayout == "Model";
+
+        public Handle Handseed => new Handle(handseed);
+
+        public bool TryGetObjectId(Handle handle, out ObjectId id)
+        {
+            id = objects.ContainsKey(handle.Value) ? new ObjectId(this, handle.Value) : ObjectId.Null;
+            return !id.IsNull;
+        }
+        public ObjectId GetObjectId(bool createIfNotFound, Handle handle, int reserved) =>
+            TryGetObjectId(handle, out var id) ? id : throw new Runtime.Exception(ErrorStatus.KeyNotFound);
+
+        internal DBObject Lookup(long handle) => objects.TryGetValue(handle, out var o) ? o : null;
+
+        /// <summary>Gives the object (and the objects it owns) a handle in this database; a handle of 0 takes the next free one.</summary>
+        internal ObjectId Register(DBObject o, long handle = 0)
+        {
+            if (o.Database == this) return o.ObjectId;
+            if (o.Database != null) throw new Runtime.Exception(ErrorStatus.InvalidInput, "eAlreadyInDb");
+            if (handle == 0 || objects.ContainsKey(handle)) handle = handseed;
+            handseed = Math.Max(handseed, handle + 1);
+            o.Handle = new Handle(handle);
+            o.Database = this;
+            objects[handle] = o;
+            foreach (var sub in o.OwnedObjects().ToList())
+            {
+                sub.OwnerId = o.ObjectId;
+                Register(sub, sub.Handle.Value);
+            }
+            o.OnRegistered();
+            return o.ObjectId;
+        }
+
+        /// <summary>Every live entity in every block table record (model space, layouts, block definitions), attributes included.</summary>
+        internal IEnumerable<Entity> AllEntities() =>
+            objects.Values.OfType<Entity>().Where(e => !e.IsErased);
+
+        public event DatabaseIOEventHandler BeginSave;
+        public event DatabaseIOEventHandler SaveComplete;
+
+        /// <summary>Writes the drawing file as the host's save does: BeginSave, the write, then SaveComplete.</summary>
+        public void SaveAs(string fileName)
+        {
+            BeginSave?.Invoke(this, new DatabaseIOEventArgs(fileName));
+            WriteJson(fileName);
+            Filename = Path.GetFullPath(fileName);
+            SaveComplete?.Invoke(this, new DatabaseIOEventArgs(fileName));
+        }
+
+        public void Dispose() { }
+    }
+
+    public partial class DBObject : RXObject
+    {
+        [JsonProperty(Order = -3)]
+        public Handle Handle { get; internal set; }
+        public Database Database { get; internal set; }
+        public ObjectId ObjectId => Database == null ? ObjectId.Null : new ObjectId(Database, Handle.Value);
+        public ObjectId OwnerId { get; internal set; }
+        public bool IsErased { get; private set; }
+        public bool IsWriteEnabled { get; private set; } = true;
+        public bool IsReadEnabled => true;
+        public bool IsNewObject => Database == null;
+
+        public void UpgradeOpen() => IsWriteEnabled = true;
+        public void DowngradeOpen() => IsWriteEnabled = false;
+        public void Erase() => Erase(true);
+        public virtual void Erase(bool erasing)
+        {
+            if (Database == null) throw new Runtime.Exception(ErrorStatus.NullObjectId);
+            IsErased = erasing;
+            foreach (var o in OwnedObjects()) o.Erase(erasing);
+        }
+
+        /// <summary>A copy that is not in any database (its owned objects copied too).</summary>
+        public virtual object Clone() => DrawingFile.Copy(this);
+
+        /// <summary>The objects this one owns and writes with itself (entities of a block, attributes, vertices, dictionary entries).</summary>
+        internal virtual IEnumerable<DBObject> OwnedObjects() => Enumerable.Empty<DBObject>();
+        internal virtual void OnRegistered() { }
+    }
+
+    public partial class TransactionManager
+    {
+        readonly Database db;
+        readonly List<Transaction> open = new List<Transaction>();
+        internal TransactionManager(Database db) { this.db = db; }
+        public Transaction StartTransaction() { var t = new Transaction(this); open.Add(t); return t; }
+        public Transaction StartOpenCloseTransaction() => StartTransaction();
+        public Transaction TopTransaction => open.LastOrDefault();
+        public int NumberOfActiveTransactions => open.Count;
+        public DBObject GetObject(ObjectId id, OpenMode mode) => id.GetObject(mode);
+        public DBObject GetObject(ObjectId id, OpenMode mode, bool openErased) => id.GetObject(mode, openErased);
+        public void QueueForGraphicsFlush() { }
+        public void FlushGraphics() { }
+        internal void End(Transaction t) => open.Remove(t);
+        internal Database Database => db;
+    }
+
+    public partial class Transaction : IDisposable
+    {
+        internal Transaction(TransactionManager manager) { TransactionManager = manager; }
+        public TransactionManager TransactionManager { get; }
+        public DBObject GetObject(ObjectId id, OpenMode mode) => id.GetObject(mode);
+        public DBObject GetObject(ObjectId id, OpenMode mode, bool openErased) => id.GetObject(mode, openErased);
+        public DBObject GetObject(ObjectId id, OpenMode mode, bool openErased, bool forceOpenOnLockedLayer) => id.GetObject(mode, openErased);
+        /// <summary>Puts an object made by the caller into the database if an owner has not already done so.</summary>
+        public void AddNewlyCreatedDBObject(DBObject obj, bool add)
+        {
+            if (add && obj.Database == null) TransactionManager.Database.Register(obj);
+        }
+        public void Commit() => TransactionManager.End(this);
+        public void Abort() => TransactionManager.End(this);
+        public void Dispose() => TransactionManager.End(this);
+    }
+}

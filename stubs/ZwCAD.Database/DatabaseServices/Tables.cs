@@ -1,0 +1,192 @@
+// Part of the plain stand-in for ZwCAD's .NET API: symbol tables, dictionaries, groups and layouts.
+using System;
+using System.Collections;
+using System.Collections.Generic;
+using System.Linq;
+using Newtonsoft.Json;
+using ZwSoft.ZwCAD.Colors;
+using ZwSoft.ZwCAD.Geometry;
+using ZwSoft.ZwCAD.Runtime;
+
+namespace ZwSoft.ZwCAD.DatabaseServices
+{
+    /// <summary>Records by name (case-insensitive); the indexer throws for a missing name and Add for a duplicate one.</summary>
+    public abstract partial class SymbolTable : DBObject, IEnumerable<ObjectId>
+    {
+        internal readonly List<SymbolTableRecord> records = new List<SymbolTableRecord>();
+        SymbolTableRecord Find(string name) => records.FirstOrDefault(r => !r.IsErased && string.Equals(r.Name, name, StringComparison.OrdinalIgnoreCase));
+        public bool Has(string name) => Find(name) != null;
+        public bool Has(ObjectId id) => records.Any(r => !r.IsErased && r.ObjectId == id);
+        public ObjectId this[string name] => (Find(name) ?? throw new Runtime.Exception(ErrorStatus.KeyNotFound, "eKeyNotFound: " + name)).ObjectId;
+        public ObjectId Add(SymbolTableRecord record)
+        {
+            if (string.IsNullOrEmpty(record.Name) || Has(record.Name)) throw new Runtime.Exception(ErrorStatus.DuplicateRecordName, "eDuplicateRecordName: " + record.Name);
+            records.Add(record);
+            return Database?.Register(record) ?? ObjectId.Null;
+        }
+        public IEnumerator<ObjectId> GetEnumerator() => records.Where(r => !r.IsErased).Select(r => r.ObjectId).ToList().GetEnumerator();
+        IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
+        internal override IEnumerable<DBObject> OwnedObjects() => records;
+    }
+
+    public abstract partial class SymbolTableRecord : DBObject
+    {
+        [JsonProperty(Order = -2)]
+        public string Name { get; set; }
+    }
+
+    public partial class LayerTable : SymbolTable { }
+    public partial class LinetypeTable : SymbolTable { }
+    public partial class BlockTable : SymbolTable { }
+
+    public partial class LinetypeTableRecord : SymbolTableRecord
+    {
+        [JsonProperty] public string Comments { get; set; } = "";
+    }
+
+    public partial class LayerTableRecord : SymbolTableRecord
+    {
+        [JsonProperty] public Color Color { get; set; } = Color.FromColorIndex(ColorMethod.ByAci, 7);
+        [JsonProperty] public bool IsFrozen { get; set; }
+        [JsonProperty] public bool IsLocked { get; set; }
+        [JsonProperty] public bool IsOff { get; set; }
+        [JsonProperty] public LineWeight LineWeight { get; set; } = LineWeight.ByLineWeightDefault;
+        [JsonProperty("Linetype")] string linetype = "Continuous";
+        public bool IsHidden { get; set; }
+        public bool IsPlottable { get; set; } = true;
+        public string Description { get; set; } = "";
+
+        public ObjectId LinetypeObjectId
+        {
+            get { var lt = (LinetypeTable)Database.LinetypeTableId.GetObject(OpenMode.ForRead); return lt.Has(linetype) ? lt[linetype] : Database.ContinuousLinetype; }
+            set => linetype = ((LinetypeTableRecord)value.GetObject(OpenMode.ForRead)).Name;
+        }
+
+        /// <summary>Layer 0, the current layer and a layer that entities are on cannot be erased.</summary>
+        public override void Erase(bool erasing)
+        {
+            if (erasing && Database != null && (Name == "0" || string.Equals(Name, Database.clayer, StringComparison.OrdinalIgnoreCase)
+                || Database.AllEntities().Any(e => string.Equals(e.Layer, Name, StringComparison.OrdinalIgnoreCase))))
+                throw new Runtime.Exception(ErrorStatus.CannotBeErasedByCaller, "eCannotBeErasedByCaller: layer " + Name);
+            base.Erase(erasing);
+        }
+    }
+
+    /// <summary>A block definition, model space or a layout's paper space: its entities in drawing order.</summary>
+    public partial class BlockTableRecord : SymbolTableRecord, IEnumerable<ObjectId>
+    {
+        public const string ModelSpace = "*Model_Space";
+        public const string PaperSpace = "*Paper_Space";
+        internal readonly List<Entity> entities = new List<Entity>();
+        [JsonProperty] public Point3d Origin { get; set; }
+        public string Comments { get; set; } = "";
+
+        public ObjectId AppendEntity(Entity entity)
+        {
+            entities.Add(entity);
+            entity.OwnerId = ObjectId;
+            if (Database != null)
+            {
+                entity.layer = entity.layer ?? Database.clayer;
+                Database.Register(entity);
+            }
+            return entity.ObjectId;
+        }
+        public IEnumerator<ObjectId> GetEnumerator() => entities.Where(e => !e.IsErased).Select(e => e.ObjectId).ToList().GetEnumerator();
+        IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
+        internal override IEnumerable<DBObject> OwnedObjects() => entities;
+        internal override void OnRegistered() { foreach (var e in entities) e.layer = e.layer ?? Database.clayer; }
+
+        public bool HasAttributeDefinitions => entities.Any(e => !e.IsErased && e is AttributeDefinition);
+        public bool IsLayout => Name.StartsWith(ModelSpace, StringComparison.OrdinalIgnoreCase) || Name.StartsWith(PaperSpace, StringComparison.OrdinalIgnoreCase);
+        public bool IsAnonymous => Name.StartsWith("*");
+        public ObjectId LayoutId
+        {
+            get
+            {
+                var d = (DBDictionary)Database.LayoutDictionaryId.GetObject(OpenMode.ForRead);
+                return d.Entries.Values.OfType<Layout>().Where(l => l.BlockTableRecordId == ObjectId).Select(l => l.ObjectId).FirstOrDefault();
+            }
+        }
+        /// <summary>The block references (in any space) that insert this block.</summary>
+        public ObjectIdCollection GetBlockReferenceIds(bool directOnly, bool forceValidity) =>
+            new ObjectIdCollection(Database.AllEntities().OfType<BlockReference>().Where(b => b.BlockTableRecord == ObjectId).Select(b => b.ObjectId).ToArray());
+    }
+
+    public partial struct DBDictionaryEntry
+    {
+        public DBDictionaryEntry(string key, ObjectId value) { Key = key; Value = value; }
+        public string Key { get; }
+        public ObjectId Value { get; }
+    }
+
+    /// <summary>Named entries (case-insensitive, sorted). SetAt("*", o) gives the object a new anonymous key.</summary>
+    public partial class DBDictionary : DBObject, IEnumerable<DBDictionaryEntry>
+    {
+        internal readonly SortedDictionary<string, DBObject> Entries = new SortedDictionary<string, DBObject>(StringComparer.OrdinalIgnoreCase);
+        int anonymous;
+        IEnumerable<KeyValuePair<string, DBObject>> Live => Entries.Where(e => !e.Value.IsErased);
+        public int Count => Live.Count();
+        public bool Contains(string key) => Entries.TryGetValue(key, out var o) && !o.IsErased;
+        public bool Contains(ObjectId id) => Live.Any(e => e.Value.ObjectId == id);
+        public ObjectId GetAt(string key) => Contains(key) ? Entries[key].ObjectId : throw new Runtime.Exception(ErrorStatus.KeyNotFound, "eKeyNotFound: " + key);
+        public ObjectId SetAt(string key, DBObject value)
+        {
+            if (key == "*")
+                do key = "*A" + ++anonymous; while (Entries.ContainsKey(key));
+            Entries[key] = value;
+            value.OwnerId = ObjectId;
+            return Database?.Register(value) ?? ObjectId.Null;
+        }
+        public string NameAt(ObjectId id) => Live.First(e => e.Value.ObjectId == id).Key;
+        public void Remove(string key) { if (!Contains(key)) throw new Runtime.Exception(ErrorStatus.KeyNotFound); Entries.Remove(key); }
+        public void Remove(ObjectId id) => Remove(NameAt(id));
+        public IEnumerator<DBDictionaryEntry> GetEnumerator() => Live.Select(e => new DBDictionaryEntry(e.Key, e.Value.ObjectId)).ToList().GetEnumerator();
+        IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
+        internal override IEnumerable<DBObject> OwnedObjects() => Entries.Values;
+        public override void Erase(bool erasing) { base.Erase(erasing); }
+    }
+
+    /// <summary>A named set of entity ids, kept in the group dictionary.</summary>
+    public partial class Group : DBObject
+    {
+        [JsonProperty("Entities")] readonly List<ObjectId> ids = new List<ObjectId>();
+        public Group() { }
+        public Group(string description, bool selectable) { Description = description; Selectable = selectable; }
+        [JsonProperty] public string Description { get; set; } = "";
+        [JsonProperty] public bool Selectable { get; set; } = true;
+        public string Name => OwnerId.IsNull ? "" : ((DBDictionary)OwnerId.GetObject(OpenMode.ForRead)).NameAt(ObjectId);
+        public bool IsAnonymous => Name.StartsWith("*");
+        public int NumEntities => ids.Count;
+        public void Append(ObjectId id) => ids.Add(id);
+        public void Append(ObjectIdCollection ids) { foreach (ObjectId id in ids) Append(id); }
+        public void InsertAt(int index, ObjectId id) => ids.Insert(index, id);
+        public void Remove(ObjectId id) => ids.Remove(id);
+        public bool Has(Entity entity) => ids.Contains(entity.ObjectId);
+        public ObjectId[] GetAllEntityIds() => ids.ToArray();
+    }
+
+    public partial class Layout : DBObject
+    {
+        [JsonProperty] public string LayoutName { get; set; }
+        [JsonProperty] public int TabOrder { get; set; }
+        [JsonProperty("Block")] public ObjectId BlockTableRecordId { get; set; }
+        public bool ModelType => LayoutName == "Model";
+    }
+
+    /// <summary>The layouts of the working database; CurrentLayout is the name of the current one.</summary>
+    public partial class LayoutManager
+    {
+        public static LayoutManager Current { get; } = new LayoutManager();
+        static Database Db => HostApplicationServices.WorkingDatabase;
+        DBDictionary Layouts => (DBDictionary)Db.LayoutDictionaryId.GetObject(OpenMode.ForRead);
+        public string CurrentLayout
+        {
+            get => Db.currentLayout;
+            set { if (!Layouts.Contains(value)) throw new Runtime.Exception(ErrorStatus.KeyNotFound, "eKeyNotFound: " + value); Db.currentLayout = Layouts.NameAt(Layouts.GetAt(value)); }
+        }
+        public int LayoutCount => Layouts.Count;
+        public bool LayoutExists(string name) => Layouts.Contains(name);
+        public ObjectId GetLayoutId(string name) => LayoutExists(name) ? Layouts.GetAt(name) : ObjectId.Null;
+    }
+}
