@@ -14,7 +14,6 @@ using NetTopologySuite.Operation.Union;
 using ZwSoft.ZwCAD.Geometry;
 using ZwSoft.ZwCAD.DatabaseServices;
 using ZwSoft.ZwCAD.EditorInput;
-using GeoAPI.Geometries;
 using FenviVex.Forms;
 using Sydevex.Maps;
 using Sydevex.Maps.Extensions;
@@ -25,7 +24,6 @@ using Entity = ZwSoft.ZwCAD.DatabaseServices.Entity;
 using Line = ZwSoft.ZwCAD.DatabaseServices.Line;
 using Application = ZwSoft.ZwCAD.ApplicationServices.Application;
 using Color = ZwSoft.ZwCAD.Colors.Color;
-using GeoAPI;
 using FenviVex.PrepareData;
 
 namespace FenviVex
@@ -140,7 +138,7 @@ namespace FenviVex
                 return;
 
             List<LineString> lvisible = GetLineStrings("΄\nΕπιλέξτε τις γραμμές για προβολή:");
-            List<GeoAPI.Geometries.Coordinate> pvisible = GetPoints("\nΕπιλέξτε τα σημεία για προβολή:");
+            List<NetTopologySuite.Geometries.Coordinate> pvisible = GetPoints("\nΕπιλέξτε τα σημεία για προβολή:");
 
             PromptPointResult ppr = Dwg.Active.Editor.GetPoint("\n Επιλέξτε το σημείο εισαγωγής:");
             if (ppr.Status == PromptStatus.Cancel)
@@ -173,7 +171,7 @@ namespace FenviVex
                 // profile and the section line.
                 var section = trn.CDT.GetSection(item);
                 ic++;
-                Dwg.Active.AppendAsProfile(section, yOffset, pt, ic.ToString());
+                AppendAsProfile(section, yOffset, pt, ic.ToString());
 
                 //add visibility
                 if (pvisible != null)
@@ -182,7 +180,7 @@ namespace FenviVex
                     // section line, measured at the point nearest on the line. Its vertical
                     // position is its elevation minus the base height, added to the insertion
                     // point.
-                    var pts = pvisible.Select(x => new GeoAPI.Geometries.Coordinate(GetXU(section, x) + pt.X, x.Z - yOffset + pt.Y, 0)).ToList();
+                    var pts = pvisible.Select(x => new NetTopologySuite.Geometries.CoordinateZ(GetXU(section, x) + pt.X, x.Z - yOffset + pt.Y, 0)).ToList();
                     var gtd = new GeomToDwg();
                     var points = pts.Select(x => gtd.GetDbPoint(new NetTopologySuite.Geometries.Point(x))).ToList();
                     Dwg.Active.AppendEntities(points);
@@ -344,14 +342,14 @@ namespace FenviVex
 
         public void ShowHeight()
         {
-            GeoAPI.Geometries.Coordinate nPnt = new GeoAPI.Geometries.Coordinate();
+            NetTopologySuite.Geometries.Coordinate nPnt = new NetTopologySuite.Geometries.Coordinate();
             string pfilter = Settings.Default.LAYERPOINTS2D;
 
             PromptPointResult pResPnt = Dwg.Active.Editor.GetPoint("\n Επιλέξτε τo σημείo στo οποίo θέλετε να λάβετε υψόμετρo");
             if (pResPnt.Status != PromptStatus.OK)
                 return;
 
-            nPnt = new GeoAPI.Geometries.Coordinate(pResPnt.Value.X, pResPnt.Value.Y);
+            nPnt = new NetTopologySuite.Geometries.Coordinate(pResPnt.Value.X, pResPnt.Value.Y);
 
             var prepare = new TerrainPrepare();
 
@@ -366,8 +364,8 @@ namespace FenviVex
             }
 
             var ilinestrings = new List<LineString>();
-            var nopoints = new List<GeoAPI.Geometries.Coordinate>();
-            var ipoints = new List<GeoAPI.Geometries.Coordinate>();
+            var nopoints = new List<NetTopologySuite.Geometries.Coordinate>();
+            var ipoints = new List<NetTopologySuite.Geometries.Coordinate>();
             ipoints.Add(nPnt);
             var result = prepare.SamplePoints(ipoints, ilinestrings, nopoints, dem);
 
@@ -402,7 +400,7 @@ namespace FenviVex
 
                 // The closed outline becomes the search polygon; only grid points inside it are
                 // sampled.
-                var authPoly = KtimaDGM.Active.LowGeometryFactory.CreatePolygon(((ICurve)KtimaDGM.Active.LowConverter.GetLineString(pline)).CoordinateSequence);
+                var authPoly = KtimaDGM.Active.LowGeometryFactory.CreatePolygon(((LineString)KtimaDGM.Active.LowConverter.GetLineString(pline)).CoordinateSequence);
 
                 double gridStep = Settings.Default.GridStep;
 
@@ -454,7 +452,7 @@ namespace FenviVex
                 // are dropped.
                 var pntcol = pnti.Union();
                 var res = authPoly.Intersection(pntcol);
-                var pnts = new List<GeoAPI.Geometries.Coordinate>();
+                var pnts = new List<NetTopologySuite.Geometries.Coordinate>();
 
                 // The result can be a single point, a multipoint or empty; with empty,
                 // NumGeometries is zero and no points are sampled.
@@ -474,7 +472,7 @@ namespace FenviVex
                 KtimaDGM.Active.CreateLayer(layer);
 
 
-                var result = prepare.SamplePoints(pnts, new List<NetTopologySuite.Geometries.LineString>(), new List<GeoAPI.Geometries.Coordinate>(), dem);
+                var result = prepare.SamplePoints(pnts, new List<NetTopologySuite.Geometries.LineString>(), new List<NetTopologySuite.Geometries.Coordinate>(), dem);
                 Settings.Default.LAYERPOINTS3D = layer;
                 RaportCoords(result, layer);
 
@@ -586,12 +584,12 @@ namespace FenviVex
             {
                 var config = new ExternalProcessDriver.PConfigForSampleSection()
                 {
-                    LStrings = lstrings.Cast<ILineString>().ToList(),
+                    LStrings = lstrings.Cast<LineString>().ToList(),
                     Filename = dem,
                     MethodName = "GetSampleSection",
                     ProcessFile = file
                 };
-                var cls = client.TransmitToProcess<List<List<GeoAPI.Geometries.Coordinate>>>(config);
+                var cls = client.TransmitToProcess<List<List<NetTopologySuite.Geometries.Coordinate>>>(config);
                 var sections = cls.Select(x => new LineString(x.ToArray())).ToList();
                 AppendAsProfile(sections, yOffset, pt);
             }
@@ -646,11 +644,11 @@ namespace FenviVex
                 // Profiles are laid side by side with a 5 unit gap. Example: sections of length
                 // 120 and 80 start at offsets 0 and 125.
                 xstart += length + 5;
-                Dwg.Active.AppendAsProfile(section, yoffset, pos, id);
+                AppendAsProfile(section, yoffset, pos, id);
             }
         }
 
-        private void AppendAsProfile(ILineString section,
+        private void AppendAsProfile(LineString section,
                 double yoffset, Point3d insertionPoint, string id = "")
         {
             var geom = new GeomToDwg();
@@ -669,7 +667,7 @@ namespace FenviVex
                     max = max < y ? y : max;
                     // The coordinates are rewritten in place, from profile space (distance,
                     // elevation) to drawing space, before the polyline is built.
-                    item.Coordinates[i].CoordinateValue = new GeoAPI.Geometries.Coordinate(x, y);
+                    item.Coordinates[i].CoordinateValue = new NetTopologySuite.Geometries.Coordinate(x, y);
                 }
                 Dwg.Active.AppendEntity(geom.GetPolyline(item));
             }
@@ -701,7 +699,7 @@ namespace FenviVex
         /// Each coordinate is drawn as a point. With no layer given, the points go on the current
         /// layer.
         /// </summary>
-        private void RaportCoords(List<GeoAPI.Geometries.Coordinate> ints, string layer = "")
+        private void RaportCoords(List<NetTopologySuite.Geometries.Coordinate> ints, string layer = "")
         {
             if (ints == null)
                 return;
@@ -725,7 +723,7 @@ namespace FenviVex
             Dwg.Active.Editor.WriteMessage($"\nΣημειώθηκαν {ints.Count} σημεία");
         }
 
-        private void SelectPolysPointsAndPerform(Func<List<LineString>, List<GeoAPI.Geometries.Coordinate>, List<GeoAPI.Geometries.Coordinate>> func)
+        private void SelectPolysPointsAndPerform(Func<List<LineString>, List<NetTopologySuite.Geometries.Coordinate>, List<NetTopologySuite.Geometries.Coordinate>> func)
         {
             string lfilter = Settings.Default.LAYERBRKLINES2D;
             var lines = GetLineStrings(ref lfilter, "Επιλέξτε τις lines, polylines");
@@ -745,7 +743,7 @@ namespace FenviVex
             var ints = func(lines, points);
             RaportCoords(ints);
         }
-        private static List<GeoAPI.Geometries.Coordinate> GetPoints(string message = "Επιλέξτε τα σημεία")
+        private static List<NetTopologySuite.Geometries.Coordinate> GetPoints(string message = "Επιλέξτε τα σημεία")
         {
             string players = "";
             return GetPoints(ref players, message);
@@ -755,7 +753,7 @@ namespace FenviVex
         /// is not OK gives an empty list. Layers is updated with the chosen filter even when the
         /// selection is then cancelled.
         /// </summary>
-        private static List<GeoAPI.Geometries.Coordinate> GetPoints(ref string layers, string message = "Επιλέξτε τα σημεία")
+        private static List<NetTopologySuite.Geometries.Coordinate> GetPoints(ref string layers, string message = "Επιλέξτε τα σημεία")
         {
 
             PromptSelectionOptions pso = new PromptSelectionOptions { MessageForAdding = message };
@@ -780,14 +778,14 @@ namespace FenviVex
             PromptSelectionResult res = Dwg.Active.Editor.GetSelection(pso, spf);
 
             var dtr = new Sydevex.Maps.Dwg.DwgToGeom();
-            var points = new List<GeoAPI.Geometries.Coordinate>();
+            var points = new List<NetTopologySuite.Geometries.Coordinate>();
             if (res.Status == PromptStatus.OK)
             {
                 using (Transaction Tm = Dwg.Active.Database.TransactionManager.StartTransaction())
                 {
                     foreach (ObjectId objId in res.Value.GetObjectIds())
                     {
-                        GeoAPI.Geometries.Coordinate coord = null;
+                        NetTopologySuite.Geometries.Coordinate coord = null;
                         // Any object that is not a point is treated as a block reference, which
                         // the filter guarantees.
                         if (objId.ObjectClass.Name == "AcDbPoint")
@@ -890,7 +888,7 @@ namespace FenviVex
         /// <summary>
         /// Returns the distance along the line to the point on it nearest to pt.
         /// </summary>
-        private double GetXU(ILineString linearGeometry, GeoAPI.Geometries.Coordinate pt)
+        private double GetXU(LineString linearGeometry, NetTopologySuite.Geometries.Coordinate pt)
         {
             //ST_LineLocatePoint
             var ll = NetTopologySuite.LinearReferencing.LocationIndexOfPoint.IndexOf(linearGeometry, pt);

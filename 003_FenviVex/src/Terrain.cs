@@ -1,4 +1,3 @@
-using GeoAPI.Geometries;
 using FenviVex.Common;
 using Sydevex.Maps.Dwg;
 using Sydevex.Maps.Triangulate;
@@ -27,7 +26,7 @@ namespace FenviVex
         /// </summary>
         DwgToGeom reader = new DwgToGeom(AppGeometryFactory);
         GeomToDwg writer = new GeomToDwg(AppGeometryFactory);
-        private static IGeometryFactory AppGeometryFactory = new GeometryFactory(new PrecisionModel(1000));
+        private static GeometryFactory AppGeometryFactory = new GeometryFactory(new PrecisionModel(1000));
         public ConstrainedDelaunayTriangulator CDT;
         public string TriangleLayerColorString { get; set; } = "9";
         public string MajorContourLayerColorString { get; set; } = "2";
@@ -42,7 +41,7 @@ namespace FenviVex
         /// </summary>
         private const string minorContourLabelsLayerConst = "CONTOUR_MINOR_ELEVATIONS"; string name;
         string[] pointLayers, breaklineLayers, boundaryLayers;
-        public List<ILineString> Breaklines;
+        public List<LineString> Breaklines;
 
         public Terrain(string name, string[] pointsLayer)
         {
@@ -102,9 +101,9 @@ namespace FenviVex
         /// Joins the curves on the boundary layers into closed rings. A curve that cannot be read
         /// is reported and skipped, not fatal.
         /// </summary>
-        private ILinearRing[] GetRingFromCurves(string[] LayerNames)
+        private LinearRing[] GetRingFromCurves(string[] LayerNames)
         {
-            List<ILineString> TemporaryLines = new List<ILineString>();
+            List<LineString> TemporaryLines = new List<LineString>();
             Active.Database.ForEach<Curve>(
                 c => LayerNames.Contains(c.Layer)
                 , (curve => {
@@ -133,7 +132,7 @@ namespace FenviVex
             }
         }
 
-        private ILineString GetLineStringFromCurve(Curve curve)
+        private LineString GetLineStringFromCurve(Curve curve)
         {
             try
             {
@@ -145,13 +144,13 @@ namespace FenviVex
             }
         }
 
-        private IPolygon CreatePolygonFromRings(ILinearRing[] rings)
+        private Polygon CreatePolygonFromRings(LinearRing[] rings)
         {
             if (rings.Length == 0) return null;
             // The ring with the largest area becomes the shell and every other ring a hole. The
             // holes are not checked to lie inside the shell.
-            ILinearRing shell = rings.Aggregate((r1, r2) => r1.Area > r2.Area ? r1 : r2);
-            List<ILinearRing> holes = new List<ILinearRing>();
+            LinearRing shell = rings.Aggregate((r1, r2) => r1.Area > r2.Area ? r1 : r2);
+            List<LinearRing> holes = new List<LinearRing>();
             foreach (var hole in rings)
             {
                 if (hole == shell) continue;
@@ -163,13 +162,13 @@ namespace FenviVex
         /// Builds one polygon per outer ring. Rings are sorted by area, largest first, so a
         /// container is always seen before the rings it holds.
         /// </summary>
-        private List<IPolygon> CreatePolygonsFromRings(ILinearRing[] rings)
+        private List<Polygon> CreatePolygonsFromRings(LinearRing[] rings)
         {
             if (rings.Length == 0) return null;
-            Dictionary<ILinearRing, List<ILinearRing>> polys = new Dictionary<ILinearRing, List<ILinearRing>>();
+            Dictionary<LinearRing, List<LinearRing>> polys = new Dictionary<LinearRing, List<LinearRing>>();
             // Area comes from a temporary polygon because a ring's own area is taken as a line's,
             // which is zero.
-            rings = new List<ILinearRing>(rings).OrderByDescending(r => new Polygon((LinearRing)r).Area).ToArray();
+            rings = new List<LinearRing>(rings).OrderByDescending(r => new Polygon((LinearRing)r).Area).ToArray();
             foreach (var hole in rings)
             {
                 bool added = false;
@@ -187,9 +186,9 @@ namespace FenviVex
                 }
                 // A ring not held by any earlier ring starts a new outer polygon.
                 if (!added)
-                    polys[hole] = new List<ILinearRing>();
+                    polys[hole] = new List<LinearRing>();
             }
-            List<IPolygon> result = new List<IPolygon>();
+            List<Polygon> result = new List<Polygon>();
             foreach (var poly in polys)
             {
                 result.Add(new Polygon(poly.Key, poly.Value.ToArray()));
@@ -197,9 +196,9 @@ namespace FenviVex
             return result;
         }
 
-        private IEnumerable<ILineString> GetBreaklinesFromPoly3d(string[] LayerNames)
+        private IEnumerable<LineString> GetBreaklinesFromPoly3d(string[] LayerNames)
         {
-            List<ILineString> result = new List<ILineString>();
+            List<LineString> result = new List<LineString>();
             if (LayerNames == null) return result;
             Active.Database.ForEach<Polyline3d>(
                 c => LayerNames.Contains(c.Layer)
@@ -255,7 +254,7 @@ namespace FenviVex
             // dropped. Breakline vertices are never filtered.
             return points.Where(x => !FilterHeight || (x.Coordinate.Z <= MaxHeight && x.Coordinate.Z >= MinHeight)).ToList();
         }
-        public void AddBreakLine(ILineString line)
+        public void AddBreakLine(LineString line)
         {
             // Adds each pair of neighbouring vertices as a constraint. A line with fewer than two
             // points adds nothing, and a failed segment is reported without stopping.
@@ -327,7 +326,7 @@ namespace FenviVex
             // edges follow them.
             if(boundaryLayers!=null)
             {
-                ILinearRing[] Bounds;
+                LinearRing[] Bounds;
                 try
                 {
                     Bounds = GetRingFromCurves(boundaryLayers);
@@ -434,9 +433,9 @@ namespace FenviVex
                         Layer = layer,
                         Position = labelPos,
                         HorizontalMode = TextHorizontalMode.TextCenter,
-                        VerticalMode = contourLabelOptions.LabelPosition == TextPosition.OverlineText ? TextVerticalMode.TextVerticalMid : TextVerticalMode.TextBottom,
+                        VerticalMode = contourLabelOptions.LabelPosition == ContourLabelOptions.LabelPositionEnum.Over ? TextVerticalMode.TextVerticalMid : TextVerticalMode.TextBottom,
                         AlignmentPoint = labelPos,
-                        Justify = contourLabelOptions.LabelPosition == TextPosition.OverlineText ? AttachmentPoint.MiddleCenter : AttachmentPoint.BottomCenter,
+                        Justify = contourLabelOptions.LabelPosition == ContourLabelOptions.LabelPositionEnum.Over ? AttachmentPoint.MiddleCenter : AttachmentPoint.BottomCenter,
                         Height = Height
                     };
                     Extents3d cext = label.GeometricExtents;
@@ -462,7 +461,7 @@ namespace FenviVex
 
                     // Over-line labels get a wipeout under the text so the contour is hidden
                     // behind it. Below-line labels need no mask.
-                    if (contourLabelOptions.LabelPosition == TextPosition.OverlineText)
+                    if (contourLabelOptions.LabelPosition == ContourLabelOptions.LabelPositionEnum.Over)
                     {
                         wo = new Wipeout();
                         wo.SetFrom(edgePts, new Vector3d(0, 0, 0.1));
@@ -475,7 +474,7 @@ namespace FenviVex
                     tr.AddNewlyCreatedDBObject(label, true);
                     // Groups the wipeout and its text so they move together. "*" asks the group
                     // dictionary for an anonymous, unique key.
-                    if (contourLabelOptions.LabelPosition == TextPosition.OverlineText)
+                    if (contourLabelOptions.LabelPosition == ContourLabelOptions.LabelPositionEnum.Over)
                     {
                         Group grp = new Group();
 
@@ -524,7 +523,7 @@ namespace FenviVex
                     }
                     if ((boundaries == null || !boundaries.Any()) || Covered)
                     {
-                        var pline = writer.GetPolyline3d((ILineString)item);
+                        var pline = writer.GetPolyline3d((LineString)item);
                         pline.Layer = TriangleLayer;
                         ms.AppendEntity(pline);
                         tr.AddNewlyCreatedDBObject(pline, true);
@@ -582,7 +581,7 @@ namespace FenviVex
                 Active.ClearLayer(layerName, true);
             }
         }
-        private List<ObjectId> WriteContours(IEnumerable<ILineString> Contours, ContourOptions contourOptions, string progresMessage)
+        private List<ObjectId> WriteContours(IEnumerable<LineString> Contours, ContourOptions contourOptions, string progresMessage)
         {
             Active.CreateLayer(MajorContourLayer, Color.FromColorIndex(ColorMethod.ByAci, Convert.ToInt16(MajorContourLayerColorString)));
             Active.CreateLayer(MinorContourLayer, Color.FromColorIndex(ColorMethod.ByAci, Convert.ToInt16(MinorContourLayerColorString)));

@@ -1,4 +1,3 @@
-using GeoAPI.Geometries;
 using NetTopologySuite.Algorithm;
 using NetTopologySuite.Geometries;
 using NetTopologySuite.Index.KdTree;
@@ -114,11 +113,11 @@ namespace FenviVex.PrepareData
                         var found2DPoint = pointsFound2D.FirstOrDefault(x => x.Coordinate.Equals2D(coo));
                         if (found2DPoint != null)
                         {
-                            brkpoints.Add(new Coordinate(coo.X, coo.Y , found2DPoint.Coordinate.Z));
+                            brkpoints.Add(new CoordinateZ(coo.X, coo.Y , found2DPoint.Coordinate.Z));
                         }
                         else
                         {
-                            brkpoints.Add(new Coordinate(coo.X, coo.Y, nullZ));
+                            brkpoints.Add(new CoordinateZ(coo.X, coo.Y, nullZ));
                         }
                     }
                     // Vertices before the first and after the last known height are never
@@ -159,7 +158,7 @@ namespace FenviVex.PrepareData
                                 {
                                     // Linear along the line: Z1 = 10, Z2 = 20, dFirst = 3, dTotal
                                     // = 4 gives 10 + 0.75 * 10 = 17.5.
-                                    var add25dPoints = new Coordinate(brkpoints[x].X, brkpoints[x].Y,
+                                    var add25dPoints = new CoordinateZ(brkpoints[x].X, brkpoints[x].Y,
                                         brkpoints[idx1].Z + (dFirst / dTotal) * (brkpoints[idx2].Z - brkpoints[idx1].Z));
                                     corrPoints.Add(add25dPoints);
                                     kdTree.Insert(add25dPoints);
@@ -199,7 +198,7 @@ namespace FenviVex.PrepareData
                     Filename = fname,
                     Points = points,
                     ExcludePoints = ExcludePoints ?? new List<Coordinate>(),
-                    LStrings = lineStrings == null ? new List<ILineString>() : lineStrings.Cast<ILineString>().ToList(),
+                    LStrings = lineStrings == null ? new List<LineString>() : lineStrings.Cast<LineString>().ToList(),
                     ProcessFile = gdalProcFname,
                     MethodName = "GetSamplePoints"
                 };
