@@ -57,7 +57,9 @@ namespace Sydevex.Maps.Triangulate
 
         public void FormInitialDelaunay()
         {
-            cdt = new ConformingDelaunayTriangulator(vertices, tolerance) { VertexFactory = new HeightOnSegment() };
+            var heights = new HeightOnSegment();
+            cdt = new ConformingDelaunayTriangulator(vertices, tolerance) { VertexFactory = heights };
+            heights.Cdt = cdt;
             cdt.SetConstraints(new List<NtsSegment>(), new List<NtsVertex>());
             cdt.FormInitialDelaunay();
         }
@@ -194,14 +196,25 @@ namespace Sydevex.Maps.Triangulate
         }
 
         /// <summary>
-        /// A vertex splitting a constraint segment takes its height from along the segment.
+        /// A vertex splitting a constraint segment takes its height from along the segment,
+        /// between the heights of the vertices at its ends.
         /// </summary>
         private class HeightOnSegment : ConstraintVertexFactory
         {
+            public ConformingDelaunayTriangulator Cdt;
+
+            private double Z(Coordinate c)
+            {
+                var env = new Envelope(c);
+                env.ExpandBy(Cdt.Tolerance);
+                var node = Cdt.KDT.Query(env).FirstOrDefault();
+                return node == null ? c.Z : node.Data.Z;
+            }
+
             public NtsConstraintVertex CreateVertex(Coordinate p, NtsSegment seg)
             {
-                double len = seg.Start.Distance(seg.End);
-                double z = len == 0 ? seg.StartZ : seg.StartZ + (seg.EndZ - seg.StartZ) * seg.Start.Distance(p) / len;
+                double len = seg.Start.Distance(seg.End), z0 = Z(seg.Start), z1 = Z(seg.End);
+                double z = len == 0 ? z0 : z0 + (z1 - z0) * seg.Start.Distance(p) / len;
                 return new NtsConstraintVertex(new CoordinateZ(p.X, p.Y, z));
             }
         }

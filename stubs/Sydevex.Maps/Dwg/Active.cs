@@ -1,0 +1,83 @@
+// Stands in for the maker's Dwg.Active: the active drawing, its editor and small drawing helpers.
+using System.Collections.Generic;
+using ZwSoft.ZwCAD.ApplicationServices;
+using ZwSoft.ZwCAD.DatabaseServices;
+using ZwSoft.ZwCAD.EditorInput;
+using Color = ZwSoft.ZwCAD.Colors.Color;
+
+namespace Sydevex.Maps.Dwg
+{
+    public static partial class Active
+    {
+        public static Database Database => Application.DocumentManager.MdiActiveDocument.Database;
+
+        public static Editor Editor => Application.DocumentManager.MdiActiveDocument.Editor;
+
+        public static void WriteMessage(string message)
+        {
+            Editor.WriteMessage(message);
+        }
+
+        /// <summary>
+        /// Creates the layer when it is missing; an existing layer keeps its colour.
+        /// </summary>
+        public static ObjectId CreateLayer(string name, Color color = null)
+        {
+            using (var tr = Database.TransactionManager.StartTransaction())
+            {
+                var lt = (LayerTable)tr.GetObject(Database.LayerTableId, OpenMode.ForRead);
+                if (lt.Has(name))
+                {
+                    tr.Commit();
+                    return lt[name];
+                }
+                var ltr = new LayerTableRecord { Name = name };
+                if (color != null)
+                    ltr.Color = color;
+                lt.UpgradeOpen();
+                var id = lt.Add(ltr);
+                tr.AddNewlyCreatedDBObject(ltr, true);
+                tr.Commit();
+                return id;
+            }
+        }
+
+        /// <summary>
+        /// Erases the model space entities on the layer, unlocking it first when asked.
+        /// </summary>
+        public static void ClearLayer(string name, bool unlock)
+        {
+            using (var tr = Database.TransactionManager.StartTransaction())
+            {
+                var lt = (LayerTable)tr.GetObject(Database.LayerTableId, OpenMode.ForRead);
+                if (unlock && lt.Has(name))
+                    ((LayerTableRecord)tr.GetObject(lt[name], OpenMode.ForWrite)).IsLocked = false;
+                tr.Commit();
+            }
+            Database.ForEach<Entity>(e => e.Layer == name, e => e.ForWrite().Erase());
+        }
+
+        public static ObjectId AppendEntity(Entity entity)
+        {
+            var id = ObjectId.Null;
+            Database.UsingModelSpace((tr, ms) =>
+            {
+                id = ms.AppendEntity(entity);
+                tr.AddNewlyCreatedDBObject(entity, true);
+            });
+            return id;
+        }
+
+        public static void AppendEntities(IEnumerable<Entity> entities)
+        {
+            Database.UsingModelSpace((tr, ms) =>
+            {
+                foreach (var entity in entities)
+                {
+                    ms.AppendEntity(entity);
+                    tr.AddNewlyCreatedDBObject(entity, true);
+                }
+            });
+        }
+    }
+}
