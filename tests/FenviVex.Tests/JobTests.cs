@@ -1,0 +1,167 @@
+using System;
+using System.IO;
+using System.Linq;
+using FenviVex;
+using Sydevex.Maps.Dwg;
+using Xunit;
+using ZwSoft.ZwCAD.DatabaseServices;
+using static Ui;
+
+public class JobTests : IDisposable
+{
+    readonly Commands commands = new Commands();
+    readonly StringWriter output = new StringWriter();
+    static readonly string Dem = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "dem.asc");
+
+    public JobTests()
+    {
+        Cad.NewDrawing();
+        Commands.PointLimit = 1000;
+        Console.SetOut(output);
+    }
+
+    public void Dispose() => Stop();
+
+    static string[] Xy(Curve c, int n) => Enumerable.Range(0, n).Select(i => { var p = c.GetPointAtParameter(i); return $"{p.X:0.##},{p.Y:0.##},{p.Z:0.##}"; }).ToArray();
+
+    [Fact]
+    public void Dtms()
+    {
+        Grid("PTS");
+        Point(25, 25, 5000, "PTS");
+        Pline("BND", true, 0, 0, 40, 0, 40, 40, 0, 40);
+        Answer(Terrain("PTS", "BND", labels: true, triangles: true));
+        commands.DTMS();
+        // The plane spans 100..130 (the 5000 point is filtered out): one contour per level 101..129.
+        Assert.Equal(new[] { 105.0, 110, 115, 120, 125 }, All<Polyline>("CONTOUR_MAJOR_T").Select(p => p.Elevation).OrderBy(z => z));
+        Assert.Equal(24, All<Polyline>("CONTOUR_MINOR_T").Count);
+        Assert.Equal(new[] { "105", "110", "115", "120", "125" }, All<DBText>("CONTOUR_MAJOR_ELEVATIONS_T").Select(t => t.TextString).OrderBy(t => t));
+        Assert.NotEmpty(All<Polyline3d>("TRIANGLES_T"));
+    }
+
+    [Fact]
+    public void LabelContoursOfPickedLines()
+    {
+        var line = Pline("C", false, 0, 0, 100, 0);
+        line.ForWrite().Elevation = 12.5;
+        Answer(Ok("cmbTerrain", 0, "chkLabelsOver", true, "txtScale", "1:200", "txtLabelDist", "0.25", "txtLabelHeight", "0.003", "txtIsoNumDigits", "1"), Layers());
+        Cad.Input(line.H());
+        commands.LabelContours();
+        var labels = All<DBText>("C");
+        Assert.Equal(new[] { "12.5@25,0h0.6", "12.5@75,0h0.6" }, labels.Select(t => $"{t.TextString}@{t.Position.X},{t.Position.Y}h{t.Height:0.##}").OrderBy(t => t));
+        Assert.Equal(2, All<Wipeout>("C").Count);
+    }
+
+    [Fact]
+    public void DtmSection()
+    {
+        Grid("PTS");
+        var sec = Line("SEC", 5, 5, 35, 5);
+        var vis = Line("VIS", 20, 0, 20, 10);
+        var pt = Point(10, 5, 50, "VP");
+        Answer(Terrain("PTS"));
+        commands.DTMS();
+        Answer(Layers(), Layers(), Layers());
+        Cad.Input(sec.H(), vis.H(), pt.H(), "100,0", "90");
+        commands.DtmSection();
+        var profile = All<Polyline>("0").Single();
+        Assert.Equal(new[] { "100,13.75,0", "130,28.75,0" }, Xy(profile, profile.NumberOfVertices).Where((p, i) => i == 0 || i == profile.NumberOfVertices - 1));
+        Assert.Equal("115,0,0", Xy(All<Line>("VIS").Single(l => l.Length == 100), 1)[0]);
+        Assert.Contains(All<DBPoint>("0"), p => p.Position.X == 105 && p.Position.Y == -40);
+        Assert.Equal(2, All<DBText>("0").Count(t => t.TextString == "1"));
+    }
+
+    [Fact]
+    public void CheckIntersections()
+    {
+        Line("L", 0, 0, 10, 10);
+        Line("L", 0, 10, 10, 0);
+        Answer(Layers("L"));
+        Cad.Input("ALL");
+        commands.CheckIntersections();
+        var p = All<DBPoint>().Single().Position;
+        Assert.Equal((5.0, 5.0), (p.X, p.Y));
+        Assert.Contains("Σημειώθηκαν 1 σημεία", output.ToString());
+    }
+
+    [Fact]
+    public void CheckPolyWithNoPoints()
+    {
+        LineAndPoints();
+        commands.GetPolyPointWithNoPoints();
+        Assert.Equal(new[] { 10.0, 0 }, All<DBPoint>("0").Select(p => new[] { p.Position.X, p.Position.Y }).Single());
+    }
+
+    void LineAndPoints()
+    {
+        Pline("L", false, 0, 0, 10, 0, 10, 10);
+        Point(0, 0, 1, "P");
+        Point(10, 10, 2, "P");
+        Point(5, 0.03, 3, "P");
+        Answer(Layers("L"), Layers("P"));
+        Cad.Input("ALL", "ALL");
+    }
+
+    [Fact]
+    public void CheckPointsCloseToPoly()
+    {
+        LineAndPoints();
+        commands.GetPointsCloseToPoly();
+        Assert.Equal(new[] { 5, 0.03 }, All<DBPoint>("0").Select(p => new[] { p.Position.X, p.Position.Y }).Single());
+        Assert.Contains("Σημειώθηκαν 1 σημεία", output.ToString());
+    }
+
+    [Fact]
+    public void SamplePoints()
+    {
+        Point(12, 33, 0, "P2");
+        Point(45, 5, 0, "P2");
+        Active.CreateLayer("Z3");
+        Answer(Layers("P2"), Layers(), Layers(), Layers("Z3"));
+        Cad.Input("ALL", "", "", Dem);
+        commands.SamplePoints();
+        Assert.Equal(new[] { "12,33,107", "45,5,104" }, All<DBPoint>("Z3").Select(p => $"{p.Position.X},{p.Position.Y},{p.Position.Z}").OrderBy(p => p));
+    }
+
+    [Fact]
+    public void ShowHeight()
+    {
+        Cad.Input("12,33", Dem);
+        commands.ShowHeight();
+        Assert.Contains("ισούται με : 107.000", output.ToString());
+    }
+
+    [Fact]
+    public void GridSamplePoints()
+    {
+        var area = Pline("A", true, 1, 1, 29, 1, 29, 19, 1, 19);
+        Cad.Input(area.H(), "10", Dem);
+        commands.GridSamplePoints();
+        Assert.Equal(new[] { "10,10,103", "20,10,104" }, All<DBPoint>("_SAMPLEPOINTS").Select(p => $"{p.Position.X},{p.Position.Y},{p.Position.Z}").OrderBy(p => p));
+    }
+
+    [Fact]
+    public void SampleSection()
+    {
+        var sec = Line("SEC", 5, 5, 35, 5);
+        Answer(Layers());
+        Cad.Input(sec.H(), Dem, "0,-50", "100");
+        commands.SampleSection();
+        var profile = All<Polyline>("0").Single();
+        Assert.Equal(new[] { "0,-50,0", "10,-49,0", "20,-48,0", "30,-47,0" }, Xy(profile, 4));
+        Assert.Equal(2, All<DBText>("0").Count(t => t.TextString == "1"));
+    }
+
+    [Fact]
+    public void Create3dBreaklines()
+    {
+        Pline("L", false, 0, 0, 3, 0, 4, 0);
+        Point(0, 0, 10, "P");
+        Point(4, 0, 20, "P");
+        Active.CreateLayer("B3");
+        Answer(Layers("L"), Layers("P"), Layers("B3"));
+        Cad.Input("ALL", "ALL");
+        commands.Create3dBreaklines();
+        Assert.Equal(new[] { "0,0,10", "3,0,17.5", "4,0,20" }, Xy(All<Polyline3d>("B3").Single(), 3));
+    }
+}
