@@ -137,7 +137,7 @@ Public Class TwKanavos
             Dim line = dReader.GetGeometry(obr)
             Dim coords = line.Coordinates.ToList()
             ' A LinearRing must end on its first coordinate, so an open outline is closed here.
-            If Not coords.First().Equals2D(coords.Last()) Then coords.Add(DirectCast(coords.First().Clone(), NetTopologySuite.Geometries.Coordinate))
+            If Not coords.First().Equals2D(coords.Last()) Then coords.Add(DirectCast(coords.First().Copy(), NetTopologySuite.Geometries.Coordinate))
             boundaryGeom = New NetTopologySuite.Geometries.Polygon(New NetTopologySuite.Geometries.LinearRing(coords.ToArray()))
             objTrans.Commit()
         End Using
