@@ -4,19 +4,19 @@ using System.IO;
 using System.Linq;
 using System.Windows.Forms;
 using ExcelGeotem;
-using GeoAPI.Geometries;
-using Gssoft.Gscad.ApplicationServices;
-using Gssoft.Gscad.Colors;
-using Gssoft.Gscad.DatabaseServices;
-using Gssoft.Gscad.EditorInput;
-using Gssoft.Gscad.Geometry;
-using Gssoft.Gscad.Runtime;
+using NetTopologySuite.Geometries;
+using ZwSoft.ZwCAD.ApplicationServices;
+using ZwSoft.ZwCAD.Colors;
+using ZwSoft.ZwCAD.DatabaseServices;
+using ZwSoft.ZwCAD.EditorInput;
+using ZwSoft.ZwCAD.Geometry;
+using ZwSoft.ZwCAD.Runtime;
 using BelreZo.Properties;
 using SydevexCadLoader.Attributes;
 using KtimaDGM.Classes;
 using Sydevex.Maps.Dwg;
 using Sydevex.WinForm.Controls;
-using Polyline = Gssoft.Gscad.DatabaseServices.Polyline;
+using Polyline = ZwSoft.ZwCAD.DatabaseServices.Polyline;
 
 namespace BelreZo
 {
@@ -101,7 +101,7 @@ namespace BelreZo
         public void CreateTable()
         {
 
-            IGeometry poly;
+            Geometry poly;
 
             var entity = new PromptEntityOptions("\nΕπιλέξτε την polyline για την οποία επιθυμείτε να δημιουργήθει πίνακας συντεταγμένων");
             entity.SetRejectMessage("\nΗ οντότητα που επιλέξατε δεν είναι Polyline");
@@ -686,15 +686,15 @@ namespace BelreZo
                                     {
                                         // Colour index 256 together with ColorMethod.ByLayer means
                                         // the colour follows the layer.
-                                        at.Color = Gssoft.Gscad.Colors.Color.FromColorIndex(ColorMethod.ByLayer, 256);
+                                        at.Color = ZwSoft.ZwCAD.Colors.Color.FromColorIndex(ColorMethod.ByLayer, 256);
                                     }
                                     else if (at.Tag == PODESCRIPTION)
                                     {
-                                        at.Color = Gssoft.Gscad.Colors.Color.FromColorIndex(ColorMethod.ByLayer, 256);
+                                        at.Color = ZwSoft.ZwCAD.Colors.Color.FromColorIndex(ColorMethod.ByLayer, 256);
                                     }
                                     else if (at.Tag == POELEVATION)
                                     {
-                                        at.Color = Gssoft.Gscad.Colors.Color.FromColorIndex(ColorMethod.ByLayer, 256);
+                                        at.Color = ZwSoft.ZwCAD.Colors.Color.FromColorIndex(ColorMethod.ByLayer, 256);
                                     }
                                 }
                             }

@@ -1,6 +1,6 @@
-using Gssoft.Gscad.DatabaseServices;
-using GeoAPI.Geometries;
-using Gssoft.Gscad.Colors;
+using ZwSoft.ZwCAD.DatabaseServices;
+using NetTopologySuite.Geometries;
+using ZwSoft.ZwCAD.Colors;
 
 namespace BelreZo
 {

@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using NetTopologySuite.Geometries;
-using GeoAPI.Geometries;
 
 namespace BelreZo
 {

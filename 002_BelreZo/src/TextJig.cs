@@ -1,9 +1,9 @@
-using Gssoft.Gscad.DatabaseServices;
-using Gssoft.Gscad.EditorInput;
-using Gssoft.Gscad.Geometry;
+using ZwSoft.ZwCAD.DatabaseServices;
+using ZwSoft.ZwCAD.EditorInput;
+using ZwSoft.ZwCAD.Geometry;
 using System;
 
-using Gssoft.Gscad.Runtime;
+using ZwSoft.ZwCAD.Runtime;
 
 
 namespace BelreZo
