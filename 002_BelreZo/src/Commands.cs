@@ -1074,5 +1074,47 @@ namespace BelreZo
 
             }
         }
+        /// <summary>
+        /// Projects the selected points onto the picked section line and draws them at the picked
+        /// point, their elevations relative to the base height.
+        /// </summary>
+        public void ProjectPoints()
+        {
+            HelpingTools h = new HelpingTools();
+            PromptEntityOptions lineinfo = new PromptEntityOptions("\nΕπιλέξτε τη γραμμή τομής : ");
+            lineinfo.SetRejectMessage("\n Πρέπει να επιλέξετε Line ή Polyline");
+            lineinfo.AddAllowedClass(typeof(Line), true);
+            lineinfo.AddAllowedClass(typeof(Polyline), true);
+            PromptEntityResult resultline = Active.Editor.GetEntity(lineinfo);
+            if (resultline.Status != PromptStatus.OK) return;
+            TypedValue[] filterList =
+            {
+                new TypedValue((int)DxfCode.Start, "INSERT"),
+                new TypedValue((int)DxfCode.BlockName, TOPOPOINT)
+            };
+            PromptSelectionOptions objPrompt = new PromptSelectionOptions();
+            objPrompt.MessageForAdding = "\nΕπιλέξτε τα σημεία : ";
+            PromptSelectionResult selRes = Active.Editor.GetSelection(objPrompt, new SelectionFilter(filterList));
+            if (selRes.Status != PromptStatus.OK) return;
+            PromptPointResult ppr = Active.Editor.GetPoint("\nΣημείο εισαγωγής της τομής : ");
+            if (ppr.Status != PromptStatus.OK) return;
+            PromptDoubleResult pdr = Active.Editor.GetDouble("\nΥψόμετρο βάσης : ");
+            if (pdr.Status != PromptStatus.OK) return;
+            using (Transaction tr = Active.Database.TransactionManager.StartTransaction())
+            {
+                Curve line = (Curve)tr.GetObject(resultline.ObjectId, OpenMode.ForRead);
+                LineSegment section = new LineSegment(line.StartPoint.X, line.StartPoint.Y, line.EndPoint.X, line.EndPoint.Y);
+                List<Point> points = h.GetSelectedPoints(selRes.Value.GetObjectIds());
+                List<LayerInfo> listI = h.LayerLst();
+                h.UnlockAllLayers();
+                foreach (var point in Projector.Project(section, points, new Coordinate(ppr.Value.X, ppr.Value.Y), pdr.Value))
+                {
+                    h.InsertPOintRef(point, true, null, 0d);
+                }
+                h.LockOrginalLockedLayers(listI);
+                tr.Commit();
+            }
+        }
+
     }
 }
