@@ -11,7 +11,8 @@ namespace ZwSoft.ZwCAD.DatabaseServices
 {
     /// <summary>
     /// A drawing: its objects in a handle-keyed dictionary. new Database(true, true) is a new drawing with layer 0,
-    /// model space and one layout; Database.ReadJson(path) opens a drawing file; WriteJson / SaveAs write one.
+    /// model space and one layout; new Database(false, true) then ReadDwgFile(path, ...) opens a drawing file (JSON);
+    /// SaveAs(path, DwgVersion.Current) writes one.
     /// </summary>
     public partial class Database : IDisposable
     {
@@ -130,15 +131,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
 
         public event DatabaseIOEventHandler BeginSave;
         public event DatabaseIOEventHandler SaveComplete;
-
-        /// <summary>Writes the drawing file as the host's save does: BeginSave, the write, then SaveComplete.</summary>
-        public void SaveAs(string fileName)
-        {
-            BeginSave?.Invoke(this, new DatabaseIOEventArgs(fileName));
-            WriteJson(fileName);
-            Filename = Path.GetFullPath(fileName);
-            SaveComplete?.Invoke(this, new DatabaseIOEventArgs(fileName));
-        }
 
         public void Dispose() { }
     }

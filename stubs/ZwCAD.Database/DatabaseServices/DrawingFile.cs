@@ -12,19 +12,25 @@ using ZwSoft.ZwCAD.Geometry;
 
 namespace ZwSoft.ZwCAD.DatabaseServices
 {
+    public enum DwgVersion { Current = 29, Newest = 29, AC1015 = 23, AC1021 = 27, AC1024 = 29 }
+
     public partial class Database
     {
-        /// <summary>Opens a drawing file: layers, linetypes, blocks with their entities, the named dictionaries, the handle seed, the current layer and layout.</summary>
-        public static Database ReadJson(string path)
+        /// <summary>Reads a drawing file (the stand-in's JSON) into this database, made with new Database(false, true).</summary>
+        public void ReadDwgFile(string fileName, FileShare sharing, bool allowCPConversion, string password)
         {
-            var db = new Database(false, true);
-            DrawingFile.Read(db, JObject.Parse(File.ReadAllText(path)));
-            db.Filename = Path.GetFullPath(path);
-            return db;
+            DrawingFile.Read(this, JObject.Parse(File.ReadAllText(fileName)));
+            Filename = Path.GetFullPath(fileName);
         }
 
-        /// <summary>Writes the drawing file (no events; SaveAs raises BeginSave/SaveComplete around it).</summary>
-        public void WriteJson(string path) => File.WriteAllText(path, DrawingFile.Write(this).ToString(Formatting.Indented));
+        /// <summary>Writes the drawing file as the host's save does: BeginSave, the write, then SaveComplete.</summary>
+        public void SaveAs(string fileName, DwgVersion version)
+        {
+            BeginSave?.Invoke(this, new DatabaseIOEventArgs(fileName));
+            File.WriteAllText(fileName, DrawingFile.Write(this).ToString(Formatting.Indented));
+            Filename = Path.GetFullPath(fileName);
+            SaveComplete?.Invoke(this, new DatabaseIOEventArgs(fileName));
+        }
     }
 
     /// <summary>

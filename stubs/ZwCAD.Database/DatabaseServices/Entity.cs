@@ -65,22 +65,25 @@ namespace ZwSoft.ZwCAD.DatabaseServices
                     foreach (var p in Segment.Intersections(sa, extA && a.Count == 1, sb, extB && b.Count == 1))
                         if (!points.Any(q => q.IsEqualTo(p, new Tolerance(1e-9, 1e-8)))) points.Add(p);
         }
+    }
 
-        /// <summary>
-        /// True when the entity passes the selection filter: type names (DxfCode.Start), layer names (LayerName), block
-        /// names (BlockName) and colour index (Color), each a comma list with wildcards; other codes are not tested.
-        /// </summary>
-        public bool PassesFilter(IEnumerable<TypedValue> filter)
+    /// <summary>
+    /// The selection filter test: an entity passes when it matches every value: type names (DxfCode.Start), layer names
+    /// (LayerName), block names (BlockName), each a comma list with wildcards, and colour index (Color); other codes are not tested.
+    /// </summary>
+    public static partial class FilterMatch
+    {
+        public static bool Matches(Entity entity, IEnumerable<TypedValue> filter)
         {
             foreach (var tv in filter ?? Enumerable.Empty<TypedValue>())
             {
                 var v = Convert.ToString(tv.Value, System.Globalization.CultureInfo.InvariantCulture);
                 switch (tv.TypeCode)
                 {
-                    case (short)DxfCode.Start: if (!WildcardMatch.Matches(RXClass.GetClass(GetType()).DxfName, v)) return false; break;
-                    case (short)DxfCode.LayerName: if (!WildcardMatch.Matches(Layer, v)) return false; break;
-                    case (short)DxfCode.BlockName: if (!(this is BlockReference br && WildcardMatch.Matches(br.Name, v))) return false; break;
-                    case (short)DxfCode.Color: if (Color.ColorIndex != Convert.ToInt32(tv.Value)) return false; break;
+                    case (short)DxfCode.Start: if (!WildcardMatch.Matches(RXClass.GetClass(entity.GetType()).DxfName, v)) return false; break;
+                    case (short)DxfCode.LayerName: if (!WildcardMatch.Matches(entity.Layer, v)) return false; break;
+                    case (short)DxfCode.BlockName: if (!(entity is BlockReference br && WildcardMatch.Matches(br.Name, v))) return false; break;
+                    case (short)DxfCode.Color: if (entity.Color.ColorIndex != Convert.ToInt32(tv.Value)) return false; break;
                 }
             }
             return true;
