@@ -1,0 +1,13 @@
+// Stand-in for KtimaDGM.Geometries (the maker's library): a named vertex with its label position.
+using NetTopologySuite.Geometries;
+
+namespace KtimaDGM.Geometries
+{
+    public partial class Point
+    {
+        public string Name { get; set; }
+        public Coordinate Coordinate { get; set; }
+        public Coordinate LabelCoordinate { get; set; }
+        public double TextHeight { get; set; }
+    }
+}
