@@ -4,19 +4,19 @@ using System.IO;
 using System.Linq;
 using System.Windows.Forms;
 using ExcelGeotem;
-using GeoAPI.Geometries;
-using Gssoft.Gscad.ApplicationServices;
-using Gssoft.Gscad.Colors;
-using Gssoft.Gscad.DatabaseServices;
-using Gssoft.Gscad.EditorInput;
-using Gssoft.Gscad.Geometry;
-using Gssoft.Gscad.Runtime;
+using NetTopologySuite.Geometries;
+using ZwSoft.ZwCAD.ApplicationServices;
+using ZwSoft.ZwCAD.Colors;
+using ZwSoft.ZwCAD.DatabaseServices;
+using ZwSoft.ZwCAD.EditorInput;
+using ZwSoft.ZwCAD.Geometry;
+using ZwSoft.ZwCAD.Runtime;
 using BelreZo.Properties;
 using SydevexCadLoader.Attributes;
 using KtimaDGM.Classes;
 using Sydevex.Maps.Dwg;
 using Sydevex.WinForm.Controls;
-using Polyline = Gssoft.Gscad.DatabaseServices.Polyline;
+using Polyline = ZwSoft.ZwCAD.DatabaseServices.Polyline;
 
 namespace BelreZo
 {
@@ -101,7 +101,7 @@ namespace BelreZo
         public void CreateTable()
         {
 
-            IGeometry poly;
+            Geometry poly;
 
             var entity = new PromptEntityOptions("\nΕπιλέξτε την polyline για την οποία επιθυμείτε να δημιουργήθει πίνακας συντεταγμένων");
             entity.SetRejectMessage("\nΗ οντότητα που επιλέξατε δεν είναι Polyline");
@@ -686,15 +686,15 @@ namespace BelreZo
                                     {
                                         // Colour index 256 together with ColorMethod.ByLayer means
                                         // the colour follows the layer.
-                                        at.Color = Gssoft.Gscad.Colors.Color.FromColorIndex(ColorMethod.ByLayer, 256);
+                                        at.Color = ZwSoft.ZwCAD.Colors.Color.FromColorIndex(ColorMethod.ByLayer, 256);
                                     }
                                     else if (at.Tag == PODESCRIPTION)
                                     {
-                                        at.Color = Gssoft.Gscad.Colors.Color.FromColorIndex(ColorMethod.ByLayer, 256);
+                                        at.Color = ZwSoft.ZwCAD.Colors.Color.FromColorIndex(ColorMethod.ByLayer, 256);
                                     }
                                     else if (at.Tag == POELEVATION)
                                     {
-                                        at.Color = Gssoft.Gscad.Colors.Color.FromColorIndex(ColorMethod.ByLayer, 256);
+                                        at.Color = ZwSoft.ZwCAD.Colors.Color.FromColorIndex(ColorMethod.ByLayer, 256);
                                     }
                                 }
                             }
@@ -1074,5 +1074,47 @@ namespace BelreZo
 
             }
         }
+        /// <summary>
+        /// Projects the selected points onto the picked section line and draws them at the picked
+        /// point, their elevations relative to the base height.
+        /// </summary>
+        public void ProjectPoints()
+        {
+            HelpingTools h = new HelpingTools();
+            PromptEntityOptions lineinfo = new PromptEntityOptions("\nΕπιλέξτε τη γραμμή τομής : ");
+            lineinfo.SetRejectMessage("\n Πρέπει να επιλέξετε Line ή Polyline");
+            lineinfo.AddAllowedClass(typeof(Line), true);
+            lineinfo.AddAllowedClass(typeof(Polyline), true);
+            PromptEntityResult resultline = Active.Editor.GetEntity(lineinfo);
+            if (resultline.Status != PromptStatus.OK) return;
+            TypedValue[] filterList =
+            {
+                new TypedValue((int)DxfCode.Start, "INSERT"),
+                new TypedValue((int)DxfCode.BlockName, TOPOPOINT)
+            };
+            PromptSelectionOptions objPrompt = new PromptSelectionOptions();
+            objPrompt.MessageForAdding = "\nΕπιλέξτε τα σημεία : ";
+            PromptSelectionResult selRes = Active.Editor.GetSelection(objPrompt, new SelectionFilter(filterList));
+            if (selRes.Status != PromptStatus.OK) return;
+            PromptPointResult ppr = Active.Editor.GetPoint("\nΣημείο εισαγωγής της τομής : ");
+            if (ppr.Status != PromptStatus.OK) return;
+            PromptDoubleResult pdr = Active.Editor.GetDouble("\nΥψόμετρο βάσης : ");
+            if (pdr.Status != PromptStatus.OK) return;
+            using (Transaction tr = Active.Database.TransactionManager.StartTransaction())
+            {
+                Curve line = (Curve)tr.GetObject(resultline.ObjectId, OpenMode.ForRead);
+                LineSegment section = new LineSegment(line.StartPoint.X, line.StartPoint.Y, line.EndPoint.X, line.EndPoint.Y);
+                List<Point> points = h.GetSelectedPoints(selRes.Value.GetObjectIds());
+                List<LayerInfo> listI = h.LayerLst();
+                h.UnlockAllLayers();
+                foreach (var point in Projector.Project(section, points, new Coordinate(ppr.Value.X, ppr.Value.Y), pdr.Value))
+                {
+                    h.InsertPOintRef(point, true, null, 0d);
+                }
+                h.LockOrginalLockedLayers(listI);
+                tr.Commit();
+            }
+        }
+
     }
 }
