@@ -25,6 +25,7 @@ using Line = ZwSoft.ZwCAD.DatabaseServices.Line;
 using Application = ZwSoft.ZwCAD.ApplicationServices.Application;
 using Color = ZwSoft.ZwCAD.Colors.Color;
 using FenviVex.PrepareData;
+using Dwg = Sydevex.Maps.Dwg;
 
 namespace FenviVex
 {

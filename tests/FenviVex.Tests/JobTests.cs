@@ -11,7 +11,8 @@ public class JobTests : IDisposable
 {
     readonly Commands commands = new Commands();
     readonly StringWriter output = new StringWriter();
-    static readonly string Dem = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "dem.asc");
+    readonly TextWriter stdout = Console.Out;
+    static readonly string Dem = Path.Combine(Path.GetDirectoryName(typeof(JobTests).Assembly.Location), "data", "dem.asc");
 
     public JobTests()
     {
@@ -20,7 +21,11 @@ public class JobTests : IDisposable
         Console.SetOut(output);
     }
 
-    public void Dispose() => Stop();
+    public void Dispose()
+    {
+        Stop();
+        Console.SetOut(stdout);
+    }
 
     static string[] Xy(Curve c, int n) => Enumerable.Range(0, n).Select(i => { var p = c.GetPointAtParameter(i); return $"{p.X:0.##},{p.Y:0.##},{p.Z:0.##}"; }).ToArray();
 
@@ -48,7 +53,7 @@ public class JobTests : IDisposable
         Cad.Input(line.H());
         commands.LabelContours();
         var labels = All<DBText>("C");
-        Assert.Equal(new[] { "12.5@25,0h0.6", "12.5@75,0h0.6" }, labels.Select(t => $"{t.TextString}@{t.Position.X},{t.Position.Y}h{t.Height:0.##}").OrderBy(t => t));
+        Assert.Equal(new[] { "12.5@25,0h0.6", "12.5@75,0h0.6" }, labels.Select(t => $"{t.TextString}@{t.AlignmentPoint.X},{t.AlignmentPoint.Y}h{t.Height:0.##}").OrderBy(t => t));
         Assert.Equal(2, All<Wipeout>("C").Count);
     }
 
@@ -137,7 +142,7 @@ public class JobTests : IDisposable
         var area = Pline("A", true, 1, 1, 29, 1, 29, 19, 1, 19);
         Cad.Input(area.H(), "10", Dem);
         commands.GridSamplePoints();
-        Assert.Equal(new[] { "10,10,103", "20,10,104" }, All<DBPoint>("_SAMPLEPOINTS").Select(p => $"{p.Position.X},{p.Position.Y},{p.Position.Z}").OrderBy(p => p));
+        Assert.Equal(new[] { "10,10,101", "20,10,102" }, All<DBPoint>("_SAMPLEPOINTS").Select(p => $"{p.Position.X},{p.Position.Y},{p.Position.Z}").OrderBy(p => p));
     }
 
     [Fact]

@@ -8,7 +8,7 @@ using Xunit;
 public class RuleTests
 {
     static LineString L(params double[] xy) => new LineString(Enumerable.Range(0, xy.Length / 2).Select(i => new Coordinate(xy[2 * i], xy[2 * i + 1])).ToArray());
-    static Coordinate C(double x, double y, double z = double.NaN) => new CoordinateZ(x, y, z);
+    static Coordinate C(double x, double y, double z = double.NaN) => double.IsNaN(z) ? new Coordinate(x, y) : new CoordinateZ(x, y, z);
 
     [Fact]
     public void IntersectionsAreCrossingsOnlyEachOnce()

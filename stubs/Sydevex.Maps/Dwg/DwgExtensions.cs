@@ -15,7 +15,7 @@ namespace Sydevex.Maps.Dwg
         {
             using (var tr = db.TransactionManager.StartTransaction())
             {
-                var ms = (BlockTableRecord)tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForRead);
+                var ms = (BlockTableRecord)tr.GetObject(ModelSpaceId(tr, db), OpenMode.ForRead);
                 foreach (var id in ms.Cast<ObjectId>().ToList())
                 {
                     if (!id.IsErased && tr.GetObject(id, OpenMode.ForRead) is T t && filter(t))
@@ -29,10 +29,15 @@ namespace Sydevex.Maps.Dwg
         {
             using (var tr = db.TransactionManager.StartTransaction())
             {
-                var ms = (BlockTableRecord)tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForWrite);
+                var ms = (BlockTableRecord)tr.GetObject(ModelSpaceId(tr, db), OpenMode.ForWrite);
                 action(tr, ms);
                 tr.Commit();
             }
+        }
+
+        private static ObjectId ModelSpaceId(Transaction tr, Database db)
+        {
+            return ((BlockTable)tr.GetObject(db.BlockTableId, OpenMode.ForRead))[BlockTableRecord.ModelSpace];
         }
 
         public static T OpenAs<T>(this ObjectId id) where T : DBObject
