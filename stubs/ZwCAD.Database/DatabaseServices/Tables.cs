@@ -190,3 +190,11 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public ObjectId GetLayoutId(string name) => LayoutExists(name) ? Layouts.GetAt(name) : ObjectId.Null;
     }
 }
+
+namespace ZwSoft.ZwCAD.DatabaseServices
+{
+    public static partial class SymbolUtilityServices
+    {
+        public static ObjectId GetBlockModelSpaceId(Database db) => ((BlockTable)db.BlockTableId.GetObject(OpenMode.ForRead))[BlockTableRecord.ModelSpace];
+    }
+}
