@@ -198,3 +198,13 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public static ObjectId GetBlockModelSpaceId(Database db) => ((BlockTable)db.BlockTableId.GetObject(OpenMode.ForRead))[BlockTableRecord.ModelSpace];
     }
 }
+
+namespace ZwSoft.ZwCAD.DatabaseServices.Filters
+{
+    public abstract partial class Filter : DBObject { }
+}
+
+namespace ZwSoft.ZwCAD.LayerFilters
+{
+    public partial class LayerFilter { }
+}
