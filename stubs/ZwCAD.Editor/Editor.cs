@@ -42,14 +42,19 @@ namespace ZwSoft.ZwCAD.EditorInput
         }
 
         /// <summary>The next input line: what SendStringToExecute queued, else standard input.</summary>
-        internal static string NextLine() => queued.Count > 0 ? queued.Dequeue() : Console.In.ReadLine();
+        internal static string NextLine()
+        {
+            var line = queued.Count > 0 ? queued.Dequeue() : Console.In.ReadLine();
+            if (line != null && Console.IsInputRedirected) Console.Out.Write(line);
+            return line;
+        }
 
         /// <summary>Prints the prompt (not again after a MOVE) and reads a line: null for ESC or the end of input.
         /// With a cursor, MOVE x,y raises PointMonitor and comes back as the moved point.</summary>
         internal string Read(string message, bool cursor, out Point3d? move)
         {
             move = null;
-            if (!moved) Console.Out.Write(message);
+            Console.Out.Write(moved ? "\n" : message.StartsWith("\n") || message.StartsWith("\r\n") ? message : "\n" + message);
             moved = false;
             var line = NextLine();
             if (line == null || line.Trim().Equals("ESC", StringComparison.OrdinalIgnoreCase)) { Cancelled = true; return null; }
