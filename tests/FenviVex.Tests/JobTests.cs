@@ -58,6 +58,19 @@ public class JobTests : IDisposable
     }
 
     [Fact]
+    public void LabelContoursOfTerrain()
+    {
+        Grid("PTS");
+        Answer(Terrain("PTS", labels: true));
+        commands.DTMS();
+        Answer(Ok("cmbTerrain", 1, "chkLabelMinor", true, "chkLabelsOver", false));
+        commands.LabelContours();
+        // The earlier labels are replaced: one label per contour, each shorter than the spacing.
+        Assert.Equal(5, All<DBText>("CONTOUR_MAJOR_ELEVATIONS_T").Count);
+        Assert.Equal(24, All<DBText>("CONTOUR_MINOR_ELEVATIONS_T").Count);
+    }
+
+    [Fact]
     public void DtmSection()
     {
         Grid("PTS");
@@ -74,6 +87,43 @@ public class JobTests : IDisposable
         Assert.Equal("115,0,0", Xy(All<Line>("VIS").Single(l => l.Length == 100), 1)[0]);
         Assert.Contains(All<DBPoint>("0"), p => p.Position.X == 105 && p.Position.Y == -40);
         Assert.Equal(2, All<DBText>("0").Count(t => t.TextString == "1"));
+    }
+
+    [Fact]
+    public void ExportSection()
+    {
+        var folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString());
+        Directory.CreateDirectory(folder);
+        var sec = Pline("S", false, 110, 620, 120, 630.5);
+        var bas = Line("B", 100, 20, 200, 20);
+        var name = Add(new DBText { TextString = "Π1", Position = new ZwSoft.ZwCAD.Geometry.Point3d(100, 0, 0), Height = 2 }, "B");
+        Answer(f =>
+        {
+            ((System.Windows.Forms.FolderBrowserDialog)f.GetType().GetField("owner", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).GetValue(f)).SelectedPath = folder;
+            f.Controls.OfType<System.Windows.Forms.Button>().First(b => b.Text == "OK").PerformClick();
+        });
+        Cad.Input(sec.H(), bas.H(), name.H());
+        commands.ExportSection();
+        Assert.Equal(new[] { "10;1200", "20;1210.5" }, File.ReadAllLines(Path.Combine(folder, "Π1.txt")));
+    }
+
+    [Fact]
+    public void StopsWithTheirMessages()
+    {
+        Grid("PTS");
+        Commands.PointLimit = 24;
+        Answer(Terrain("PTS"));
+        commands.DTMS();
+        Assert.Contains("Point limit reached", output.ToString());
+        Commands.PointLimit = 25;
+        Pline("BND", false, 0, 0, 40, 0, 40, 40);
+        Answer(Terrain("PTS", "BND"), CloseMessage);
+        commands.DTMS();
+        Assert.Contains("Οι γραμμές του ορίου δεν είναι κλειστές", Message);
+        Assert.Empty(All<Polyline>("CONTOUR_MINOR_T"));
+        Cad.Input(Pline("A", false, 1, 1, 29, 1, 29, 19).H());
+        commands.GridSamplePoints();
+        Assert.Contains("δεν είναι κλειστή", output.ToString());
     }
 
     [Fact]
