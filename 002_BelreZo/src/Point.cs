@@ -22,7 +22,7 @@ namespace BelreZo
         /// </summary>
         public Coordinate GetCoordinate3D()
         {
-            return new Coordinate(X, Y, Z);
+            return new CoordinateZ(X, Y, Z);
         }
 
         public Coordinate GetCoordinate2D()
