@@ -1,6 +1,6 @@
-using Gssoft.Gscad.DatabaseServices;
-using GeoAPI.Geometries;
-using Gssoft.Gscad.Colors;
+using ZwSoft.ZwCAD.DatabaseServices;
+using NetTopologySuite.Geometries;
+using ZwSoft.ZwCAD.Colors;
 
 namespace BelreZo
 {
@@ -22,7 +22,7 @@ namespace BelreZo
         /// </summary>
         public Coordinate GetCoordinate3D()
         {
-            return new Coordinate(X, Y, Z);
+            return new CoordinateZ(X, Y, Z);
         }
 
         public Coordinate GetCoordinate2D()
