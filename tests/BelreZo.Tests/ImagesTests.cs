@@ -1,0 +1,117 @@
+using System;
+using System.Drawing;
+using System.Drawing.Imaging;
+using System.IO;
+using System.Linq;
+using System.Windows.Forms;
+using BelreZo.Properties;
+using Sydevex.Maps.Dwg;
+using Xunit;
+using ZwSoft.ZwCAD.DatabaseServices;
+
+public class ImagesTests : IDisposable
+{
+    readonly BelreZo.Commands commands = new BelreZo.Commands();
+    readonly StringWriter output = new StringWriter();
+    readonly string dir = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName());
+
+    public ImagesTests()
+    {
+        Cad.NewDrawing();
+        BelreZo.Commands.PointLimit = 1000;
+        Console.SetOut(output);
+        Directory.CreateDirectory(dir);
+        Settings.Default.selectedLayer = "";
+    }
+
+    public void Dispose() { B5.Stop(); Directory.Delete(dir, true); }
+
+    // A 4 x 2 pixel PNG (1 bit per pixel when bitonal), with its world file when one is given.
+    string Image(string name, bool bitonal = false, string worldExt = null, string world = "2\n0\n0\n-2\n1001\n1999")
+    {
+        var file = Path.Combine(dir, name + ".png");
+        using (var b = bitonal ? new Bitmap(4, 2, PixelFormat.Format1bppIndexed) : new Bitmap(4, 2)) b.Save(file, ImageFormat.Png);
+        if (worldExt != null) File.WriteAllText(Path.Combine(dir, name + worldExt), world);
+        return file;
+    }
+
+    static string Place(RasterImage i) => $"{i.Layer} {B5.Xy(i.Orientation.Origin)} {B5.Xy(i.Orientation.Origin + i.Orientation.Xaxis)} {B5.Xy(i.Orientation.Origin + i.Orientation.Yaxis)} {i.ShowImage}";
+
+    void Import(params string[] files)
+    {
+        B5.Answer(B5.Files(files), B5.Reply(DialogResult.No));
+        commands.ImageImport();
+    }
+
+    [Fact]
+    public void ImageImport()
+    {
+        Import(Image("a", false, ".pgw"), Image("b", true, ".pgw", "1\n0\n0\n-1\n0.5\n9.5"), Image("c"));
+        // The world file's C, F is the centre of the top left pixel; c has none and GDAL finds it not georeferenced.
+        Assert.Equal(new[] { "S-IMAGE-a 1000,1996 1008,1996 1000,2000 True", "S-IMAGE-b 0,8 4,8 0,10 True" }, B5.All<RasterImage>().Select(Place).OrderBy(s => s));
+        Assert.Contains($"Files {Path.Combine(dir, "c.png")}\n are not inserted", output.ToString());
+    }
+
+    [Theory]
+    [InlineData(".pngw", "0.5\n0\n0\n-0.5\n100.25\n200.25", "100,199.5 102,199.5 100,200.5")]
+    [InlineData(".wld", "1\n0.5\n0.5\n-1\n10\n20", "10.25,18.25 14.25,20.25 9.25,20.25")]
+    public void WorldFileReading(string ext, string world, string corners)
+    {
+        Import(Image("w", false, ext, world));
+        Assert.Equal("S-IMAGE-w " + corners + " True", Place(B5.All<RasterImage>().Single()));
+    }
+
+    // The current layer, the frozen image layers and the stored choice.
+    static string State(params string[] layers)
+    {
+        using (var tr = Active.Database.TransactionManager.StartTransaction())
+        {
+            var lt = (LayerTable)tr.GetObject(Active.Database.LayerTableId, OpenMode.ForRead);
+            var frozen = layers.Where(l => ((LayerTableRecord)tr.GetObject(lt[l], OpenMode.ForRead)).IsFrozen);
+            return ((LayerTableRecord)tr.GetObject(Active.Database.Clayer, OpenMode.ForRead)).Name + " [" + string.Join(",", frozen) + "] " + Settings.Default.selectedLayer;
+        }
+    }
+
+    string[] Layers(bool bitonal, params string[] names)
+    {
+        var h = new BelreZo.HelpingTools();
+        foreach (var n in names) h.ImageImport(Image(n, bitonal, ".pgw"), true);
+        return names.Select(n => "S-IMAGE-" + n).ToArray();
+    }
+
+    [Fact]
+    public void LayerNext()
+    {
+        var colour = Layers(false, "a", "b", "c");
+        Layers(true, "d");
+        var states = Enumerable.Range(0, 4).Select(i => { commands.LayerNext(); return State(colour); });
+        Assert.Equal(new[] { "S-IMAGE-a [S-IMAGE-b,S-IMAGE-c] S-IMAGE-a", "S-IMAGE-b [S-IMAGE-a,S-IMAGE-c] S-IMAGE-b",
+            "S-IMAGE-c [S-IMAGE-a,S-IMAGE-b] S-IMAGE-c", "S-IMAGE-a [S-IMAGE-b,S-IMAGE-c] S-IMAGE-a" }, states);
+        Assert.Equal("S-IMAGE-a [] S-IMAGE-a", State("S-IMAGE-d"));
+    }
+
+    [Fact]
+    public void RymoNext()
+    {
+        var bitonal = Layers(true, "d", "e");
+        Layers(false, "a");
+        var states = Enumerable.Range(0, 3).Select(i => { commands.RymoNext(); return State(bitonal); });
+        Assert.Equal(new[] { "S-IMAGE-d [S-IMAGE-e] S-IMAGE-d", "S-IMAGE-e [S-IMAGE-d] S-IMAGE-e", "S-IMAGE-d [S-IMAGE-e] S-IMAGE-d" }, states);
+    }
+
+    [Fact]
+    public void WithNoImageLayerThawedLayerNextTurnsTo0AndRymoNextToTheFirst()
+    {
+        var colour = Layers(false, "a", "b");
+        var bitonal = Layers(true, "d", "e");
+        new BelreZo.HelpingTools().FreezeLayers(colour.Concat(bitonal).ToList());
+        commands.LayerNext();
+        Assert.Equal("0 [S-IMAGE-a,S-IMAGE-b] 0", State(colour));
+        commands.RymoNext();
+        Assert.Equal("S-IMAGE-d [S-IMAGE-e] S-IMAGE-d", State(bitonal));
+        // No images of a kind: nothing changes.
+        Cad.NewDrawing();
+        commands.LayerNext();
+        Assert.Equal("0 [] S-IMAGE-d", State());
+    }
+}
