@@ -47,7 +47,7 @@ namespace ExternalProcessDriver
         // Coordinates travel as [x, y] out and [x, y, z] back; a line as its coordinates.
         private class GeometryConverter : JsonConverter
         {
-            public override bool CanConvert(Type t) => t == typeof(Coordinate) || t == typeof(LineString);
+            public override bool CanConvert(Type t) => typeof(Coordinate).IsAssignableFrom(t) || typeof(LineString).IsAssignableFrom(t);
 
             public override void WriteJson(JsonWriter writer, object value, JsonSerializer serializer)
             {
