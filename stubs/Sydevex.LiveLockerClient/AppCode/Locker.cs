@@ -34,7 +34,7 @@ namespace Sydevex.LiveLockerClient.AppCode
         public bool UnlockApplication()
         {
             if (!refused)
-                Console.WriteLine("\n" + Product + ": not licensed");
+                Console.Out.Write("\n" + Product + ": not licensed");
             refused = true;
             return false;
         }
