@@ -5,6 +5,7 @@ using FenviVex;
 using Sydevex.Maps.Dwg;
 using Xunit;
 using ZwSoft.ZwCAD.DatabaseServices;
+using ZwSoft.ZwCAD.Geometry;
 using static Ui;
 
 public class JobTests : IDisposable
@@ -35,9 +36,10 @@ public class JobTests : IDisposable
         Grid("PTS");
         Point(25, 25, 5000, "PTS");
         Pline("BND", true, 0, 0, 40, 0, 40, 40, 0, 40);
-        Answer(Terrain("PTS", "BND", labels: true, triangles: true));
+        Add(new Polyline3d(Poly3dType.SimplePoly, new Point3dCollection(new[] { new Point3d(5, 5, 103.75), new Point3d(35, 25, 123.75) }), false), "BRK");
+        Answer(Terrain("PTS", "BND", labels: true, triangles: true, breaklines: "BRK"));
         commands.DTMS();
-        // The plane spans 100..130 (the 5000 point is filtered out): one contour per level 101..129.
+        // The plane spans 100..130 (the 5000 point is filtered out, the breakline lies on it): one contour per level 101..129.
         Assert.Equal(new[] { 105.0, 110, 115, 120, 125 }, All<Polyline>("CONTOUR_MAJOR_T").Select(p => p.Elevation).OrderBy(z => z));
         Assert.Equal(24, All<Polyline>("CONTOUR_MINOR_T").Count);
         Assert.Equal(new[] { "105", "110", "115", "120", "125" }, All<DBText>("CONTOUR_MAJOR_ELEVATIONS_T").Select(t => t.TextString).OrderBy(t => t));
@@ -55,6 +57,8 @@ public class JobTests : IDisposable
         var labels = All<DBText>("C");
         Assert.Equal(new[] { "12.5@25,0h0.6", "12.5@75,0h0.6" }, labels.Select(t => $"{t.TextString}@{t.AlignmentPoint.X},{t.AlignmentPoint.Y}h{t.Height:0.##}").OrderBy(t => t));
         Assert.Equal(2, All<Wipeout>("C").Count);
+        using (var tr = Active.Database.TransactionManager.StartTransaction())
+            Assert.Equal(2, ((DBDictionary)tr.GetObject(Active.Database.GroupDictionaryId, OpenMode.ForRead)).Count);
     }
 
     [Fact]
@@ -96,7 +100,7 @@ public class JobTests : IDisposable
         Directory.CreateDirectory(folder);
         var sec = Pline("S", false, 110, 620, 120, 630.5);
         var bas = Line("B", 100, 20, 200, 20);
-        var name = Add(new DBText { TextString = "Π1", Position = new ZwSoft.ZwCAD.Geometry.Point3d(100, 0, 0), Height = 2 }, "B");
+        var name = Add(new DBText { TextString = "Π1", Position = new Point3d(100, 0, 0), Height = 2 }, "B");
         Answer(f =>
         {
             ((System.Windows.Forms.FolderBrowserDialog)f.GetType().GetField("owner", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).GetValue(f)).SelectedPath = folder;

@@ -51,8 +51,8 @@ static class Ui
     public static Action<Form> Layers(params string[] names) => Ok("clbLayers", names);
 
     /// <summary>A terrain on the point and boundary layers, contours at 1 with majors at 5.</summary>
-    public static Action<Form> Terrain(string points, string boundary = "", bool labels = false, bool triangles = false) =>
-        Ok("cmbName", "T", "clbPoints", new[] { points }, "clbBreaklines", new string[0], "clbBoundary", new[] { boundary },
+    public static Action<Form> Terrain(string points, string boundary = "", bool labels = false, bool triangles = false, string breaklines = "") =>
+        Ok("cmbName", "T", "clbPoints", new[] { points }, "clbBreaklines", new[] { breaklines }, "clbBoundary", new[] { boundary },
            "chkFilterHeight", true, "txtMinHeight", "0", "txtMaxHeight", "3000", "txtIsodiastasi", "1", "txtIsoMajor", "5",
            "chkLabelContours", labels, "chkLabelMinor", false, "chkLabelsOver", false, "txtScale", "1:200", "txtLabelDist", "0.25",
            "txtLabelHeight", "0.003", "txtIsoNumDigits", "0", "chkDrawTriangles", triangles);
