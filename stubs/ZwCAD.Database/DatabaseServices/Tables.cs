@@ -190,3 +190,21 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public ObjectId GetLayoutId(string name) => LayoutExists(name) ? Layouts.GetAt(name) : ObjectId.Null;
     }
 }
+
+namespace ZwSoft.ZwCAD.DatabaseServices
+{
+    public static partial class SymbolUtilityServices
+    {
+        public static ObjectId GetBlockModelSpaceId(Database db) => ((BlockTable)db.BlockTableId.GetObject(OpenMode.ForRead))[BlockTableRecord.ModelSpace];
+    }
+}
+
+namespace ZwSoft.ZwCAD.DatabaseServices.Filters
+{
+    public abstract partial class Filter : DBObject { }
+}
+
+namespace ZwSoft.ZwCAD.LayerFilters
+{
+    public partial class LayerFilter { }
+}
