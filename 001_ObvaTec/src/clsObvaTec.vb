@@ -271,7 +271,7 @@ Public Class clsObvaTec
                     ' Writes a six-line world file: the pixel size, two zero rotation terms, the
                     ' negated pixel size because rows run downward, then the origin taken from the
                     ' image position.
-                    WriteLine(1, xscalef) : WriteLine(1, 0) : WriteLine(1, 0) : WriteLine(1, -xscalef) : WriteLine(1, ri.Position.X - ri.Width) : WriteLine(1, ri.Position.Y)
+                    WriteLine(1, xscalef) : WriteLine(1, 0) : WriteLine(1, 0) : WriteLine(1, -xscalef) : WriteLine(1, ri.Position.X + xscalef / 2) : WriteLine(1, ri.Position.Y + ri.Height - xscalef / 2)
                     FileClose()
                 Else
                     ed.WriteMessage("Το αντικείμενο που επιλέξατε δεν είναι raster image")
