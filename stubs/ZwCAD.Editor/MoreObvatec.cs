@@ -105,7 +105,12 @@ namespace ZwSoft.ZwCAD.Interop
         public IEnumerator GetEnumerator() => items.GetEnumerator();
         public bool OnMenuBar => MenuBar.Menus.Contains(this);
         static ZcadMenuBar MenuBar => ((ZcadApplication)ApplicationServices.Application.ZcadApplication).MenuBar;
-        public void InsertInMenuBar(object index) => MenuBar.Menus.Insert(System.Math.Min(System.Convert.ToInt32(index), MenuBar.Count), this);
+        /// <summary>Puts the menu on the menu bar and, as the host shows it, writes its items.</summary>
+        public void InsertInMenuBar(object index)
+        {
+            MenuBar.Menus.Insert(System.Math.Min(System.Convert.ToInt32(index), MenuBar.Count), this);
+            System.Console.Out.Write("\nMenu " + Name + ": " + string.Join(", ", items.Select(i => i.Label)));
+        }
         public void RemoveFromMenuBar() => MenuBar.Menus.Remove(this);
     }
 
