@@ -346,10 +346,12 @@ Public Class JobTests
         Assert.Equal("T-3D", Layer(db, "T-3D").Name)
         Assert.Equal(Layer(db, "T-3D").ObjectId, db.Clayer)
         Input()
-        Assert.Equal("3dpoly", doc.Editor.GetString("").StringResult)
+        Dim r() As ZwSoft.ZwCAD.EditorInput.PromptResult = Nothing
+        Run(Sub() r = {doc.Editor.GetString("")})
+        Assert.Equal("3dpoly", r(0).StringResult)
         doc.GetType.GetMethod("OnCommand", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(doc, {"3DPOLY", 2})
-        doc.Editor.GetString("")
-        Assert.Equal(ZwSoft.ZwCAD.EditorInput.PromptStatus.Cancel, doc.Editor.GetString("").Status)
+        Run(Sub() r = {doc.Editor.GetString(""), doc.Editor.GetString("")})
+        Assert.Equal(ZwSoft.ZwCAD.EditorInput.PromptStatus.Cancel, r(1).Status)
         cls.draw3dpoly("T-3D")
         Assert.Equal(db.LayerZero, db.Clayer)
     End Sub
@@ -366,12 +368,12 @@ Public Class JobTests
         Try
             Dim app As ZwSoft.ZwCAD.Interop.ZcadApplication = ZwSoft.ZwCAD.ApplicationServices.Application.ZcadApplication
             Dim cls As New clsObvaTec
-            cls.GLOADMENU(False)
+            Run(Sub() cls.GLOADMENU(False))
             Dim items = app.MenuGroups.Item("TopoNoesis").Menus.Single.Cast(Of ZwSoft.ZwCAD.Interop.ZcadPopupMenuItem).Select(Function(i) i.Macro).ToList
             Assert.Equal(20, items.Count)
             Assert.Contains("^C^CTN_ModelKanavos ", items)
             Assert.DoesNotContain("^C^CTN_PD2 ", items)
-            cls.GLOADMENU(True)
+            Run(Sub() cls.GLOADMENU(True))
             Assert.Equal(48, app.MenuGroups.Item("TopoNoesis").Menus.Single.Count)
             Assert.Equal(1, app.MenuBar.Cast(Of ZwSoft.ZwCAD.Interop.ZcadPopupMenu).Count(Function(m) m.Name = "TopoNoesis"))
         Finally
