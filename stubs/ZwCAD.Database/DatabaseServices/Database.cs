@@ -26,10 +26,10 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public Database(bool buildDefaultDrawing, bool noDocument)
         {
             TransactionManager = new TransactionManager(this);
-            Register(new BlockTable(), BlockTableHandle);
-            Register(new LayerTable(), LayerTableHandle);
-            Register(new LinetypeTable(), LinetypeTableHandle);
-            Register(new DBDictionary(), NamedObjectsHandle);
+            Register(new BlockTable { Handle = new Handle(BlockTableHandle) });
+            Register(new LayerTable { Handle = new Handle(LayerTableHandle) });
+            Register(new LinetypeTable { Handle = new Handle(LinetypeTableHandle) });
+            Register(new DBDictionary { Handle = new Handle(NamedObjectsHandle) });
             handseed = 0x10;
             if (buildDefaultDrawing) AddDefaults();
         }
@@ -106,9 +106,10 @@ namespace ZwSoft.ZwCAD.DatabaseServices
 
         internal DBObject Lookup(long handle) => objects.TryGetValue(handle, out var o) ? o : null;
 
-        /// <summary>Gives the object (and the objects it owns) a handle in this database; a handle of 0 takes the next free one.</summary>
-        internal ObjectId Register(DBObject o, long handle = 0)
+        /// <summary>Puts the object (and the objects it owns) in this database under its handle, or the next free one if it has none or that one is taken.</summary>
+        internal ObjectId Register(DBObject o)
         {
+            long handle = o.Handle.Value;
             if (o.Database == this) return o.ObjectId;
             if (o.Database != null) throw new Runtime.Exception(ErrorStatus.InvalidInput, "eAlreadyInDb");
             if (handle == 0 || objects.ContainsKey(handle)) handle = handseed;
@@ -119,7 +120,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
             foreach (var sub in o.OwnedObjects().ToList())
             {
                 sub.OwnerId = o.ObjectId;
-                Register(sub, sub.Handle.Value);
+                Register(sub);
             }
             o.OnRegistered();
             return o.ObjectId;

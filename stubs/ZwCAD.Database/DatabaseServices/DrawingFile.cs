@@ -27,7 +27,8 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public void SaveAs(string fileName, DwgVersion version)
         {
             BeginSave?.Invoke(this, new DatabaseIOEventArgs(fileName));
-            File.WriteAllText(fileName, DrawingFile.Write(this).ToString(Formatting.Indented));
+            File.WriteAllText(fileName, System.Text.RegularExpressions.Regex.Replace(DrawingFile.Write(this).ToString(Formatting.Indented),
+                @"\[\s*([-0-9.Ee+]+(?:,\s*[-0-9.Ee+]+)*)\s*\]", m => "[" + System.Text.RegularExpressions.Regex.Replace(m.Groups[1].Value, @",\s*", ", ") + "]"));
             Filename = Path.GetFullPath(fileName);
             SaveComplete?.Invoke(this, new DatabaseIOEventArgs(fileName));
         }
@@ -62,15 +63,17 @@ namespace ZwSoft.ZwCAD.DatabaseServices
                         .Where(m => (m is FieldInfo || m is PropertyInfo) && m.IsDefined(typeof(JsonPropertyAttribute), false)));
                 return list;
             }
-            protected override JsonProperty CreateProperty(MemberInfo member, MemberSerialization ms)
+            protected override JsonContract CreateContract(Type t) => typeof(DBObject).IsAssignableFrom(t) ? CreateObjectContract(t) : base.CreateContract(t);
+            /// <summary>A value equal to a new object's is left out; points and vectors are always written.</summary>
+            protected override IList<JsonProperty> CreateProperties(Type type, MemberSerialization ms)
             {
-                var p = base.CreateProperty(member, ms);
-                if (member.DeclaringType == typeof(Entity))
-                    p.DefaultValue = member.Name == "Color" ? Color.FromColorIndex(ColorMethod.ByLayer, 256) : member.Name == "Linetype" ? "ByLayer"
-                        : member.Name == "LineWeight" ? (object)LineWeight.ByLayer : p.DefaultValue;
-                if (p.PropertyType == typeof(bool) && new[] { "Visible", "ShowImage", "Selectable", "On", "Frame" }.Contains(member.Name)) p.DefaultValue = true;
-                if (p.PropertyType == typeof(double) && new[] { "LinetypeScale", "WidthFactor" }.Contains(member.Name)) p.DefaultValue = 1.0;
-                return p;
+                var props = base.CreateProperties(type, ms);
+                var fresh = type.IsAbstract || type.IsValueType || type.GetConstructor(BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic, null, Type.EmptyTypes, null) == null
+                    ? null : Activator.CreateInstance(type, true);
+                foreach (var p in props)
+                    if (new[] { typeof(Point3d), typeof(Point2d), typeof(Vector3d), typeof(Vector2d) }.Contains(p.PropertyType)) p.DefaultValueHandling = DefaultValueHandling.Include;
+                    else if (fresh != null) p.DefaultValue = p.ValueProvider.GetValue(fresh);
+                return props;
             }
         }
 
@@ -161,10 +164,10 @@ namespace ZwSoft.ZwCAD.DatabaseServices
                                 b.entities.Add(ent);
                             }
                         table.records.Add(rec);
-                        table.Database.Register(rec, rec.Handle.Value);
+                        table.Database.Register(rec);
                     }
                 }
-                var seed = j.Descendants().OfType<JProperty>().Where(p => p.Name == "Handle" || p.Name == "HandleSeed").Select(p => Convert.ToInt64((string)p.Value, 16)).DefaultIfEmpty(0).Max();
+                var seed = j.Descendants().OfType<JProperty>().Where(p => p.Name == "Handle").Select(p => Convert.ToInt64((string)p.Value, 16)).DefaultIfEmpty(0).Max();
                 db.handseed = Math.Max(seed + 1, 0x10);
                 Table<LinetypeTableRecord>(Database.LinetypeTableHandle, "Linetypes");
                 Table<LayerTableRecord>(Database.LayerTableHandle, "Layers");
