@@ -49,7 +49,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
             ContractResolver = new OptIn(),
             DefaultValueHandling = DefaultValueHandling.Ignore,
             NullValueHandling = NullValueHandling.Ignore,
-            Converters = { new Conv() },
+            Converters = { new Conv(), new Newtonsoft.Json.Converters.StringEnumConverter() },
         });
 
         /// <summary>Only members marked [JsonProperty] are written, private ones too.</summary>

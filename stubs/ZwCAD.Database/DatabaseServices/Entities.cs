@@ -211,8 +211,9 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         static bool reactors = true;
         public static void EnableReactors(bool enable) => reactors = enable;
         [JsonProperty("ImageDef")] public ObjectId ImageDefId { get; set; }
-        [JsonProperty] Point3d origin;
-        [JsonProperty] Vector3d u = Vector3d.XAxis, v = Vector3d.YAxis;
+        [JsonProperty("Origin")] Point3d origin;
+        [JsonProperty("U")] Vector3d u = Vector3d.XAxis;
+        [JsonProperty("V")] Vector3d v = Vector3d.YAxis;
         [JsonProperty] public bool ShowImage { get; set; } = true;
         [JsonProperty] public bool ImageTransparency { get; set; }
         [JsonProperty] public bool IsClipped { get; set; }
