@@ -36,8 +36,9 @@ namespace ZwSoft.ZwCAD.DatabaseServices
 
     /// <summary>
     /// The JSON layout: { "HandleSeed", "CurrentLayer", "CurrentLayout", "Linetypes": [..], "Layers": [..], "Blocks": [{ "Name",
-    /// "Entities": [{ "Type": "Polyline", "Handle", "Layer", ... }] }], "Dictionaries": { "ACAD_GROUP": { "*A1": { "Type": "Group", ... } } } }.
-    /// Points are [x, y, z], colours "7" / "BYLAYER" / "255,0,0", references to other objects their handle in hex.
+    /// "Entities": [{ "Type": "Polyline", "Handle", "Layer", ... }] }], "Dictionaries": { "ACAD_GROUP": { "Handle", "Entries": { "*A1":
+    /// { "Type": "Group", ... } } } } }. Points are [x, y, z], polyline vertices [x, y, bulge, start width, end width] (trailing
+    /// zeros left out; { "Point": [x, y], "Bulge": b } is read too), colours "7" / "BYLAYER" / "255,0,0", references to other objects their handle in hex.
     /// A handle left out gets a new one; a property left out keeps its default.
     /// </summary>
     internal static class DrawingFile
@@ -80,7 +81,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         sealed class Conv : JsonConverter
         {
             public override bool CanConvert(Type t) => t == typeof(Point3d) || t == typeof(Point2d) || t == typeof(Vector3d) || t == typeof(Vector2d)
-                || t == typeof(Scale3d) || t == typeof(Color) || t == typeof(ObjectId) || t == typeof(Handle);
+                || t == typeof(Scale3d) || t == typeof(Color) || t == typeof(ObjectId) || t == typeof(Handle) || t == typeof(Polyline.Vertex);
             public override void WriteJson(JsonWriter w, object v, JsonSerializer s)
             {
                 switch (v)
@@ -90,6 +91,10 @@ namespace ZwSoft.ZwCAD.DatabaseServices
                     case Vector3d p: new JArray(p.X, p.Y, p.Z).WriteTo(w); break;
                     case Vector2d p: new JArray(p.X, p.Y).WriteTo(w); break;
                     case Scale3d p: new JArray(p.X, p.Y, p.Z).WriteTo(w); break;
+                    case Polyline.Vertex p:
+                        var a = new List<double> { p.Point.X, p.Point.Y, p.Bulge, p.StartWidth, p.EndWidth };
+                        while (a.Count > 2 && a[a.Count - 1] == 0) a.RemoveAt(a.Count - 1);
+                        new JArray(a).WriteTo(w); break;
                     case ObjectId id: w.WriteValue(id.IsNull ? null : id.Handle.ToString()); break;
                     default: w.WriteValue(v.ToString()); break;
                 }
@@ -99,12 +104,16 @@ namespace ZwSoft.ZwCAD.DatabaseServices
                 var tok = JToken.Load(r);
                 if (t == typeof(Color)) return Color.Parse((string)tok);
                 if (t == typeof(Handle)) return new Handle(Convert.ToInt64((string)tok, 16));
+                if (tok is JObject v)
+                    return new Polyline.Vertex { Point = v["Point"].ToObject<Point2d>(s), Bulge = (double?)v["Bulge"] ?? 0, StartWidth = (double?)v["StartWidth"] ?? 0, EndWidth = (double?)v["EndWidth"] ?? 0 };
                 if (t == typeof(ObjectId)) return tok.Type == JTokenType.Null ? ObjectId.Null : new ObjectId(reading, Convert.ToInt64((string)tok, 16));
-                var a = tok.Select(x => (double)x).ToArray();
-                double z = a.Length > 2 ? a[2] : 0;
+                var a = tok.Select(x => (double)x).Concat(new double[5]).ToArray();
+                if (t == typeof(Polyline.Vertex)) return new Polyline.Vertex { Point = new Point2d(a[0], a[1]), Bulge = a[2], StartWidth = a[3], EndWidth = a[4] };
+                var n = tok.Count();
+                double z = a[2];
                 if (t == typeof(Point3d)) return new Point3d(a[0], a[1], z);
                 if (t == typeof(Vector3d)) return new Vector3d(a[0], a[1], z);
-                if (t == typeof(Scale3d)) return new Scale3d(a[0], a[1], a.Length > 2 ? a[2] : a[1]);
+                if (t == typeof(Scale3d)) return new Scale3d(a[0], a[1], n > 2 ? a[2] : a[1]);
                 if (t == typeof(Point2d)) return new Point2d(a[0], a[1]);
                 return new Vector2d(a[0], a[1]);
             }
