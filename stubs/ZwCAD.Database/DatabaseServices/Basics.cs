@@ -54,7 +54,8 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public bool IsValid => Object != null;
         public Handle Handle => new Handle(handle_);
         internal DBObject Object => Database?.Lookup(handle_);
-        public bool IsErased => Object?.IsErased ?? false;
+        /// <summary>True for an erased object, and for an id whose object is no longer in the drawing.</summary>
+        public bool IsErased => !IsNull && (Object?.IsErased ?? true);
         public bool IsEffectivelyErased => IsErased;
         public RXClass ObjectClass => Object == null ? null : RXClass.GetClass(Object.GetType());
         public DBObject GetObject(OpenMode mode) => GetObject(mode, false);

@@ -147,7 +147,8 @@ namespace ZwSoft.ZwCAD.DatabaseServices
 
         static T Create<T>(JObject j, Type fallback = null) where T : DBObject
         {
-            var type = j["Type"] != null ? types[(string)j["Type"]] : fallback ?? typeof(T);
+            Type type = fallback ?? typeof(T);
+            if (j["Type"] != null && !types.TryGetValue((string)j["Type"], out type)) throw new InvalidDataException("Unknown object type " + j["Type"] + " at " + j.Path);
             var o = (T)Activator.CreateInstance(type, true);
             using (var r = j.CreateReader()) serializer.Populate(r, o);
             return o;
@@ -211,7 +212,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
             foreach (var h in j.Descendants().OfType<JProperty>().Where(p => p.Name == "Handle").ToList()) h.Remove();
             j.Remove("Handle");
             var prev = reading;
-            reading = o.Database;
+            reading = o.Database ?? HostApplicationServices.WorkingDatabase;
             try { return Create<DBObject>(j); }
             finally { reading = prev; }
         }
