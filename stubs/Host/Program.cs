@@ -36,13 +36,15 @@ namespace Host
             {
                 Console.Out.Write("\nCommand: ");
                 var line = Editor.NextLine();
-                if (line == null) return 0;
+                if (line == null) break;
                 var words = line.Trim().Split(new[] { ' ' }, 2);
                 var name = words[0];
                 if (name == "" || name.Equals("ESC", StringComparison.OrdinalIgnoreCase)) continue;
-                if (name.Equals("QUIT", StringComparison.OrdinalIgnoreCase)) return 0;
+                if (name.Equals("QUIT", StringComparison.OrdinalIgnoreCase)) break;
                 Run(name, words.Length > 1 ? words[1].Trim() : null);
             }
+            Console.Out.WriteLine();
+            return 0;
         }
 
         static void Load(Assembly assembly)
