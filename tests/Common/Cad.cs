@@ -11,8 +11,8 @@ static class Cad
     /// <summary>A new drawing (layer 0, model space, one layout) as the active document.</summary>
     public static Document NewDrawing() => Application.DocumentManager.Add("");
 
-    /// <summary>A JSON drawing (path relative to the test's folder or absolute) as the active document.</summary>
-    public static Document Open(string file) => Application.DocumentManager.Open(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, file));
+    /// <summary>A JSON drawing (path relative to the test project's folder, or absolute) as the active document.</summary>
+    public static Document Open(string file) => Application.DocumentManager.Open(Path.Combine(Path.GetDirectoryName(typeof(Cad).Assembly.Location), "..", file));
 
     /// <summary>The editor's answers, one line per prompt; after the last one, input ends (ESC).</summary>
     public static void Input(params string[] lines) => Console.SetIn(new StringReader(string.Join("\n", lines) + "\n"));
