@@ -22,9 +22,11 @@ static class Ui
         timer.Tick += (s, e) =>
         {
             var form = Application.OpenForms.Cast<Form>().LastOrDefault(f => f.Visible && !done.Contains(f));
-            if (form == null || queue.Count == 0) return;
+            if (form == null) return;
             done.Add(form);
-            queue.Dequeue()(form);
+            // A dialog not foreseen is closed, so a failing test does not hang.
+            if (queue.Count == 0) form.Close();
+            else queue.Dequeue()(form);
         };
         timer.Start();
     }
