@@ -46,9 +46,13 @@ public class ImagesTests : IDisposable
     [Fact]
     public void ImageImport()
     {
-        Import(Image("a", false, ".pgw"), Image("b", true, ".pgw", "1\n0\n0\n-1\n0.5\n9.5"), Image("c"));
+        // A GeoTIFF without a world file: placed as GDAL reads it.
+        var tif = Path.Combine(dir, "d.tif");
+        System.Diagnostics.Process.Start(new System.Diagnostics.ProcessStartInfo("gdal_translate", $"-q -a_ullr 500 600 508 596 \"{Image("d")}\" \"{tif}\"") { UseShellExecute = false }).WaitForExit();
+        Import(Image("a", false, ".pgw"), Image("b", true, ".pgw", "1\n0\n0\n-1\n0.5\n9.5"), Image("c"), tif);
         // The world file's C, F is the centre of the top left pixel; c has none and GDAL finds it not georeferenced.
-        Assert.Equal(new[] { "S-IMAGE-a 1000,1996 1008,1996 1000,2000 True", "S-IMAGE-b 0,8 4,8 0,10 True" }, B5.All<RasterImage>().Select(Place).OrderBy(s => s));
+        Assert.Equal(new[] { "S-IMAGE-a 1000,1996 1008,1996 1000,2000 True", "S-IMAGE-b 0,8 4,8 0,10 True", "S-IMAGE-d 500,596 508,596 500,600 True" },
+            B5.All<RasterImage>().Select(Place).OrderBy(s => s));
         Assert.Contains($"Files {Path.Combine(dir, "c.png")}\n are not inserted", output.ToString());
     }
 
