@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using FenviVex;
@@ -18,6 +19,7 @@ public class JobTests : IDisposable
     public JobTests()
     {
         Cad.NewDrawing();
+        CultureInfo.CurrentCulture = CultureInfo.InvariantCulture;
         Commands.PointLimit = 1000;
         Console.SetOut(output);
     }

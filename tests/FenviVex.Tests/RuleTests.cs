@@ -1,4 +1,5 @@
 using System.Collections.Generic;
+using System.Globalization;
 using System.Linq;
 using FenviVex;
 using FenviVex.PrepareData;
@@ -7,6 +8,8 @@ using Xunit;
 
 public class RuleTests
 {
+    public RuleTests() => CultureInfo.CurrentCulture = CultureInfo.InvariantCulture;
+
     static LineString L(params double[] xy) => new LineString(Enumerable.Range(0, xy.Length / 2).Select(i => new Coordinate(xy[2 * i], xy[2 * i + 1])).ToArray());
     static Coordinate C(double x, double y, double z = double.NaN) => double.IsNaN(z) ? new Coordinate(x, y) : new CoordinateZ(x, y, z);
 
