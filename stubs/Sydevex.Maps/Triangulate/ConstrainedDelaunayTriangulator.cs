@@ -46,13 +46,31 @@ namespace Sydevex.Maps.Triangulate
                 // Constraint segments are enforced once, when the triangles are first asked for.
                 if (!enforced)
                 {
-                    var ends = segments.SelectMany(s => new[] { s.Start, s.End }).Select(c => (NtsVertex)new NtsConstraintVertex(c)).ToList();
+                    var ends = segments.SelectMany(s => new[] { s.Start, s.End }).Select(c => (NtsVertex)new NtsConstraintVertex(OnModel(c))).ToList();
                     cdt.SetConstraints(segments, ends);
                     cdt.EnforceConstraints();
                     enforced = true;
                 }
                 return cdt.Subdivision;
             }
+        }
+
+        /// <summary>
+        /// A constraint end that is not a vertex of the model (a boundary drawn in 2D) takes its
+        /// height from the model, or from the nearest vertex outside it.
+        /// </summary>
+        private Coordinate OnModel(Coordinate c)
+        {
+            var env = new Envelope(c);
+            env.ExpandBy(tolerance);
+            if (cdt.KDT.Query(env).Count > 0)
+                return c;
+            var e = cdt.Subdivision.Locate(c);
+            var t = new[] { e.Orig, e.Dest, e.LNext.Dest };
+            double z = t.Any(v => cdt.Subdivision.IsFrameVertex(v))
+                ? vertices.OrderBy(v => v.Coordinate.Distance(c)).First().Z
+                : Triangle.InterpolateZ(c, t[0].Coordinate, t[1].Coordinate, t[2].Coordinate);
+            return new CoordinateZ(c.X, c.Y, z);
         }
 
         public void FormInitialDelaunay()
