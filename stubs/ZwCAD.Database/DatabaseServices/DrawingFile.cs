@@ -27,7 +27,8 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public void SaveAs(string fileName, DwgVersion version)
         {
             BeginSave?.Invoke(this, new DatabaseIOEventArgs(fileName));
-            File.WriteAllText(fileName, DrawingFile.Write(this).ToString(Formatting.Indented));
+            File.WriteAllText(fileName, System.Text.RegularExpressions.Regex.Replace(DrawingFile.Write(this).ToString(Formatting.Indented),
+                @"\[\s*([-0-9.Ee+]+(?:,\s*[-0-9.Ee+]+)*)\s*\]", m => "[" + System.Text.RegularExpressions.Regex.Replace(m.Groups[1].Value, @",\s*", ", ") + "]"));
             Filename = Path.GetFullPath(fileName);
             SaveComplete?.Invoke(this, new DatabaseIOEventArgs(fileName));
         }
@@ -35,8 +36,9 @@ namespace ZwSoft.ZwCAD.DatabaseServices
 
     /// <summary>
     /// The JSON layout: { "HandleSeed", "CurrentLayer", "CurrentLayout", "Linetypes": [..], "Layers": [..], "Blocks": [{ "Name",
-    /// "Entities": [{ "Type": "Polyline", "Handle", "Layer", ... }] }], "Dictionaries": { "ACAD_GROUP": { "*A1": { "Type": "Group", ... } } } }.
-    /// Points are [x, y, z], colours "7" / "BYLAYER" / "255,0,0", references to other objects their handle in hex.
+    /// "Entities": [{ "Type": "Polyline", "Handle", "Layer", ... }] }], "Dictionaries": { "ACAD_GROUP": { "Handle", "Entries": { "*A1":
+    /// { "Type": "Group", ... } } } } }. Points are [x, y, z], polyline vertices [x, y, bulge, start width, end width] (trailing
+    /// zeros left out; { "Point": [x, y], "Bulge": b } is read too), colours "7" / "BYLAYER" / "255,0,0", references to other objects their handle in hex.
     /// A handle left out gets a new one; a property left out keeps its default.
     /// </summary>
     internal static class DrawingFile
@@ -48,7 +50,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
             ContractResolver = new OptIn(),
             DefaultValueHandling = DefaultValueHandling.Ignore,
             NullValueHandling = NullValueHandling.Ignore,
-            Converters = { new Conv() },
+            Converters = { new Conv(), new Newtonsoft.Json.Converters.StringEnumConverter() },
         });
 
         /// <summary>Only members marked [JsonProperty] are written, private ones too.</summary>
@@ -62,22 +64,24 @@ namespace ZwSoft.ZwCAD.DatabaseServices
                         .Where(m => (m is FieldInfo || m is PropertyInfo) && m.IsDefined(typeof(JsonPropertyAttribute), false)));
                 return list;
             }
-            protected override JsonProperty CreateProperty(MemberInfo member, MemberSerialization ms)
+            protected override JsonContract CreateContract(Type t) => typeof(DBObject).IsAssignableFrom(t) ? CreateObjectContract(t) : base.CreateContract(t);
+            /// <summary>A value equal to a new object's is left out; points and vectors are always written.</summary>
+            protected override IList<JsonProperty> CreateProperties(Type type, MemberSerialization ms)
             {
-                var p = base.CreateProperty(member, ms);
-                if (member.DeclaringType == typeof(Entity))
-                    p.DefaultValue = member.Name == "Color" ? Color.FromColorIndex(ColorMethod.ByLayer, 256) : member.Name == "Linetype" ? "ByLayer"
-                        : member.Name == "LineWeight" ? (object)LineWeight.ByLayer : p.DefaultValue;
-                if (p.PropertyType == typeof(bool) && new[] { "Visible", "ShowImage", "Selectable", "On", "Frame" }.Contains(member.Name)) p.DefaultValue = true;
-                if (p.PropertyType == typeof(double) && new[] { "LinetypeScale", "WidthFactor" }.Contains(member.Name)) p.DefaultValue = 1.0;
-                return p;
+                var props = base.CreateProperties(type, ms);
+                var fresh = type.IsAbstract || type.IsValueType || type.GetConstructor(BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic, null, Type.EmptyTypes, null) == null
+                    ? null : Activator.CreateInstance(type, true);
+                foreach (var p in props)
+                    if (new[] { typeof(Point3d), typeof(Point2d), typeof(Vector3d), typeof(Vector2d) }.Contains(p.PropertyType)) p.DefaultValueHandling = DefaultValueHandling.Include;
+                    else if (fresh != null) p.DefaultValue = p.ValueProvider.GetValue(fresh);
+                return props;
             }
         }
 
         sealed class Conv : JsonConverter
         {
             public override bool CanConvert(Type t) => t == typeof(Point3d) || t == typeof(Point2d) || t == typeof(Vector3d) || t == typeof(Vector2d)
-                || t == typeof(Scale3d) || t == typeof(Color) || t == typeof(ObjectId) || t == typeof(Handle);
+                || t == typeof(Scale3d) || t == typeof(Color) || t == typeof(ObjectId) || t == typeof(Handle) || t == typeof(Polyline.Vertex);
             public override void WriteJson(JsonWriter w, object v, JsonSerializer s)
             {
                 switch (v)
@@ -87,6 +91,10 @@ namespace ZwSoft.ZwCAD.DatabaseServices
                     case Vector3d p: new JArray(p.X, p.Y, p.Z).WriteTo(w); break;
                     case Vector2d p: new JArray(p.X, p.Y).WriteTo(w); break;
                     case Scale3d p: new JArray(p.X, p.Y, p.Z).WriteTo(w); break;
+                    case Polyline.Vertex p:
+                        var a = new List<double> { p.Point.X, p.Point.Y, p.Bulge, p.StartWidth, p.EndWidth };
+                        while (a.Count > 2 && a[a.Count - 1] == 0) a.RemoveAt(a.Count - 1);
+                        new JArray(a).WriteTo(w); break;
                     case ObjectId id: w.WriteValue(id.IsNull ? null : id.Handle.ToString()); break;
                     default: w.WriteValue(v.ToString()); break;
                 }
@@ -96,12 +104,16 @@ namespace ZwSoft.ZwCAD.DatabaseServices
                 var tok = JToken.Load(r);
                 if (t == typeof(Color)) return Color.Parse((string)tok);
                 if (t == typeof(Handle)) return new Handle(Convert.ToInt64((string)tok, 16));
+                if (tok is JObject v)
+                    return new Polyline.Vertex { Point = v["Point"].ToObject<Point2d>(s), Bulge = (double?)v["Bulge"] ?? 0, StartWidth = (double?)v["StartWidth"] ?? 0, EndWidth = (double?)v["EndWidth"] ?? 0 };
                 if (t == typeof(ObjectId)) return tok.Type == JTokenType.Null ? ObjectId.Null : new ObjectId(reading, Convert.ToInt64((string)tok, 16));
-                var a = tok.Select(x => (double)x).ToArray();
-                double z = a.Length > 2 ? a[2] : 0;
+                var a = tok.Select(x => (double)x).Concat(new double[5]).ToArray();
+                if (t == typeof(Polyline.Vertex)) return new Polyline.Vertex { Point = new Point2d(a[0], a[1]), Bulge = a[2], StartWidth = a[3], EndWidth = a[4] };
+                var n = tok.Count();
+                double z = a[2];
                 if (t == typeof(Point3d)) return new Point3d(a[0], a[1], z);
                 if (t == typeof(Vector3d)) return new Vector3d(a[0], a[1], z);
-                if (t == typeof(Scale3d)) return new Scale3d(a[0], a[1], a.Length > 2 ? a[2] : a[1]);
+                if (t == typeof(Scale3d)) return new Scale3d(a[0], a[1], n > 2 ? a[2] : a[1]);
                 if (t == typeof(Point2d)) return new Point2d(a[0], a[1]);
                 return new Vector2d(a[0], a[1]);
             }
@@ -135,7 +147,8 @@ namespace ZwSoft.ZwCAD.DatabaseServices
 
         static T Create<T>(JObject j, Type fallback = null) where T : DBObject
         {
-            var type = j["Type"] != null ? types[(string)j["Type"]] : fallback ?? typeof(T);
+            Type type = fallback ?? typeof(T);
+            if (j["Type"] != null && !types.TryGetValue((string)j["Type"], out type)) throw new InvalidDataException("Unknown object type " + j["Type"] + " at " + j.Path);
             var o = (T)Activator.CreateInstance(type, true);
             using (var r = j.CreateReader()) serializer.Populate(r, o);
             return o;
@@ -161,10 +174,10 @@ namespace ZwSoft.ZwCAD.DatabaseServices
                                 b.entities.Add(ent);
                             }
                         table.records.Add(rec);
-                        table.Database.Register(rec, rec.Handle.Value);
+                        table.Database.Register(rec);
                     }
                 }
-                var seed = j.Descendants().OfType<JProperty>().Where(p => p.Name == "Handle" || p.Name == "HandleSeed").Select(p => Convert.ToInt64((string)p.Value, 16)).DefaultIfEmpty(0).Max();
+                var seed = j.Descendants().OfType<JProperty>().Where(p => p.Name == "Handle").Select(p => Convert.ToInt64((string)p.Value, 16)).DefaultIfEmpty(0).Max();
                 db.handseed = Math.Max(seed + 1, 0x10);
                 Table<LinetypeTableRecord>(Database.LinetypeTableHandle, "Linetypes");
                 Table<LayerTableRecord>(Database.LayerTableHandle, "Layers");
@@ -199,7 +212,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
             foreach (var h in j.Descendants().OfType<JProperty>().Where(p => p.Name == "Handle").ToList()) h.Remove();
             j.Remove("Handle");
             var prev = reading;
-            reading = o.Database;
+            reading = o.Database ?? HostApplicationServices.WorkingDatabase;
             try { return Create<DBObject>(j); }
             finally { reading = prev; }
         }
