@@ -9,16 +9,15 @@ using System.Xml.Linq;
 
 namespace ZwSoft.ZwCAD.Runtime
 {
-    public partial class ProgressMeter : System.IDisposable
+    /// <summary>The host's status-bar meter: it keeps its message, limit and position.</summary>
+    public partial class ProgressMeter
     {
-        public string Message { get; private set; }
-        public int Limit { get; private set; }
-        public int Position { get; private set; }
-        public void Start(string message) { Message = message; Position = 0; }
-        public void SetLimit(int max) => Limit = max;
-        public void MeterProgress() => Position++;
+        string message;
+        int limit, position;
+        public void Start(string message) { this.message = message; position = 0; }
+        public void SetLimit(int max) => limit = max;
+        public void MeterProgress() => position++;
         public void Stop() { }
-        public void Dispose() { }
     }
 }
 
@@ -34,14 +33,12 @@ namespace ZwSoft.ZwCAD.Interop
     {
         internal readonly List<ZcadPopupMenu> Menus = new List<ZcadPopupMenu>();
         public int Count => Menus.Count;
-        public ZcadPopupMenu Item(int index) => Menus[index];
         public IEnumerator GetEnumerator() => Menus.GetEnumerator();
     }
 
     public partial class ZcadMenuGroups : IEnumerable
     {
         readonly List<ZcadMenuGroup> groups = new List<ZcadMenuGroup>();
-        public int Count => groups.Count;
         public ZcadMenuGroup Item(object index) => index is string name ? groups.First(g => g.Name == name) : groups[(int)index];
         public IEnumerator GetEnumerator() => groups.ToList().GetEnumerator();
 
@@ -53,7 +50,7 @@ namespace ZwSoft.ZwCAD.Interop
             var macros = mg.Descendants("MenuMacro").ToDictionary(m => (string)m.Attribute("UID"), m => (string)m.Element("Macro").Element("Command"));
             var group = new ZcadMenuGroup(this, (string)mg.Attribute("Name"), menuFileName);
             foreach (var pm in mg.Descendants("PopMenu"))
-                group.Menus.Add(new ZcadPopupMenu(group, (string)pm.Element("Name"), pm.Elements("PopMenuItem").Select(i =>
+                group.Menus.Add(new ZcadPopupMenu((string)pm.Element("Name"), pm.Elements("PopMenuItem").Select(i =>
                     new ZcadPopupMenuItem((string)i.Element("Name"), macros[(string)i.Descendants("MacroRef").First().Attribute("MenuMacroID")]))));
             groups.Add(group);
             return group;
@@ -97,11 +94,9 @@ namespace ZwSoft.ZwCAD.Interop
     public partial class ZcadPopupMenu : IEnumerable
     {
         readonly List<ZcadPopupMenuItem> items;
-        internal ZcadPopupMenu(ZcadMenuGroup parent, string name, IEnumerable<ZcadPopupMenuItem> items) { Parent = parent; Name = name; this.items = items.ToList(); }
-        public ZcadMenuGroup Parent { get; }
+        internal ZcadPopupMenu(string name, IEnumerable<ZcadPopupMenuItem> items) { Name = name; this.items = items.ToList(); }
         public string Name { get; }
         public int Count => items.Count;
-        public ZcadPopupMenuItem Item(int index) => items[index];
         public IEnumerator GetEnumerator() => items.GetEnumerator();
         public bool OnMenuBar => MenuBar.Menus.Contains(this);
         static ZcadMenuBar MenuBar => ((ZcadApplication)ApplicationServices.Application.ZcadApplication).MenuBar;
