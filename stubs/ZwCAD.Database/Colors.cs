@@ -29,11 +29,9 @@ namespace ZwSoft.ZwCAD.Colors
             return new Color(ColorMethod.ByAci, index, 0, 0, 0);
         }
         public static Color FromRgb(byte red, byte green, byte blue) => new Color(ColorMethod.ByColor, 0, red, green, blue);
-        public static Color FromColor(System.Drawing.Color c) => FromRgb(c.R, c.G, c.B);
 
         public bool IsByLayer => ColorMethod == ColorMethod.ByLayer;
         public bool IsByBlock => ColorMethod == ColorMethod.ByBlock;
-        public bool IsByAci => ColorMethod == ColorMethod.ByAci;
         public bool IsByColor => ColorMethod == ColorMethod.ByColor;
 
         /// <summary>The index; a true colour answers the nearest index colour.</summary>

@@ -19,10 +19,6 @@ namespace ZwSoft.ZwCAD.Geometry
         public double Y { get; }
         public static Point2d Origin => new Point2d(0, 0);
         public double GetDistanceTo(Point2d p) => Math.Sqrt((p.X - X) * (p.X - X) + (p.Y - Y) * (p.Y - Y));
-        public Vector2d GetVectorTo(Point2d p) => new Vector2d(p.X - X, p.Y - Y);
-        public bool IsEqualTo(Point2d p) => IsEqualTo(p, Tolerance.Global);
-        public bool IsEqualTo(Point2d p, Tolerance t) => GetDistanceTo(p) <= t.EqualPoint;
-        public Point2d Add(Vector2d v) => this + v;
         public static Point2d operator +(Point2d p, Vector2d v) => new Point2d(p.X + v.X, p.Y + v.Y);
         public static Point2d operator -(Point2d p, Vector2d v) => new Point2d(p.X - v.X, p.Y - v.Y);
         public static Vector2d operator -(Point2d a, Point2d b) => new Vector2d(a.X - b.X, a.Y - b.Y);
@@ -30,7 +26,6 @@ namespace ZwSoft.ZwCAD.Geometry
         public static bool operator !=(Point2d a, Point2d b) => !(a == b);
         public override bool Equals(object o) => o is Point2d p && p == this;
         public override int GetHashCode() => X.GetHashCode() ^ (Y.GetHashCode() * 31);
-        public double[] ToArray() => new[] { X, Y };
         public override string ToString() => $"({X},{Y})";
     }
 
@@ -43,13 +38,9 @@ namespace ZwSoft.ZwCAD.Geometry
         public double Z { get; }
         public static Point3d Origin => new Point3d(0, 0, 0);
         public double DistanceTo(Point3d p) => (p - this).Length;
-        public Vector3d GetVectorTo(Point3d p) => p - this;
         public bool IsEqualTo(Point3d p) => IsEqualTo(p, Tolerance.Global);
         public bool IsEqualTo(Point3d p, Tolerance t) => DistanceTo(p) <= t.EqualPoint;
         public Point3d TransformBy(Matrix3d m) => m * this;
-        public Point3d Add(Vector3d v) => this + v;
-        public Point3d Subtract(Vector3d v) => this - v;
-        public Point2d Convert2d(Plane plane) => new Point2d(X, Y);
         public static Point3d operator +(Point3d p, Vector3d v) => new Point3d(p.X + v.X, p.Y + v.Y, p.Z + v.Z);
         public static Point3d operator -(Point3d p, Vector3d v) => new Point3d(p.X - v.X, p.Y - v.Y, p.Z - v.Z);
         public static Vector3d operator -(Point3d a, Point3d b) => new Vector3d(a.X - b.X, a.Y - b.Y, a.Z - b.Z);
@@ -57,7 +48,6 @@ namespace ZwSoft.ZwCAD.Geometry
         public static bool operator !=(Point3d a, Point3d b) => !(a == b);
         public override bool Equals(object o) => o is Point3d p && p == this;
         public override int GetHashCode() => X.GetHashCode() ^ (Y.GetHashCode() * 31) ^ (Z.GetHashCode() * 17);
-        public double[] ToArray() => new[] { X, Y, Z };
         public override string ToString() => $"({X},{Y},{Z})";
     }
 
@@ -66,19 +56,6 @@ namespace ZwSoft.ZwCAD.Geometry
         public Vector2d(double x, double y) { X = x; Y = y; }
         public double X { get; }
         public double Y { get; }
-        public static Vector2d XAxis => new Vector2d(1, 0);
-        public static Vector2d YAxis => new Vector2d(0, 1);
-        public double Length => Math.Sqrt(X * X + Y * Y);
-        public double Angle { get { var a = Math.Atan2(Y, X); return a < 0 ? a + 2 * Math.PI : a; } }
-        public Vector2d GetNormal() => this / Length;
-        public double DotProduct(Vector2d v) => X * v.X + Y * v.Y;
-        public double GetAngleTo(Vector2d v) => Math.Acos(Math.Max(-1, Math.Min(1, DotProduct(v) / (Length * v.Length))));
-        public static Vector2d operator +(Vector2d a, Vector2d b) => new Vector2d(a.X + b.X, a.Y + b.Y);
-        public static Vector2d operator -(Vector2d a, Vector2d b) => new Vector2d(a.X - b.X, a.Y - b.Y);
-        public static Vector2d operator -(Vector2d a) => new Vector2d(-a.X, -a.Y);
-        public static Vector2d operator *(Vector2d a, double s) => new Vector2d(a.X * s, a.Y * s);
-        public static Vector2d operator *(double s, Vector2d a) => a * s;
-        public static Vector2d operator /(Vector2d a, double s) => new Vector2d(a.X / s, a.Y / s);
         public override string ToString() => $"({X},{Y})";
     }
 
@@ -92,21 +69,10 @@ namespace ZwSoft.ZwCAD.Geometry
         public static Vector3d YAxis => new Vector3d(0, 1, 0);
         public static Vector3d ZAxis => new Vector3d(0, 0, 1);
         public double Length => Math.Sqrt(X * X + Y * Y + Z * Z);
-        public bool IsZeroLength() => Length <= Tolerance.Global.EqualVector;
         public Vector3d GetNormal() => this / Length;
-        public Vector3d Negate() => -this;
-        public Vector3d MultiplyBy(double s) => this * s;
-        public Vector3d DivideBy(double s) => this / s;
         public double DotProduct(Vector3d v) => X * v.X + Y * v.Y + Z * v.Z;
         public Vector3d CrossProduct(Vector3d v) => new Vector3d(Y * v.Z - Z * v.Y, Z * v.X - X * v.Z, X * v.Y - Y * v.X);
         public Vector3d TransformBy(Matrix3d m) => m * this;
-        public double GetAngleTo(Vector3d v) => Math.Acos(Math.Max(-1, Math.Min(1, DotProduct(v) / (Length * v.Length))));
-        /// <summary>Angle from the reference's arbitrary X axis, counter-clockwise about the normal, in [0, 2pi).</summary>
-        public double GetAngleTo(Vector3d v, Vector3d reference)
-        {
-            var a = GetAngleTo(v);
-            return CrossProduct(v).DotProduct(reference) < 0 ? 2 * Math.PI - a : a;
-        }
         /// <summary>The angle of this vector projected on the plane, measured from the plane's X axis (arbitrary axis rule).</summary>
         public double AngleOnPlane(Plane plane)
         {
@@ -166,7 +132,6 @@ namespace ZwSoft.ZwCAD.Geometry
         public Matrix3d(double[] values) { m = (double[])values.Clone(); }
         double[] M => m ?? Identity.m;
         public double this[int row, int col] => M[row * 4 + col];
-        public double[] ToArray() => (double[])M.Clone();
         public static Matrix3d Identity => new Matrix3d(new double[] { 1, 0, 0, 0, 0, 1, 0, 0, 0, 0, 1, 0, 0, 0, 0, 1 });
         public static Matrix3d Displacement(Vector3d v) => new Matrix3d(new double[] { 1, 0, 0, v.X, 0, 1, 0, v.Y, 0, 0, 1, v.Z, 0, 0, 0, 1 });
         public static Matrix3d Scaling(double s, Point3d center) =>
@@ -182,32 +147,10 @@ namespace ZwSoft.ZwCAD.Geometry
                 0, 0, 0, 1 });
             return Displacement(center - Point3d.Origin) * r * Displacement(Point3d.Origin - center);
         }
-        public static Matrix3d AlignCoordinateSystem(Point3d fromOrigin, Vector3d fromX, Vector3d fromY, Vector3d fromZ, Point3d toOrigin, Vector3d toX, Vector3d toY, Vector3d toZ) =>
-            FromAxes(toOrigin, toX, toY, toZ) * FromAxes(fromOrigin, fromX, fromY, fromZ).Inverse();
-        static Matrix3d FromAxes(Point3d o, Vector3d x, Vector3d y, Vector3d z) =>
-            new Matrix3d(new double[] { x.X, y.X, z.X, o.X, x.Y, y.Y, z.Y, o.Y, x.Z, y.Z, z.Z, o.Z, 0, 0, 0, 1 });
         public CoordinateSystem3d CoordinateSystem3d => new CoordinateSystem3d(new Point3d(this[0, 3], this[1, 3], this[2, 3]),
             new Vector3d(this[0, 0], this[1, 0], this[2, 0]), new Vector3d(this[0, 1], this[1, 1], this[2, 1]));
-        public Vector3d Translation => new Vector3d(this[0, 3], this[1, 3], this[2, 3]);
-        public Matrix3d PreMultiplyBy(Matrix3d left) => left * this;
-        public Matrix3d PostMultiplyBy(Matrix3d right) => this * right;
         public double GetDeterminant() =>
             this[0, 0] * (this[1, 1] * this[2, 2] - this[1, 2] * this[2, 1]) - this[0, 1] * (this[1, 0] * this[2, 2] - this[1, 2] * this[2, 0]) + this[0, 2] * (this[1, 0] * this[2, 1] - this[1, 1] * this[2, 0]);
-        public Matrix3d Inverse()
-        {
-            double d = GetDeterminant();
-            var r = new double[16];
-            for (int i = 0; i < 3; i++)
-                for (int j = 0; j < 3; j++)
-                {
-                    int i1 = (j + 1) % 3, i2 = (j + 2) % 3, j1 = (i + 1) % 3, j2 = (i + 2) % 3;
-                    r[i * 4 + j] = (this[i1, j1] * this[i2, j2] - this[i1, j2] * this[i2, j1]) / d;
-                }
-            for (int i = 0; i < 3; i++)
-                r[i * 4 + 3] = -(r[i * 4] * this[0, 3] + r[i * 4 + 1] * this[1, 3] + r[i * 4 + 2] * this[2, 3]);
-            r[15] = 1;
-            return new Matrix3d(r);
-        }
         public static Matrix3d operator *(Matrix3d a, Matrix3d b)
         {
             var r = new double[16];
@@ -243,17 +186,5 @@ namespace ZwSoft.ZwCAD.Geometry
     {
         public Point2dCollection() { }
         public Point2dCollection(Point2d[] points) { foreach (var p in points) Add(p); }
-    }
-
-    public partial class IntegerCollection : Collection<int>
-    {
-        public IntegerCollection() { }
-        public IntegerCollection(int[] values) { foreach (var v in values) Add(v); }
-    }
-
-    public partial class DoubleCollection : Collection<double>
-    {
-        public DoubleCollection() { }
-        public DoubleCollection(double[] values) { foreach (var v in values) Add(v); }
     }
 }

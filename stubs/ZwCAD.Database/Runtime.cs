@@ -6,8 +6,8 @@ namespace ZwSoft.ZwCAD.Runtime
 {
     public enum ErrorStatus
     {
-        OK = 0, NotApplicable = 3, InvalidInput = 4, KeyNotFound = 6, DuplicateKey = 7, InvalidExtents = 11,
-        NullObjectId = 16, WasErased = 52, DuplicateRecordName = 91, CannotBeErasedByCaller = 155, OnLockedLayer = 162
+        OK = 0, NotApplicable = 3, InvalidInput = 4, KeyNotFound = 6, InvalidExtents = 11, NullObjectId = 16, WasErased = 52,
+        DuplicateRecordName = 91, CannotBeErasedByCaller = 155
     }
 
     public partial class Exception : System.Exception
@@ -28,14 +28,9 @@ namespace ZwSoft.ZwCAD.Runtime
     [AttributeUsage(AttributeTargets.Method, AllowMultiple = true)]
     public partial class CommandMethodAttribute : Attribute
     {
-        public CommandMethodAttribute(string globalName) : this(null, globalName, null, CommandFlags.Modal) { }
-        public CommandMethodAttribute(string globalName, CommandFlags flags) : this(null, globalName, null, flags) { }
-        public CommandMethodAttribute(string groupName, string globalName, CommandFlags flags) : this(groupName, globalName, null, flags) { }
-        public CommandMethodAttribute(string groupName, string globalName, string localizedNameId, CommandFlags flags)
-        { GroupName = groupName; GlobalName = globalName; LocalizedNameId = localizedNameId; Flags = flags; }
-        public string GroupName { get; }
+        public CommandMethodAttribute(string globalName) : this(globalName, CommandFlags.Modal) { }
+        public CommandMethodAttribute(string globalName, CommandFlags flags) { GlobalName = globalName; Flags = flags; }
         public string GlobalName { get; }
-        public string LocalizedNameId { get; }
         public CommandFlags Flags { get; }
     }
 
@@ -43,20 +38,6 @@ namespace ZwSoft.ZwCAD.Runtime
     {
         void Initialize();
         void Terminate();
-    }
-
-    [AttributeUsage(AttributeTargets.Assembly, AllowMultiple = true)]
-    public partial class ExtensionApplicationAttribute : Attribute
-    {
-        public ExtensionApplicationAttribute(Type type) { Type = type; }
-        public Type Type { get; }
-    }
-
-    [AttributeUsage(AttributeTargets.Assembly, AllowMultiple = true)]
-    public partial class CommandClassAttribute : Attribute
-    {
-        public CommandClassAttribute(Type type) { Type = type; }
-        public Type Type { get; }
     }
 
     public partial class DisposableWrapper : IDisposable
@@ -104,8 +85,6 @@ namespace ZwSoft.ZwCAD.Runtime
         public Type Type { get; }
         public string Name { get; }
         public string DxfName { get; }
-        public RXClass MyParent => Type.BaseType == null || Type.BaseType == typeof(object) ? null : GetClass(Type.BaseType);
-        public bool IsDerivedFrom(RXClass other) => other.Type.IsAssignableFrom(Type);
         public static RXClass GetClass(Type type)
         {
             lock (classes)

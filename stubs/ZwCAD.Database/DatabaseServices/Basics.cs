@@ -26,11 +26,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         LineWeight050 = 50, LineWeight053 = 53, LineWeight060 = 60, LineWeight070 = 70, LineWeight080 = 80, LineWeight090 = 90, LineWeight100 = 100,
         LineWeight106 = 106, LineWeight120 = 120, LineWeight140 = 140, LineWeight158 = 158, LineWeight200 = 200, LineWeight211 = 211
     }
-    public enum DxfCode
-    {
-        Operator = -4, Start = 0, Text = 1, BlockName = 2, AttributeTag = 2, AttributePrompt = 3, Handle = 5, LinetypeName = 6,
-        TextStyleName = 7, LayerName = 8, XCoordinate = 10, Real = 40, TxtSize = 40, Angle = 50, Visibility = 60, Color = 62, Int16 = 70, ExtendedDataRegAppName = 1001
-    }
+    public enum DxfCode { Start = 0, BlockName = 2, LayerName = 8 }
 
     public partial struct Handle
     {
@@ -51,12 +47,10 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public Database Database { get; }
         public static ObjectId Null => default;
         public bool IsNull => Database == null;
-        public bool IsValid => Object != null;
         public Handle Handle => new Handle(handle_);
         internal DBObject Object => Database?.Lookup(handle_);
         /// <summary>True for an erased object, and for an id whose object is no longer in the drawing.</summary>
         public bool IsErased => !IsNull && (Object?.IsErased ?? true);
-        public bool IsEffectivelyErased => IsErased;
         public RXClass ObjectClass => Object == null ? null : RXClass.GetClass(Object.GetType());
         public DBObject GetObject(OpenMode mode) => GetObject(mode, false);
         public DBObject GetObject(OpenMode mode, bool openErased) => GetObject(mode, openErased, false);
@@ -89,18 +83,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public override string ToString() => $"({TypeCode},{Value})";
     }
 
-    public partial class ResultBuffer : IEnumerable<TypedValue>, IDisposable
-    {
-        readonly List<TypedValue> values = new List<TypedValue>();
-        public ResultBuffer() { }
-        public ResultBuffer(params TypedValue[] values) { this.values.AddRange(values); }
-        public void Add(TypedValue value) => values.Add(value);
-        public TypedValue[] AsArray() => values.ToArray();
-        public IEnumerator<TypedValue> GetEnumerator() => values.GetEnumerator();
-        IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
-        public void Dispose() { }
-    }
-
     public partial struct Extents3d
     {
         public Extents3d(Point3d min, Point3d max) { MinPoint = min; MaxPoint = max; }
@@ -118,13 +100,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         {
             MinPoint = new Point3d(MinPoint.X + Math.Min(0, v.X), MinPoint.Y + Math.Min(0, v.Y), MinPoint.Z + Math.Min(0, v.Z));
             MaxPoint = new Point3d(MaxPoint.X + Math.Max(0, v.X), MaxPoint.Y + Math.Max(0, v.Y), MaxPoint.Z + Math.Max(0, v.Z));
-        }
-        public void TransformBy(Matrix3d m) => this = Of(Corners().Select(c => m * c));
-        internal IEnumerable<Point3d> Corners()
-        {
-            foreach (var x in new[] { MinPoint.X, MaxPoint.X })
-                foreach (var y in new[] { MinPoint.Y, MaxPoint.Y })
-                    foreach (var z in new[] { MinPoint.Z, MaxPoint.Z }) yield return new Point3d(x, y, z);
         }
         internal static Extents3d Of(IEnumerable<Point3d> points)
         {
@@ -154,8 +129,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public Point2d CenterPoint { get; set; }
         public double Width { get; set; } = 1;
         public double Height { get; set; } = 1;
-        public Point3d Target { get; set; }
-        public Vector3d ViewDirection { get; set; } = Vector3d.ZAxis;
     }
 
     /// <summary>Wildcard matching as the host's filters do it: comma lists, * ? # @ . [..] and a leading ~ for "not".</summary>

@@ -144,7 +144,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public virtual Point3d EndPoint => Segs.Count == 0 ? Point3d.Origin : Segs[Segs.Count - 1].B;
         public bool Closed => IsClosedCurve;
         internal virtual bool IsClosedCurve => false;
-        public bool IsPeriodic => IsClosedCurve;
         public double Length => Segs.Sum(s => s.Length);
         /// <summary>The plan area enclosed (the curve taken as closed), arcs included.</summary>
         public double Area
@@ -184,7 +183,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         double DistBefore(Segment s) => Segs.TakeWhile(x => x.P0 < s.P0).Sum(x => x.Length);
 
         public Point3d GetClosestPointTo(Point3d givenPoint, bool extend) { var (s, t) = Nearest(givenPoint, extend); return s.At(t); }
-        public Point3d GetClosestPointTo(Point3d givenPoint, Vector3d direction, bool extend) => GetClosestPointTo(givenPoint, extend);
         public double GetParameterAtPoint(Point3d point) { var (s, t) = Nearest(point, false); return s.Param(t); }
         public Point3d GetPointAtParameter(double value) { var (s, t) = AtParam(value); return s.At(t); }
         public double GetDistanceAtParameter(double value) { var (s, t) = AtParam(value); return DistBefore(s) + s.Length * t; }
@@ -212,8 +210,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public Line(Point3d pointer1, Point3d pointer2) { StartPoint = pointer1; EndPoint = pointer2; }
         [JsonProperty] public new Point3d StartPoint { get; set; }
         [JsonProperty] public new Point3d EndPoint { get; set; }
-        public Vector3d Delta => EndPoint - StartPoint;
-        public double Angle { get { var a = Math.Atan2(Delta.Y, Delta.X); return a < 0 ? a + 2 * Math.PI : a; } }
         internal override IEnumerable<Segment> Segments() { yield return new Segment(StartPoint, EndPoint, 0, 0, Math.Max(StartPoint.DistanceTo(EndPoint), 1e-300)); }
         public override void TransformBy(Matrix3d m) { StartPoint = m * StartPoint; EndPoint = m * EndPoint; }
     }
@@ -224,8 +220,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public Circle(Point3d center, Vector3d normal, double radius) { Center = center; Normal = normal; Radius = radius; }
         [JsonProperty] public Point3d Center { get; set; }
         [JsonProperty] public double Radius { get; set; }
-        public double Diameter => 2 * Radius;
-        public double Circumference => 2 * Math.PI * Radius;
         internal override bool IsClosedCurve => true;
         internal override IEnumerable<Segment> Segments()
         {
@@ -246,7 +240,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         [JsonProperty] public double StartAngle { get; set; }
         [JsonProperty] public double EndAngle { get; set; }
         double Sweep { get { var s = (EndAngle - StartAngle) % (2 * Math.PI); return s <= 0 ? s + 2 * Math.PI : s; } }
-        public double TotalAngle => Sweep;
         Point3d On(double a) => Center + new Vector3d(Radius * Math.Cos(a), Radius * Math.Sin(a), 0);
         internal override IEnumerable<Segment> Segments() { yield return new Segment(On(StartAngle), On(StartAngle + Sweep), Math.Tan(Sweep / 4), StartAngle, StartAngle + Sweep); }
         public override void TransformBy(Matrix3d m)
@@ -269,18 +262,12 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public Polyline(int vertices) { }
         [JsonProperty] public double Elevation { get; set; }
         [JsonProperty("Closed")] public new bool Closed { get; set; }
-        [JsonProperty] public double ConstantWidth { get; set; }
         public int NumberOfVertices => vertices.Count;
         internal override bool IsClosedCurve => Closed;
-        public bool HasBulges => vertices.Any(v => v.Bulge != 0);
         public void AddVertexAt(int index, Point2d pt, double bulge, double startWidth, double endWidth) =>
             vertices.Insert(index, new Vertex { Point = pt, Bulge = bulge, StartWidth = startWidth, EndWidth = endWidth });
-        public void RemoveVertexAt(int index) => vertices.RemoveAt(index);
         public Point2d GetPoint2dAt(int index) => vertices[index].Point;
         public Point3d GetPoint3dAt(int index) => new Point3d(vertices[index].Point.X, vertices[index].Point.Y, Elevation);
-        public void SetPointAt(int index, Point2d pt) => vertices[index].Point = pt;
-        public double GetBulgeAt(int index) => vertices[index].Bulge;
-        public void SetBulgeAt(int index, double bulge) => vertices[index].Bulge = bulge;
         internal override IEnumerable<Segment> Segments()
         {
             int n = vertices.Count, count = Closed ? n : n - 1;

@@ -67,8 +67,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public ObjectId LayoutDictionaryId => NamedEntry("ACAD_LAYOUT");
         ObjectId NamedEntry(string key) { var nod = (DBDictionary)Lookup(NamedObjectsHandle); return nod.Contains(key) ? nod.GetAt(key) : ObjectId.Null; }
         public ObjectId LayerZero => ((LayerTable)Lookup(LayerTableHandle))["0"];
-        public ObjectId ContinuousLinetype => ((LinetypeTable)Lookup(LinetypeTableHandle))["Continuous"];
-        public ObjectId ByLayerLinetype => ((LinetypeTable)Lookup(LinetypeTableHandle))["ByLayer"];
+        internal ObjectId ContinuousLinetype => ((LinetypeTable)Lookup(LinetypeTableHandle))["Continuous"];
 
         /// <summary>The current layer; setting it to a frozen layer or a missing one throws, as the host does.</summary>
         public ObjectId Clayer
@@ -92,7 +91,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
                 return d.Contains(currentLayout) ? (Layout)d.GetAt(currentLayout).GetObject(OpenMode.ForRead) : null;
             }
         }
-        public bool TileMode => currentLayout == "Model";
 
         public Handle Handseed => new Handle(handseed);
 
@@ -101,8 +99,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
             id = objects.ContainsKey(handle.Value) ? new ObjectId(this, handle.Value) : ObjectId.Null;
             return !id.IsNull;
         }
-        public ObjectId GetObjectId(bool createIfNotFound, Handle handle, int reserved) =>
-            TryGetObjectId(handle, out var id) ? id : throw new Runtime.Exception(ErrorStatus.KeyNotFound);
 
         internal DBObject Lookup(long handle) => objects.TryGetValue(handle, out var o) ? o : null;
 
@@ -145,8 +141,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public ObjectId OwnerId { get; internal set; }
         public bool IsErased { get; private set; }
         public bool IsWriteEnabled { get; private set; } = true;
-        public bool IsReadEnabled => true;
-        public bool IsNewObject => Database == null;
 
         public void UpgradeOpen() => IsWriteEnabled = true;
         public void DowngradeOpen() => IsWriteEnabled = false;
@@ -172,9 +166,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         readonly List<Transaction> open = new List<Transaction>();
         internal TransactionManager(Database db) { this.db = db; }
         public Transaction StartTransaction() { var t = new Transaction(this); open.Add(t); return t; }
-        public Transaction StartOpenCloseTransaction() => StartTransaction();
         public Transaction TopTransaction => open.LastOrDefault();
-        public int NumberOfActiveTransactions => open.Count;
         public DBObject GetObject(ObjectId id, OpenMode mode) => id.GetObject(mode);
         public DBObject GetObject(ObjectId id, OpenMode mode, bool openErased) => id.GetObject(mode, openErased);
         public void QueueForGraphicsFlush() { }

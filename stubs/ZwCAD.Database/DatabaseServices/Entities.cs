@@ -32,7 +32,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         [JsonProperty] public double Height { get; set; } = 2.5;
         [JsonProperty] public double Rotation { get; set; }
         [JsonProperty] public double WidthFactor { get; set; } = 1;
-        [JsonProperty] public double Oblique { get; set; }
         [JsonProperty] public TextHorizontalMode HorizontalMode { get; set; }
         [JsonProperty] public TextVerticalMode VerticalMode { get; set; }
         public Vector3d Normal { get; set; } = Vector3d.ZAxis;
@@ -87,11 +86,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         { Position = position; TextString = text; Tag = tag; Prompt = prompt; }
         [JsonProperty] public string Tag { get; set; } = "";
         [JsonProperty] public string Prompt { get; set; } = "";
-        [JsonProperty] public bool Constant { get; set; }
         [JsonProperty] public bool Invisible { get; set; }
-        [JsonProperty] public bool Verifiable { get; set; }
-        [JsonProperty] public bool Preset { get; set; }
-        [JsonProperty] public bool LockPositionInBlock { get; set; }
     }
 
     public partial class AttributeReference : DBText
@@ -100,18 +95,16 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public AttributeReference(Point3d position, string text, string tag, ObjectId style) { Position = position; TextString = text; Tag = tag; }
         [JsonProperty] public string Tag { get; set; } = "";
         [JsonProperty] public bool Invisible { get; set; }
-        public bool IsConstant { get; set; }
         /// <summary>Takes the definition's text, tag and look, placed by the block reference's transform.</summary>
         public void SetAttributeFromBlock(AttributeDefinition def, Matrix3d blockTransform)
         {
-            Tag = def.Tag; TextString = def.TextString; Invisible = def.Invisible; IsConstant = def.Constant;
+            Tag = def.Tag; TextString = def.TextString; Invisible = def.Invisible;
             Layer = def.Layer; Color = def.Color; Linetype = def.Linetype; LineWeight = def.LineWeight;
-            Height = def.Height; Rotation = def.Rotation; WidthFactor = def.WidthFactor; Oblique = def.Oblique;
+            Height = def.Height; Rotation = def.Rotation; WidthFactor = def.WidthFactor;
             HorizontalMode = def.HorizontalMode; VerticalMode = def.VerticalMode;
             Position = def.Position; AlignmentPoint = def.AlignmentPoint;
             TransformBy(blockTransform);
         }
-        public void SetAttributeFromBlock(Matrix3d blockTransform) { }
     }
 
     /// <summary>The attributes of a block reference, which owns them.</summary>
@@ -144,8 +137,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public Vector3d Normal { get; set; } = Vector3d.ZAxis;
         public string Name => BlockTableRecord.IsNull ? "" : ((BlockTableRecord)BlockTableRecord.GetObject(OpenMode.ForRead)).Name;
         public AttributeCollection AttributeCollection => new AttributeCollection(this);
-        public bool IsDynamicBlock => false;
-        public ObjectId DynamicBlockTableRecord => BlockTableRecord;
         /// <summary>Block coordinates to drawing coordinates: less the block origin, scaled, rotated, moved to Position.</summary>
         public Matrix3d BlockTransform
         {
@@ -190,8 +181,8 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public Vector3d Normal { get; set; } = Vector3d.ZAxis;
         /// <summary>The contents without format codes, paragraphs as new lines.</summary>
         public string Text => System.Text.RegularExpressions.Regex.Replace(Contents.Replace("\\P", "\n"), @"\\[A-Za-z][^;\\]*;|[{}]", "");
-        public double ActualHeight => Text.Split('\n').Length * TextHeight * 5 / 3 - TextHeight * 2 / 3;
-        public double ActualWidth => Math.Max(Width, Text.Split('\n').Max(l => l.Length) * DBText.CharWidth * TextHeight);
+        double ActualHeight => Text.Split('\n').Length * TextHeight * 5 / 3 - TextHeight * 2 / 3;
+        double ActualWidth => Math.Max(Width, Text.Split('\n').Max(l => l.Length) * DBText.CharWidth * TextHeight);
         internal override IEnumerable<Point3d> ExtentPoints()
         {
             double w = ActualWidth, h = ActualHeight; int a = (int)Attachment;
@@ -215,8 +206,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         [JsonProperty("U")] Vector3d u = Vector3d.XAxis;
         [JsonProperty("V")] Vector3d v = Vector3d.YAxis;
         [JsonProperty] public bool ShowImage { get; set; } = true;
-        [JsonProperty] public bool ImageTransparency { get; set; }
-        [JsonProperty] public bool IsClipped { get; set; }
         public CoordinateSystem3d Orientation
         {
             get => new CoordinateSystem3d(origin, u, v);
@@ -227,8 +216,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public double Height => v.Length;
         RasterImageDef Def => ImageDefId.IsNull ? null : ImageDefId.GetObject(OpenMode.ForRead) as RasterImageDef;
         public double ImageWidth => Def?.Size.X ?? 0;
-        public double ImageHeight => Def?.Size.Y ?? 0;
-        public Vector2d ImageSize => Def?.Size ?? new Vector2d(0, 0);
         public void AssociateRasterDef(RasterImageDef imageDef) { if (ImageDefId.IsNull) ImageDefId = imageDef.ObjectId; }
         internal override IEnumerable<Point3d> ExtentPoints() => new[] { origin, origin + u, origin + u + v, origin + v };
         public override void TransformBy(Matrix3d m) { origin = m * origin; u = m * u; v = m * v; }
@@ -249,7 +236,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
                 return System.IO.Path.GetFullPath(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(Database.Filename), SourceFileName));
             }
         }
-        public bool IsEmbedded => false;
 
         public void Load()
         {
@@ -291,9 +277,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
     public partial class Wipeout : RasterImage
     {
         [JsonProperty("Boundary")] readonly List<Point2d> boundary = new List<Point2d>();
-        [JsonProperty] public bool Frame { get; set; } = true;
         public void SetFrom(Point2dCollection points, Vector3d normal) { boundary.Clear(); boundary.AddRange(points); }
-        public Point2dCollection GetVertices() => new Point2dCollection(boundary.ToArray());
         internal override IEnumerable<Point3d> ExtentPoints() => boundary.Select(p => new Point3d(p.X, p.Y, 0));
         public override void TransformBy(Matrix3d m)
         {
@@ -310,7 +294,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         [JsonProperty] public Point2d ViewCenter { get; set; }
         [JsonProperty] public double ViewHeight { get; set; }
         [JsonProperty] public bool On { get; set; } = true;
-        [JsonProperty] public bool Locked { get; set; }
         /// <summary>Paper units per model unit.</summary>
         public double CustomScale { get => ViewHeight == 0 ? 1 : Height / ViewHeight; set => ViewHeight = Height / value; }
         internal override IEnumerable<Point3d> ExtentPoints() =>

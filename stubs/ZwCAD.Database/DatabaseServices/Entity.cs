@@ -25,8 +25,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         [JsonProperty] public double LinetypeScale { get; set; } = 1;
         [JsonProperty] public LineWeight LineWeight { get; set; } = LineWeight.ByLayer;
         [JsonProperty] public bool Visible { get; set; } = true;
-        public ObjectId BlockId => OwnerId;
-        public string BlockName => OwnerId.IsNull ? "" : (OwnerId.GetObject(OpenMode.ForRead) as BlockTableRecord)?.Name ?? "";
 
         public void SetDatabaseDefaults() => SetDatabaseDefaults(HostApplicationServices.WorkingDatabase);
         public void SetDatabaseDefaults(Database db)
@@ -69,7 +67,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
 
     /// <summary>
     /// The selection filter test: an entity passes when it matches every value: type names (DxfCode.Start), layer names
-    /// (LayerName), block names (BlockName), each a comma list with wildcards, and colour index (Color); other codes are not tested.
+    /// (LayerName) and block names (BlockName), each a comma list with wildcards; other codes are not tested.
     /// </summary>
     public static partial class FilterMatch
     {
@@ -83,7 +81,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
                     case (short)DxfCode.Start: if (!WildcardMatch.Matches(RXClass.GetClass(entity.GetType()).DxfName, v)) return false; break;
                     case (short)DxfCode.LayerName: if (!WildcardMatch.Matches(entity.Layer, v)) return false; break;
                     case (short)DxfCode.BlockName: if (!(entity is BlockReference br && WildcardMatch.Matches(br.Name, v))) return false; break;
-                    case (short)DxfCode.Color: if (entity.Color.ColorIndex != Convert.ToInt32(tv.Value)) return false; break;
                 }
             }
             return true;

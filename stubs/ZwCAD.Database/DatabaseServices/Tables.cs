@@ -39,10 +39,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
     public partial class LinetypeTable : SymbolTable { }
     public partial class BlockTable : SymbolTable { }
 
-    public partial class LinetypeTableRecord : SymbolTableRecord
-    {
-        [JsonProperty] public string Comments { get; set; } = "";
-    }
+    public partial class LinetypeTableRecord : SymbolTableRecord { }
 
     public partial class LayerTableRecord : SymbolTableRecord
     {
@@ -52,9 +49,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         [JsonProperty] public bool IsOff { get; set; }
         [JsonProperty] public LineWeight LineWeight { get; set; } = LineWeight.ByLineWeightDefault;
         [JsonProperty("Linetype")] string linetype = "Continuous";
-        public bool IsHidden { get; set; }
-        public bool IsPlottable { get; set; } = true;
-        public string Description { get; set; } = "";
 
         public ObjectId LinetypeObjectId
         {
@@ -79,7 +73,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public const string PaperSpace = "*Paper_Space";
         internal readonly List<Entity> entities = new List<Entity>();
         [JsonProperty] public Point3d Origin { get; set; }
-        public string Comments { get; set; } = "";
 
         public ObjectId AppendEntity(Entity entity)
         {
@@ -100,17 +93,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public bool HasAttributeDefinitions => entities.Any(e => !e.IsErased && e is AttributeDefinition);
         public bool IsLayout => Name.StartsWith(ModelSpace, StringComparison.OrdinalIgnoreCase) || Name.StartsWith(PaperSpace, StringComparison.OrdinalIgnoreCase);
         public bool IsAnonymous => Name.StartsWith("*");
-        public ObjectId LayoutId
-        {
-            get
-            {
-                var d = (DBDictionary)Database.LayoutDictionaryId.GetObject(OpenMode.ForRead);
-                return d.Entries.Values.OfType<Layout>().Where(l => l.BlockTableRecordId == ObjectId).Select(l => l.ObjectId).FirstOrDefault();
-            }
-        }
-        /// <summary>The block references (in any space) that insert this block.</summary>
-        public ObjectIdCollection GetBlockReferenceIds(bool directOnly, bool forceValidity) =>
-            new ObjectIdCollection(Database.AllEntities().OfType<BlockReference>().Where(b => b.BlockTableRecord == ObjectId).Select(b => b.ObjectId).ToArray());
     }
 
     public partial struct DBDictionaryEntry
@@ -144,20 +126,14 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public IEnumerator<DBDictionaryEntry> GetEnumerator() => Live.Select(e => new DBDictionaryEntry(e.Key, e.Value.ObjectId)).ToList().GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
         internal override IEnumerable<DBObject> OwnedObjects() => Entries.Values;
-        public override void Erase(bool erasing) { base.Erase(erasing); }
     }
 
     /// <summary>A named set of entity ids, kept in the group dictionary.</summary>
     public partial class Group : DBObject
     {
         [JsonProperty("Entities")] readonly List<ObjectId> ids = new List<ObjectId>();
-        public Group() { }
-        public Group(string description, bool selectable) { Description = description; Selectable = selectable; }
-        [JsonProperty] public string Description { get; set; } = "";
-        [JsonProperty] public bool Selectable { get; set; } = true;
         public string Name => OwnerId.IsNull ? "" : ((DBDictionary)OwnerId.GetObject(OpenMode.ForRead)).NameAt(ObjectId);
         public bool IsAnonymous => Name.StartsWith("*");
-        public int NumEntities => ids.Count;
         public void Append(ObjectId id) => ids.Add(id);
         public void Append(ObjectIdCollection ids) { foreach (ObjectId id in ids) Append(id); }
         public void InsertAt(int index, ObjectId id) => ids.Insert(index, id);
@@ -171,7 +147,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         [JsonProperty] public string LayoutName { get; set; }
         [JsonProperty] public int TabOrder { get; set; }
         [JsonProperty("Block")] public ObjectId BlockTableRecordId { get; set; }
-        public bool ModelType => LayoutName == "Model";
     }
 
     /// <summary>The layouts of the working database; CurrentLayout is the name of the current one.</summary>
@@ -185,9 +160,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
             get => Db.currentLayout;
             set { if (!Layouts.Contains(value)) throw new Runtime.Exception(ErrorStatus.KeyNotFound, "eKeyNotFound: " + value); Db.currentLayout = Layouts.NameAt(Layouts.GetAt(value)); }
         }
-        public int LayoutCount => Layouts.Count;
-        public bool LayoutExists(string name) => Layouts.Contains(name);
-        public ObjectId GetLayoutId(string name) => LayoutExists(name) ? Layouts.GetAt(name) : ObjectId.Null;
     }
 }
 
