@@ -19,14 +19,15 @@ namespace ZwSoft.ZwCAD.DatabaseServices
     }
 
     /// <summary>
-    /// Single-line text. As in the host, Position is recomputed from AlignmentPoint (for any justification other than
-    /// left/baseline) when the text enters a drawing or AdjustAlignment is called. The box is estimated: each character
+    /// Single-line text. As in the host, for any justification other than left/baseline (and aligned/fit) Position follows
+    /// AlignmentPoint once the text is in a drawing (or AdjustAlignment is called). The box is estimated: each character
     /// 0.8 x Height x WidthFactor wide, Height tall, from Position along Rotation.
     /// </summary>
     public partial class DBText : Entity
     {
         internal const double CharWidth = 0.8;
-        [JsonProperty] public Point3d Position { get; set; }
+        Point3d position;
+        [JsonProperty] public Point3d Position { get => Database != null ? Aligned() : position; set => position = value; }
         [JsonProperty] public Point3d AlignmentPoint { get; set; }
         [JsonProperty] public string TextString { get; set; } = "";
         [JsonProperty] public double Height { get; set; } = 2.5;
@@ -57,14 +58,14 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         double Width => (TextString ?? "").Length * CharWidth * Height * WidthFactor;
         Vector3d Along(double dx, double dy) => new Vector3d(dx * Math.Cos(Rotation) - dy * Math.Sin(Rotation), dx * Math.Sin(Rotation) + dy * Math.Cos(Rotation), 0);
 
-        public void AdjustAlignment(Database db)
+        Point3d Aligned()
         {
-            if (IsDefaultAlignment) return;
-            double dx = HorizontalMode == TextHorizontalMode.TextRight ? -Width : HorizontalMode == TextHorizontalMode.TextLeft || HorizontalMode == TextHorizontalMode.TextAlign || HorizontalMode == TextHorizontalMode.TextFit ? 0 : -Width / 2;
+            if (IsDefaultAlignment || HorizontalMode == TextHorizontalMode.TextAlign || HorizontalMode == TextHorizontalMode.TextFit) return position;
+            double dx = HorizontalMode == TextHorizontalMode.TextRight ? -Width : HorizontalMode == TextHorizontalMode.TextLeft ? 0 : -Width / 2;
             double dy = VerticalMode == TextVerticalMode.TextTop ? -Height : VerticalMode == TextVerticalMode.TextVerticalMid || HorizontalMode == TextHorizontalMode.TextMid ? -Height / 2 : 0;
-            if (HorizontalMode == TextHorizontalMode.TextAlign || HorizontalMode == TextHorizontalMode.TextFit) return;
-            Position = AlignmentPoint + Along(dx, dy);
+            return AlignmentPoint + Along(dx, dy);
         }
+        public void AdjustAlignment(Database db) => position = Aligned();
         internal override void OnRegistered() => AdjustAlignment(Database);
 
         internal override IEnumerable<Point3d> ExtentPoints()
