@@ -177,7 +177,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         {
             var segs = Segs;
             if (segs.Count == 0 || param < StartParam - 1e-9 || param > EndParam + 1e-9) throw new Runtime.Exception(ErrorStatus.InvalidInput);
-            var s = segs.FirstOrDefault(x => param <= x.P1 + 1e-12) ?? segs[segs.Count - 1];
+            var s = segs.FirstOrDefault(x => param < x.P1 - 1e-12) ?? segs[segs.Count - 1];
             return (s, (param - s.P0) / (s.P1 - s.P0));
         }
         double DistBefore(Segment s) => Segs.TakeWhile(x => x.P0 < s.P0).Sum(x => x.Length);
@@ -201,7 +201,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         }
         public Point3d GetPointAtDist(double value) => GetPointAtParameter(GetParameterAtDistance(value));
         public Vector3d GetFirstDerivative(double parameter) { var (s, t) = AtParam(parameter); return s.Derivative(t); }
-        public Vector3d GetFirstDerivative(Point3d point) { var (s, t) = Nearest(point, false); return s.Derivative(t); }
+        public Vector3d GetFirstDerivative(Point3d point) => GetFirstDerivative(GetParameterAtPoint(point));
     }
 
     public partial class Line : Curve
