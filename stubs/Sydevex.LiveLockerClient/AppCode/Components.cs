@@ -20,29 +20,14 @@ namespace Sydevex.LiveLockerClient.AppCode.Components
         public string Value { get; }
     }
 
-    // The stand-in keeps the mail settings but never sends mail.
+    // The stand-in sends no mail and grants no trial: it keeps neither setting.
     public class SmptpConfiguration
     {
-        public SmptpConfiguration(string host, string user, string password, int port, string displayName, string from)
-        {
-            Host = host; User = user; Password = password; Port = port; DisplayName = displayName; From = from;
-        }
-        public string Host { get; }
-        public string User { get; }
-        public string Password { get; }
-        public int Port { get; }
-        public string DisplayName { get; }
-        public string From { get; }
+        public SmptpConfiguration(string host, string user, string password, int port, string displayName, string from) { }
     }
 
     public class TrialConfiguration
     {
-        public TrialConfiguration(SmptpConfiguration smtp, int trialDays, int graceDays)
-        {
-            Smtp = smtp; TrialDays = trialDays; GraceDays = graceDays;
-        }
-        public SmptpConfiguration Smtp { get; }
-        public int TrialDays { get; }
-        public int GraceDays { get; }
+        public TrialConfiguration(SmptpConfiguration smtp, int trialDays, int graceDays) { }
     }
 }
