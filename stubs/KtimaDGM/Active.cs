@@ -5,7 +5,7 @@ using ZwSoft.ZwCAD.DatabaseServices;
 
 namespace KtimaDGM
 {
-    public static partial class Active
+    public static class Active
     {
         public static GeometryFactory LowGeometryFactory { get; } = new GeometryFactory();
 

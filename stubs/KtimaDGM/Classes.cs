@@ -6,7 +6,7 @@ using NetTopologySuite.Geometries;
 
 namespace KtimaDGM.Classes
 {
-    public partial class Geotem
+    public class Geotem
     {
         public enum GeotemTypeEnum { OikOria }
 
@@ -21,7 +21,7 @@ namespace KtimaDGM.Classes
         }
     }
 
-    public static partial class GeotemLabeler
+    public static class GeotemLabeler
     {
         public enum NameKind { Numbers, Letters }
 

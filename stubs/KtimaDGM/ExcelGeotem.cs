@@ -1,7 +1,7 @@
 // Stand-in for ExcelGeotem (the maker's library): the collector CreateTableNew may be handed; BelreZo hands none.
 namespace ExcelGeotem
 {
-    public partial class ExcelGeotemDataCollector
+    public class ExcelGeotemDataCollector
     {
     }
 }

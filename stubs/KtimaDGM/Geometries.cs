@@ -3,7 +3,7 @@ using NetTopologySuite.Geometries;
 
 namespace KtimaDGM.Geometries
 {
-    public partial class Point
+    public class Point
     {
         public string Name { get; set; }
         public Coordinate Coordinate { get; set; }

@@ -5,7 +5,7 @@ using NetTopologySuite.Operation.Union;
 
 namespace KtimaDGMLib
 {
-    public static partial class GeometryExtensions
+    public static class GeometryExtensions
     {
         /// <summary>
         /// The geometries merged into one.

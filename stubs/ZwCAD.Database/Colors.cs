@@ -13,7 +13,7 @@ namespace ZwSoft.ZwCAD.Colors
     /// ToString gives the index for an index colour ("7"), "BYLAYER", "BYBLOCK", or "R,G,B" for a true colour;
     /// Parse reads the same forms.
     /// </summary>
-    public sealed partial class Color
+    public sealed class Color
     {
         public ColorMethod ColorMethod { get; }
         readonly short index;

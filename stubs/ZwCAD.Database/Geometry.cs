@@ -4,7 +4,7 @@ using System.Collections.ObjectModel;
 
 namespace ZwSoft.ZwCAD.Geometry
 {
-    public partial class Tolerance
+    public class Tolerance
     {
         public Tolerance(double equalVector, double equalPoint) { EqualVector = equalVector; EqualPoint = equalPoint; }
         public double EqualVector { get; }
@@ -12,7 +12,7 @@ namespace ZwSoft.ZwCAD.Geometry
         public static Tolerance Global { get; set; } = new Tolerance(1e-12, 1e-10);
     }
 
-    public partial struct Point2d
+    public struct Point2d
     {
         public Point2d(double x, double y) { X = x; Y = y; }
         public double X { get; }
@@ -29,7 +29,7 @@ namespace ZwSoft.ZwCAD.Geometry
         public override string ToString() => $"({X},{Y})";
     }
 
-    public partial struct Point3d
+    public struct Point3d
     {
         public Point3d(double x, double y, double z) { X = x; Y = y; Z = z; }
         public Point3d(double[] xyz) : this(xyz[0], xyz[1], xyz.Length > 2 ? xyz[2] : 0) { }
@@ -51,7 +51,7 @@ namespace ZwSoft.ZwCAD.Geometry
         public override string ToString() => $"({X},{Y},{Z})";
     }
 
-    public partial struct Vector2d
+    public struct Vector2d
     {
         public Vector2d(double x, double y) { X = x; Y = y; }
         public double X { get; }
@@ -59,7 +59,7 @@ namespace ZwSoft.ZwCAD.Geometry
         public override string ToString() => $"({X},{Y})";
     }
 
-    public partial struct Vector3d
+    public struct Vector3d
     {
         public Vector3d(double x, double y, double z) { X = x; Y = y; Z = z; }
         public double X { get; }
@@ -95,7 +95,7 @@ namespace ZwSoft.ZwCAD.Geometry
         public override string ToString() => $"({X},{Y},{Z})";
     }
 
-    public partial struct Scale3d
+    public struct Scale3d
     {
         public Scale3d(double s) : this(s, s, s) { }
         public Scale3d(double x, double y, double z) { X = x; Y = y; Z = z; }
@@ -105,7 +105,7 @@ namespace ZwSoft.ZwCAD.Geometry
         public override string ToString() => $"({X},{Y},{Z})";
     }
 
-    public partial struct CoordinateSystem3d
+    public struct CoordinateSystem3d
     {
         public CoordinateSystem3d(Point3d origin, Vector3d xAxis, Vector3d yAxis) { Origin = origin; Xaxis = xAxis; Yaxis = yAxis; }
         public Point3d Origin { get; }
@@ -114,7 +114,7 @@ namespace ZwSoft.ZwCAD.Geometry
         public Vector3d Zaxis => Xaxis.CrossProduct(Yaxis).GetNormal();
     }
 
-    public partial class Plane
+    public class Plane
     {
         public Plane() : this(Point3d.Origin, Vector3d.ZAxis) { }
         public Plane(Point3d origin, Vector3d normal) { PointOnPlane = origin; Normal = normal.GetNormal(); }
@@ -126,7 +126,7 @@ namespace ZwSoft.ZwCAD.Geometry
     }
 
     /// <summary>A 4x4 row-major affine matrix acting on column vectors.</summary>
-    public partial struct Matrix3d
+    public struct Matrix3d
     {
         readonly double[] m;
         public Matrix3d(double[] values) { m = (double[])values.Clone(); }
@@ -172,17 +172,17 @@ namespace ZwSoft.ZwCAD.Geometry
         internal double RotationAngle { get { var x = this * Vector3d.XAxis; return Math.Atan2(x.Y, x.X); } }
     }
 
-    public partial class Matrix3dBuilder
+    public class Matrix3dBuilder
     {
     }
 
-    public partial class Point3dCollection : Collection<Point3d>
+    public class Point3dCollection : Collection<Point3d>
     {
         public Point3dCollection() { }
         public Point3dCollection(Point3d[] points) { foreach (var p in points) Add(p); }
     }
 
-    public partial class Point2dCollection : Collection<Point2d>
+    public class Point2dCollection : Collection<Point2d>
     {
         public Point2dCollection() { }
         public Point2dCollection(Point2d[] points) { foreach (var p in points) Add(p); }

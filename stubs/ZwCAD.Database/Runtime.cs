@@ -10,7 +10,7 @@ namespace ZwSoft.ZwCAD.Runtime
         DuplicateRecordName = 91, CannotBeErasedByCaller = 155
     }
 
-    public partial class Exception : System.Exception
+    public class Exception : System.Exception
     {
         public Exception() : this(ErrorStatus.NotApplicable) { }
         public Exception(ErrorStatus status) : base("e" + status) { ErrorStatus = status; }
@@ -26,7 +26,7 @@ namespace ZwSoft.ZwCAD.Runtime
     }
 
     [AttributeUsage(AttributeTargets.Method, AllowMultiple = true)]
-    public partial class CommandMethodAttribute : Attribute
+    public class CommandMethodAttribute : Attribute
     {
         public CommandMethodAttribute(string globalName) : this(globalName, CommandFlags.Modal) { }
         public CommandMethodAttribute(string globalName, CommandFlags flags) { GlobalName = globalName; Flags = flags; }
@@ -34,26 +34,26 @@ namespace ZwSoft.ZwCAD.Runtime
         public CommandFlags Flags { get; }
     }
 
-    public partial interface IExtensionApplication
+    public interface IExtensionApplication
     {
         void Initialize();
         void Terminate();
     }
 
-    public partial class DisposableWrapper : IDisposable
+    public class DisposableWrapper : IDisposable
     {
         public bool IsDisposed { get; private set; }
         public void Dispose() { IsDisposed = true; Dispose(true); }
         protected virtual void Dispose(bool disposing) { }
     }
 
-    public partial class RXObject : DisposableWrapper
+    public class RXObject : DisposableWrapper
     {
         public RXClass GetRXClass() => RXClass.GetClass(GetType());
     }
 
     /// <summary>Run-time class of a stand-in type: Name is the AcDb... name, DxfName the DXF type name.</summary>
-    public partial class RXClass : RXObject
+    public class RXClass : RXObject
     {
         static readonly Dictionary<Type, RXClass> classes = new Dictionary<Type, RXClass>();
         static readonly Dictionary<string, string[]> names = new Dictionary<string, string[]>

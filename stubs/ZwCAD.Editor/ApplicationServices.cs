@@ -1,15 +1,18 @@
-// Part of the plain stand-in for ZwCAD's .NET API: the application, its documents, their locks and command events.
+// Part of the plain stand-in for ZwCAD's .NET API: the application, its documents, their locks and command events, and the late-bound application's menu groups, which load a .cuix (a zip holding MenuGroup.cui).
 using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.IO;
+using System.IO.Compression;
+using System.Linq;
 using System.Windows.Forms;
+using System.Xml.Linq;
 using ZwSoft.ZwCAD.DatabaseServices;
 using ZwSoft.ZwCAD.EditorInput;
 
 namespace ZwSoft.ZwCAD.ApplicationServices
 {
-    public static partial class Application
+    public static class Application
     {
         static readonly Dictionary<string, object> variables = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase);
         public static DocumentCollection DocumentManager { get; } = new DocumentCollection();
@@ -22,13 +25,13 @@ namespace ZwSoft.ZwCAD.ApplicationServices
     }
 
     public delegate void DocumentCollectionEventHandler(object sender, DocumentCollectionEventArgs e);
-    public partial class DocumentCollectionEventArgs : EventArgs
+    public class DocumentCollectionEventArgs : EventArgs
     {
         internal DocumentCollectionEventArgs(Document document) { Document = document; }
         public Document Document { get; }
     }
 
-    public partial class DocumentCollection : IEnumerable
+    public class DocumentCollection : IEnumerable
     {
         readonly List<Document> documents = new List<Document>();
         Document active;
@@ -71,13 +74,13 @@ namespace ZwSoft.ZwCAD.ApplicationServices
     }
 
     public delegate void CommandEventHandler(object sender, CommandEventArgs e);
-    public partial class CommandEventArgs : EventArgs
+    public class CommandEventArgs : EventArgs
     {
         public CommandEventArgs(string globalCommandName) { GlobalCommandName = globalCommandName.ToUpperInvariant(); }
         public string GlobalCommandName { get; }
     }
 
-    public partial class Document
+    public class Document
     {
         internal Document(Database database, string name)
         {
@@ -106,7 +109,7 @@ namespace ZwSoft.ZwCAD.ApplicationServices
         }
     }
 
-    public sealed partial class DocumentLock : IDisposable
+    public sealed class DocumentLock : IDisposable
     {
         public void Dispose() { }
     }
@@ -115,8 +118,86 @@ namespace ZwSoft.ZwCAD.ApplicationServices
 namespace ZwSoft.ZwCAD.Interop
 {
     /// <summary>The late-bound application object: its Version is the release year.</summary>
-    public partial class ZcadApplication
+    public class ZcadApplication
     {
         public string Version => "2024";
+        public ZcadMenuGroups MenuGroups { get; } = new ZcadMenuGroups();
+        public ZcadMenuBar MenuBar { get; } = new ZcadMenuBar();
+    }
+
+    public class ZcadMenuBar : IEnumerable
+    {
+        internal readonly List<ZcadPopupMenu> Menus = new List<ZcadPopupMenu>();
+        public int Count => Menus.Count;
+        public IEnumerator GetEnumerator() => Menus.GetEnumerator();
+    }
+
+    public class ZcadMenuGroups : IEnumerable
+    {
+        readonly List<ZcadMenuGroup> groups = new List<ZcadMenuGroup>();
+        public ZcadMenuGroup Item(object index) => index is string name ? groups.First(g => g.Name == name) : groups[(int)index];
+        public IEnumerator GetEnumerator() => groups.ToList().GetEnumerator();
+
+        /// <summary>Reads the .cuix: its menu group's name, pop menus and their items with the macros they run.</summary>
+        public ZcadMenuGroup Load(string menuFileName, object baseMenu = null)
+        {
+            var root = ReadMenuGroup(menuFileName);
+            var mg = root.Element("MenuGroup");
+            var macros = mg.Descendants("MenuMacro").ToDictionary(m => (string)m.Attribute("UID"), m => (string)m.Element("Macro").Element("Command"));
+            var group = new ZcadMenuGroup(this, (string)mg.Attribute("Name"), menuFileName);
+            foreach (var pm in mg.Descendants("PopMenu"))
+                group.Menus.Add(new ZcadPopupMenu((string)pm.Element("Name"), pm.Elements("PopMenuItem").Select(i =>
+                    new ZcadPopupMenuItem((string)i.Element("Name"), macros[(string)i.Descendants("MacroRef").First().Attribute("MenuMacroID")]))));
+            groups.Add(group);
+            return group;
+        }
+
+        internal void Remove(ZcadMenuGroup group) => groups.Remove(group);
+
+        static XElement ReadMenuGroup(string menuFileName)
+        {
+            using (var zip = ZipFile.OpenRead(menuFileName))
+            using (var s = zip.GetEntry("MenuGroup.cui").Open())
+                return XElement.Load(s);
+        }
+    }
+
+    public class ZcadMenuGroup
+    {
+        readonly ZcadMenuGroups owner;
+        internal ZcadMenuGroup(ZcadMenuGroups owner, string name, string file) { this.owner = owner; Name = name; MenuFileName = file; }
+        public string Name { get; }
+        public string MenuFileName { get; }
+        public List<ZcadPopupMenu> Menus { get; } = new List<ZcadPopupMenu>();
+        public void Unload()
+        {
+            foreach (var m in Menus) m.RemoveFromMenuBar();
+            owner.Remove(this);
+        }
+    }
+
+    public class ZcadPopupMenu : IEnumerable
+    {
+        readonly List<ZcadPopupMenuItem> items;
+        internal ZcadPopupMenu(string name, IEnumerable<ZcadPopupMenuItem> items) { Name = name; this.items = items.ToList(); }
+        public string Name { get; }
+        public int Count => items.Count;
+        public IEnumerator GetEnumerator() => items.GetEnumerator();
+        public bool OnMenuBar => MenuBar.Menus.Contains(this);
+        static ZcadMenuBar MenuBar => ((ZcadApplication)ApplicationServices.Application.ZcadApplication).MenuBar;
+        /// <summary>Puts the menu on the menu bar and, as the host shows it, writes its items.</summary>
+        public void InsertInMenuBar(object index)
+        {
+            MenuBar.Menus.Insert(System.Math.Min(System.Convert.ToInt32(index), MenuBar.Count), this);
+            System.Console.Out.Write("\nMenu " + Name + ": " + string.Join(", ", items.Select(i => i.Label)));
+        }
+        public void RemoveFromMenuBar() => MenuBar.Menus.Remove(this);
+    }
+
+    public class ZcadPopupMenuItem
+    {
+        internal ZcadPopupMenuItem(string label, string macro) { Label = label; Macro = macro; }
+        public string Label { get; }
+        public string Macro { get; }
     }
 }

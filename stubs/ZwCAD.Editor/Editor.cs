@@ -9,7 +9,7 @@ using ZwSoft.ZwCAD.Geometry;
 
 namespace ZwSoft.ZwCAD.EditorInput
 {
-    public partial class Editor
+    public class Editor
     {
         const double Aperture = 0.001;
         static readonly Queue<string> queued = new Queue<string>();

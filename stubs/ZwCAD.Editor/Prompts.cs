@@ -10,14 +10,14 @@ namespace ZwSoft.ZwCAD.EditorInput
 {
     public enum PromptStatus { None = 5000, Modeless = 5027, Other = -5999, Keyword = -5005, Cancel = -5002, OK = 5100, Error = -5001 }
 
-    public partial class Keyword
+    public class Keyword
     {
         internal Keyword(string globalName, string localName) { GlobalName = globalName; LocalName = localName; }
         public string GlobalName { get; }
         public string LocalName { get; }
     }
 
-    public partial class KeywordCollection : IEnumerable<Keyword>
+    public class KeywordCollection : IEnumerable<Keyword>
     {
         readonly List<Keyword> list = new List<Keyword>();
         public int Count => list.Count;
@@ -29,7 +29,7 @@ namespace ZwSoft.ZwCAD.EditorInput
         IEnumerator IEnumerable.GetEnumerator() => list.GetEnumerator();
     }
 
-    public abstract partial class PromptOptions
+    public abstract class PromptOptions
     {
         protected PromptOptions(string message) { Message = message; }
         protected PromptOptions(string messageAndKeywords, string globalKeywords) : this(messageAndKeywords)
@@ -41,7 +41,7 @@ namespace ZwSoft.ZwCAD.EditorInput
         public bool AllowNone { get; set; }
     }
 
-    public partial class PromptPointOptions : PromptOptions
+    public class PromptPointOptions : PromptOptions
     {
         public PromptPointOptions(string message) : base(message) { }
         public PromptPointOptions(string messageAndKeywords, string globalKeywords) : base(messageAndKeywords, globalKeywords) { }
@@ -49,7 +49,7 @@ namespace ZwSoft.ZwCAD.EditorInput
         public bool UseBasePoint { get; set; }
     }
 
-    public partial class PromptEntityOptions : PromptOptions
+    public class PromptEntityOptions : PromptOptions
     {
         internal readonly Dictionary<Type, bool> Allowed = new Dictionary<Type, bool>();
         public PromptEntityOptions(string message) : base(message) { }
@@ -59,19 +59,19 @@ namespace ZwSoft.ZwCAD.EditorInput
         public void AddAllowedClass(Type type, bool exactMatch) => Allowed[type] = exactMatch;
     }
 
-    public partial class PromptStringOptions : PromptOptions
+    public class PromptStringOptions : PromptOptions
     {
         public PromptStringOptions(string message) : base(message) { }
         public bool AllowSpaces { get; set; }
     }
 
-    public partial class PromptKeywordOptions : PromptOptions
+    public class PromptKeywordOptions : PromptOptions
     {
         public PromptKeywordOptions(string message) : base(message) { }
         public PromptKeywordOptions(string messageAndKeywords, string globalKeywords) : base(messageAndKeywords, globalKeywords) { }
     }
 
-    public abstract partial class PromptNumericalOptions : PromptOptions
+    public abstract class PromptNumericalOptions : PromptOptions
     {
         protected PromptNumericalOptions(string message) : base(message) { }
         protected PromptNumericalOptions(string messageAndKeywords, string globalKeywords) : base(messageAndKeywords, globalKeywords) { }
@@ -79,19 +79,19 @@ namespace ZwSoft.ZwCAD.EditorInput
         public bool AllowZero { get; set; } = true;
     }
 
-    public partial class PromptDoubleOptions : PromptNumericalOptions
+    public class PromptDoubleOptions : PromptNumericalOptions
     {
         public PromptDoubleOptions(string message) : base(message) { }
         public PromptDoubleOptions(string messageAndKeywords, string globalKeywords) : base(messageAndKeywords, globalKeywords) { }
     }
 
-    public partial class PromptIntegerOptions : PromptNumericalOptions
+    public class PromptIntegerOptions : PromptNumericalOptions
     {
         public PromptIntegerOptions(string message) : base(message) { }
         public PromptIntegerOptions(string messageAndKeywords, string globalKeywords) : base(messageAndKeywords, globalKeywords) { }
     }
 
-    public partial class PromptDistanceOptions : PromptNumericalOptions
+    public class PromptDistanceOptions : PromptNumericalOptions
     {
         public PromptDistanceOptions(string message) : base(message) { }
         public PromptDistanceOptions(string messageAndKeywords, string globalKeywords) : base(messageAndKeywords, globalKeywords) { }
@@ -100,49 +100,49 @@ namespace ZwSoft.ZwCAD.EditorInput
         public bool UseDashedLine { get; set; }
     }
 
-    public partial class PromptSelectionOptions
+    public class PromptSelectionOptions
     {
         public string MessageForAdding { get; set; }
     }
 
-    public partial class PromptResult
+    public class PromptResult
     {
         internal PromptResult(PromptStatus status, string stringResult = null) { Status = status; StringResult = stringResult; }
         public PromptStatus Status { get; }
         public string StringResult { get; }
     }
 
-    public partial class PromptPointResult : PromptResult
+    public class PromptPointResult : PromptResult
     {
         internal PromptPointResult(PromptStatus status, string stringResult = null, Point3d value = default) : base(status, stringResult) { Value = value; }
         public Point3d Value { get; }
     }
 
-    public partial class PromptEntityResult : PromptResult
+    public class PromptEntityResult : PromptResult
     {
         internal PromptEntityResult(PromptStatus status, string stringResult = null, ObjectId objectId = default) : base(status, stringResult) { ObjectId = objectId; }
         public ObjectId ObjectId { get; }
     }
 
-    public partial class PromptDoubleResult : PromptResult
+    public class PromptDoubleResult : PromptResult
     {
         internal PromptDoubleResult(PromptStatus status, string stringResult = null, double value = 0) : base(status, stringResult) { Value = value; }
         public double Value { get; }
     }
 
-    public partial class PromptIntegerResult : PromptResult
+    public class PromptIntegerResult : PromptResult
     {
         internal PromptIntegerResult(PromptStatus status, string stringResult, int value) : base(status, stringResult) { Value = value; }
         public int Value { get; }
     }
 
-    public partial class PromptSelectionResult : PromptResult
+    public class PromptSelectionResult : PromptResult
     {
         internal PromptSelectionResult(PromptStatus status, SelectionSet value) : base(status) { Value = value; }
         public SelectionSet Value { get; }
     }
 
-    public partial class SelectionFilter
+    public class SelectionFilter
     {
         readonly TypedValue[] values;
         public SelectionFilter(TypedValue[] value) { values = value; }
@@ -150,13 +150,13 @@ namespace ZwSoft.ZwCAD.EditorInput
         internal bool Matches(Entity entity) => FilterMatch.Matches(entity, values);
     }
 
-    public partial class SelectedObject
+    public class SelectedObject
     {
         internal SelectedObject(ObjectId id) { ObjectId = id; }
         public ObjectId ObjectId { get; }
     }
 
-    public partial class SelectionSet : IEnumerable
+    public class SelectionSet : IEnumerable
     {
         readonly ObjectId[] ids;
         internal SelectionSet(ObjectId[] ids) { this.ids = ids; }
@@ -169,7 +169,7 @@ namespace ZwSoft.ZwCAD.EditorInput
     [Flags] public enum ObjectSnapMasks { Node = 8 }
     [Flags] public enum PointHistory { ObjectSnapped = 4 }
 
-    public partial class InputPointContext
+    public class InputPointContext
     {
         internal InputPointContext(Point3d raw, Point3d snapped, ObjectSnapMasks mask, PointHistory history)
         {
@@ -183,7 +183,7 @@ namespace ZwSoft.ZwCAD.EditorInput
     }
 
     public delegate void PointMonitorEventHandler(object sender, PointMonitorEventArgs e);
-    public partial class PointMonitorEventArgs : EventArgs
+    public class PointMonitorEventArgs : EventArgs
     {
         internal PointMonitorEventArgs(InputPointContext context) { Context = context; }
         public InputPointContext Context { get; }
@@ -193,7 +193,7 @@ namespace ZwSoft.ZwCAD.EditorInput
 
     [Flags] public enum UserInputControls { NullResponseAccepted = 2, Accept3dCoordinates = 128, UseBasePointElevation = 16384 }
 
-    public partial class JigPromptPointOptions : PromptOptions
+    public class JigPromptPointOptions : PromptOptions
     {
         public JigPromptPointOptions() : base("") { }
         public JigPromptPointOptions(string message) : base(message) { }
@@ -203,7 +203,7 @@ namespace ZwSoft.ZwCAD.EditorInput
         public bool UseBasePoint { get; set; }
     }
 
-    public partial class JigPrompts
+    public class JigPrompts
     {
         readonly Editor editor;
         /// <summary>The input that ends the drag (a point, a keyword, Enter or ESC), or null while the cursor moves.</summary>
@@ -229,14 +229,14 @@ namespace ZwSoft.ZwCAD.EditorInput
         }
     }
 
-    public abstract partial class Jig
+    public abstract class Jig
     {
         protected abstract SamplerStatus Sampler(JigPrompts prompts);
         internal SamplerStatus Sample(JigPrompts prompts) => Sampler(prompts);
         internal abstract void Apply();
     }
 
-    public abstract partial class EntityJig : Jig
+    public abstract class EntityJig : Jig
     {
         protected EntityJig(Entity entity) { Entity = entity; }
         protected Entity Entity { get; }

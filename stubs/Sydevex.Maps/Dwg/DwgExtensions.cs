@@ -5,7 +5,7 @@ using ZwSoft.ZwCAD.DatabaseServices;
 
 namespace Sydevex.Maps.Dwg
 {
-    public static partial class DwgExtensions
+    public static class DwgExtensions
     {
         /// <summary>
         /// Calls the action on every model space entity of type T that passes the filter, in one

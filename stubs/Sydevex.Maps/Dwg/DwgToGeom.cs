@@ -8,7 +8,7 @@ using Point = NetTopologySuite.Geometries.Point;
 
 namespace Sydevex.Maps.Dwg
 {
-    public partial class DwgToGeom
+    public class DwgToGeom
     {
         public DwgToGeom() : this(new GeometryFactory()) { }
 

@@ -7,7 +7,7 @@ using Point = NetTopologySuite.Geometries.Point;
 
 namespace Sydevex.Maps.Dwg
 {
-    public partial class GeomToDwg
+    public class GeomToDwg
     {
         public GeomToDwg() : this(new GeometryFactory()) { }
 

@@ -4,7 +4,7 @@ using NetTopologySuite.Geometries;
 
 namespace Sydevex.Maps.Extensions
 {
-    public static partial class Extensions
+    public static class Extensions
     {
         /// <summary>
         /// A 3D line as (distance along it, height) lines, one per run of vertices with a height.

@@ -16,7 +16,7 @@ using Triangle = NetTopologySuite.Geometries.Triangle;
 
 namespace Sydevex.Maps.Triangulate
 {
-    public partial class ConstrainedDelaunayTriangulator
+    public class ConstrainedDelaunayTriangulator
     {
         public class ContourSmoothOptions
         {

@@ -3,7 +3,7 @@ using NetTopologySuite.Geometries;
 
 namespace Sydevex.Maps.Triangulate.QuadEdge
 {
-    public partial class Vertex : NetTopologySuite.Triangulate.QuadEdge.Vertex
+    public class Vertex : NetTopologySuite.Triangulate.QuadEdge.Vertex
     {
         public Vertex(Coordinate c) : base(c) { }
     }
@@ -11,12 +11,12 @@ namespace Sydevex.Maps.Triangulate.QuadEdge
 
 namespace Sydevex.Maps.Triangulate
 {
-    public partial class ConstraintVertex : QuadEdge.Vertex
+    public class ConstraintVertex : QuadEdge.Vertex
     {
         public ConstraintVertex(Coordinate c) : base(c) { }
     }
 
-    public partial class Segment : NetTopologySuite.Triangulate.Segment
+    public class Segment : NetTopologySuite.Triangulate.Segment
     {
         public Segment(Coordinate start, Coordinate end) : base(start, end) { }
     }

@@ -3,7 +3,7 @@ using System.Reflection;
 
 namespace Sydevex.WinForm
 {
-    public partial class Updater
+    public class Updater
     {
         public static Updater GetInstance(string app) => new Updater();
 

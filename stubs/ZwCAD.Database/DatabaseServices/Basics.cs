@@ -28,7 +28,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
     }
     public enum DxfCode { Start = 0, BlockName = 2, LayerName = 8 }
 
-    public partial struct Handle
+    public struct Handle
     {
         public Handle(long value) { Value = value; }
         public long Value { get; }
@@ -40,7 +40,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
     }
 
     /// <summary>An object's database and handle; GetObject looks the object up (no transaction needed).</summary>
-    public partial struct ObjectId
+    public struct ObjectId
     {
         internal ObjectId(Database db, long handle) { Database = handle == 0 ? null : db; handle_ = db == null ? 0 : handle; }
         readonly long handle_;
@@ -68,13 +68,13 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public override string ToString() => $"({handle_:X})";
     }
 
-    public partial class ObjectIdCollection : Collection<ObjectId>
+    public class ObjectIdCollection : Collection<ObjectId>
     {
         public ObjectIdCollection() { }
         public ObjectIdCollection(ObjectId[] ids) { foreach (var id in ids) Add(id); }
     }
 
-    public partial struct TypedValue
+    public struct TypedValue
     {
         public TypedValue(int typeCode) : this(typeCode, null) { }
         public TypedValue(int typeCode, object value) { TypeCode = (short)typeCode; Value = value; }
@@ -83,7 +83,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public override string ToString() => $"({TypeCode},{Value})";
     }
 
-    public partial struct Extents3d
+    public struct Extents3d
     {
         public Extents3d(Point3d min, Point3d max) { MinPoint = min; MaxPoint = max; }
         public Point3d MinPoint { get; private set; }
@@ -111,12 +111,12 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public override string ToString() => $"({MinPoint},{MaxPoint})";
     }
 
-    public static partial class HostApplicationServices
+    public static class HostApplicationServices
     {
         public static Database WorkingDatabase { get; set; }
     }
 
-    public partial class DatabaseIOEventArgs : EventArgs
+    public class DatabaseIOEventArgs : EventArgs
     {
         public DatabaseIOEventArgs(string fileName) { FileName = fileName; }
         public string FileName { get; }
@@ -124,7 +124,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
     public delegate void DatabaseIOEventHandler(object sender, DatabaseIOEventArgs e);
 
     /// <summary>A view: centre and size in drawing units (what Editor.GetCurrentView answers).</summary>
-    public partial class ViewTableRecord : DBObject
+    public class ViewTableRecord : DBObject
     {
         public Point2d CenterPoint { get; set; }
         public double Width { get; set; } = 1;
@@ -132,7 +132,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
     }
 
     /// <summary>Wildcard matching as the host's filters do it: comma lists, * ? # @ . [..] and a leading ~ for "not".</summary>
-    public static partial class WildcardMatch
+    public static class WildcardMatch
     {
         public static bool Matches(string text, string patterns)
         {

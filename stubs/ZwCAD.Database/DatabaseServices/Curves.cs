@@ -134,7 +134,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
     }
 
     /// <summary>Lengths, parameters, nearest points and derivatives, all computed over the curve's segments.</summary>
-    public abstract partial class Curve : Entity
+    public abstract class Curve : Entity
     {
         public Vector3d Normal { get; set; } = Vector3d.ZAxis;
         List<Segment> Segs => Segments().ToList();
@@ -204,7 +204,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public Vector3d GetFirstDerivative(Point3d point) => GetFirstDerivative(GetParameterAtPoint(point));
     }
 
-    public partial class Line : Curve
+    public class Line : Curve
     {
         public Line() { }
         public Line(Point3d pointer1, Point3d pointer2) { StartPoint = pointer1; EndPoint = pointer2; }
@@ -214,7 +214,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public override void TransformBy(Matrix3d m) { StartPoint = m * StartPoint; EndPoint = m * EndPoint; }
     }
 
-    public partial class Circle : Curve
+    public class Circle : Curve
     {
         public Circle() { }
         public Circle(Point3d center, Vector3d normal, double radius) { Center = center; Normal = normal; Radius = radius; }
@@ -230,7 +230,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public override void TransformBy(Matrix3d m) { Radius *= m.ScaleFactor; Center = m * Center; }
     }
 
-    public partial class Arc : Curve
+    public class Arc : Curve
     {
         public Arc() { }
         public Arc(Point3d center, double radius, double startAngle, double endAngle) { Center = center; Radius = radius; StartAngle = startAngle; EndAngle = endAngle; }
@@ -250,7 +250,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
     }
 
     /// <summary>A lightweight polyline: plan vertices with bulges at one elevation; parameter i is vertex i.</summary>
-    public partial class Polyline : Curve
+    public class Polyline : Curve
     {
         internal sealed class Vertex
         {
@@ -291,13 +291,13 @@ namespace ZwSoft.ZwCAD.DatabaseServices
     }
 
     /// <summary>An old-style 2D polyline; only its elevation is asked for.</summary>
-    public partial class Polyline2d : Curve
+    public class Polyline2d : Curve
     {
         [JsonProperty] public double Elevation { get; set; }
     }
 
     /// <summary>A 3D polyline: its vertices are objects it owns (enumerating it gives their ids).</summary>
-    public partial class Polyline3d : Curve, IEnumerable<ObjectId>
+    public class Polyline3d : Curve, IEnumerable<ObjectId>
     {
         [JsonProperty("Vertices")] readonly List<PolylineVertex3d> vertices = new List<PolylineVertex3d>();
         public Polyline3d() { }
@@ -330,7 +330,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public override void TransformBy(Matrix3d m) { foreach (var v in vertices) v.Position = m * v.Position; }
     }
 
-    public partial class PolylineVertex3d : Entity
+    public class PolylineVertex3d : Entity
     {
         public PolylineVertex3d() { }
         public PolylineVertex3d(Point3d position) { Position = position; }

@@ -132,7 +132,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public void Dispose() { }
     }
 
-    public partial class DBObject : RXObject
+    public class DBObject : RXObject
     {
         [JsonProperty(Order = -3)]
         public Handle Handle { get; internal set; }
@@ -160,7 +160,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         internal virtual void OnRegistered() { }
     }
 
-    public partial class TransactionManager
+    public class TransactionManager
     {
         readonly Database db;
         readonly List<Transaction> open = new List<Transaction>();
@@ -175,7 +175,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         internal Database Database => db;
     }
 
-    public partial class Transaction : IDisposable
+    public class Transaction : IDisposable
     {
         internal Transaction(TransactionManager manager) { TransactionManager = manager; }
         public TransactionManager TransactionManager { get; }

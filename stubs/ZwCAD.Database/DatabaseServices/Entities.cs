@@ -9,7 +9,7 @@ using ZwSoft.ZwCAD.Runtime;
 
 namespace ZwSoft.ZwCAD.DatabaseServices
 {
-    public partial class DBPoint : Entity
+    public class DBPoint : Entity
     {
         public DBPoint() { }
         public DBPoint(Point3d position) { Position = position; }
@@ -23,7 +23,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
     /// AlignmentPoint once the text is in a drawing (or AdjustAlignment is called). The box is estimated: each character
     /// 0.8 x Height x WidthFactor wide, Height tall, from Position along Rotation.
     /// </summary>
-    public partial class DBText : Entity
+    public class DBText : Entity
     {
         internal const double CharWidth = 0.8;
         Point3d position;
@@ -80,7 +80,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         }
     }
 
-    public partial class AttributeDefinition : DBText
+    public class AttributeDefinition : DBText
     {
         public AttributeDefinition() { }
         public AttributeDefinition(Point3d position, string text, string tag, string prompt, ObjectId style)
@@ -90,7 +90,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         [JsonProperty] public bool Invisible { get; set; }
     }
 
-    public partial class AttributeReference : DBText
+    public class AttributeReference : DBText
     {
         public AttributeReference() { }
         public AttributeReference(Point3d position, string text, string tag, ObjectId style) { Position = position; TextString = text; Tag = tag; }
@@ -109,7 +109,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
     }
 
     /// <summary>The attributes of a block reference, which owns them.</summary>
-    public partial class AttributeCollection : IEnumerable<ObjectId>
+    public class AttributeCollection : IEnumerable<ObjectId>
     {
         readonly BlockReference owner;
         internal AttributeCollection(BlockReference owner) { this.owner = owner; }
@@ -126,7 +126,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
     }
 
-    public partial class BlockReference : Entity
+    public class BlockReference : Entity
     {
         [JsonProperty("Attributes")] internal readonly List<AttributeReference> attributes = new List<AttributeReference>();
         public BlockReference() { }
@@ -171,7 +171,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         }
     }
 
-    public partial class MText : Entity
+    public class MText : Entity
     {
         [JsonProperty] public Point3d Location { get; set; }
         [JsonProperty] public string Contents { get; set; } = "";
@@ -198,7 +198,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
     }
 
     /// <summary>An image placed by its lower-left corner (Orientation.Origin) and its full width and height vectors.</summary>
-    public partial class RasterImage : Entity
+    public class RasterImage : Entity
     {
         static bool reactors = true;
         public static void EnableReactors(bool enable) => reactors = enable;
@@ -223,7 +223,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
     }
 
     /// <summary>An image file known to the drawing. Load reads the pixel size (System.Drawing, else gdalinfo).</summary>
-    public partial class RasterImageDef : DBObject
+    public class RasterImageDef : DBObject
     {
         [JsonProperty] public string SourceFileName { get; set; } = "";
         [JsonProperty] public bool IsLoaded { get; private set; }
@@ -262,6 +262,20 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         }
         public void Unload(bool modifyDatabase) => IsLoaded = false;
 
+        /// <summary>Bits per pixel of the image file (1 for a bitonal image); 24 when System.Drawing cannot read it.</summary>
+        public int ColorDepth
+        {
+            get
+            {
+                try
+                {
+                    using (var img = System.Drawing.Image.FromFile(ActiveFileName))
+                        return System.Drawing.Image.GetPixelFormatSize(img.PixelFormat);
+                }
+                catch (System.Exception) { return 24; }
+            }
+        }
+
         public static ObjectId GetImageDictionary(Database db)
         {
             var nod = (DBDictionary)db.NamedObjectsDictionaryId.GetObject(OpenMode.ForRead);
@@ -275,7 +289,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
     }
 
     /// <summary>A masking area: a closed boundary of plan points.</summary>
-    public partial class Wipeout : RasterImage
+    public class Wipeout : RasterImage
     {
         [JsonProperty("Boundary")] readonly List<Point2d> boundary = new List<Point2d>();
         public void SetFrom(Point2dCollection points, Vector3d normal) { boundary.Clear(); boundary.AddRange(points); }
@@ -287,7 +301,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
     }
 
     /// <summary>A paper-space window (CenterPoint, Width, Height) showing model space around ViewCenter, ViewHeight tall.</summary>
-    public partial class Viewport : Entity
+    public class Viewport : Entity
     {
         [JsonProperty] public Point3d CenterPoint { get; set; }
         [JsonProperty] public double Width { get; set; }

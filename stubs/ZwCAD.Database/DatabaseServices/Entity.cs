@@ -9,7 +9,7 @@ using ZwSoft.ZwCAD.Runtime;
 
 namespace ZwSoft.ZwCAD.DatabaseServices
 {
-    public abstract partial class Entity : DBObject
+    public abstract class Entity : DBObject
     {
         /// <summary>Null until set; an entity appended without a layer goes on the current layer.</summary>
         [JsonProperty("Layer", Order = -2)] internal string layer;
@@ -69,7 +69,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
     /// The selection filter test: an entity passes when it matches every value: type names (DxfCode.Start), layer names
     /// (LayerName) and block names (BlockName), each a comma list with wildcards; other codes are not tested.
     /// </summary>
-    public static partial class FilterMatch
+    public static class FilterMatch
     {
         public static bool Matches(Entity entity, IEnumerable<TypedValue> filter)
         {

@@ -11,7 +11,7 @@ using ZwSoft.ZwCAD.Runtime;
 namespace ZwSoft.ZwCAD.DatabaseServices
 {
     /// <summary>Records by name (case-insensitive); the indexer throws for a missing name and Add for a duplicate one.</summary>
-    public abstract partial class SymbolTable : DBObject, IEnumerable<ObjectId>
+    public abstract class SymbolTable : DBObject, IEnumerable<ObjectId>
     {
         internal readonly List<SymbolTableRecord> records = new List<SymbolTableRecord>();
         SymbolTableRecord Find(string name) => records.FirstOrDefault(r => !r.IsErased && string.Equals(r.Name, name, StringComparison.OrdinalIgnoreCase));
@@ -29,19 +29,19 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         internal override IEnumerable<DBObject> OwnedObjects() => records;
     }
 
-    public abstract partial class SymbolTableRecord : DBObject
+    public abstract class SymbolTableRecord : DBObject
     {
         [JsonProperty(Order = -2)]
         public string Name { get; set; }
     }
 
-    public partial class LayerTable : SymbolTable { }
-    public partial class LinetypeTable : SymbolTable { }
-    public partial class BlockTable : SymbolTable { }
+    public class LayerTable : SymbolTable { }
+    public class LinetypeTable : SymbolTable { }
+    public class BlockTable : SymbolTable { }
 
-    public partial class LinetypeTableRecord : SymbolTableRecord { }
+    public class LinetypeTableRecord : SymbolTableRecord { }
 
-    public partial class LayerTableRecord : SymbolTableRecord
+    public class LayerTableRecord : SymbolTableRecord
     {
         [JsonProperty] public Color Color { get; set; } = Color.FromColorIndex(ColorMethod.ByAci, 7);
         [JsonProperty] public bool IsFrozen { get; set; }
@@ -67,7 +67,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
     }
 
     /// <summary>A block definition, model space or a layout's paper space: its entities in drawing order.</summary>
-    public partial class BlockTableRecord : SymbolTableRecord, IEnumerable<ObjectId>
+    public class BlockTableRecord : SymbolTableRecord, IEnumerable<ObjectId>
     {
         public const string ModelSpace = "*Model_Space";
         public const string PaperSpace = "*Paper_Space";
@@ -95,7 +95,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public bool IsAnonymous => Name.StartsWith("*");
     }
 
-    public partial struct DBDictionaryEntry
+    public struct DBDictionaryEntry
     {
         public DBDictionaryEntry(string key, ObjectId value) { Key = key; Value = value; }
         public string Key { get; }
@@ -103,7 +103,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
     }
 
     /// <summary>Named entries (case-insensitive, sorted). SetAt("*", o) gives the object a new anonymous key.</summary>
-    public partial class DBDictionary : DBObject, IEnumerable<DBDictionaryEntry>
+    public class DBDictionary : DBObject, IEnumerable<DBDictionaryEntry>
     {
         internal readonly SortedDictionary<string, DBObject> Entries = new SortedDictionary<string, DBObject>(StringComparer.OrdinalIgnoreCase);
         int anonymous;
@@ -129,7 +129,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
     }
 
     /// <summary>A named set of entity ids, kept in the group dictionary.</summary>
-    public partial class Group : DBObject
+    public class Group : DBObject
     {
         [JsonProperty("Entities")] readonly List<ObjectId> ids = new List<ObjectId>();
         public string Name => OwnerId.IsNull ? "" : ((DBDictionary)OwnerId.GetObject(OpenMode.ForRead)).NameAt(ObjectId);
@@ -142,7 +142,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public ObjectId[] GetAllEntityIds() => ids.ToArray();
     }
 
-    public partial class Layout : DBObject
+    public class Layout : DBObject
     {
         [JsonProperty] public string LayoutName { get; set; }
         [JsonProperty] public int TabOrder { get; set; }
@@ -150,7 +150,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
     }
 
     /// <summary>The layouts of the working database; CurrentLayout is the name of the current one.</summary>
-    public partial class LayoutManager
+    public class LayoutManager
     {
         public static LayoutManager Current { get; } = new LayoutManager();
         static Database Db => HostApplicationServices.WorkingDatabase;
@@ -165,7 +165,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
 
 namespace ZwSoft.ZwCAD.DatabaseServices
 {
-    public static partial class SymbolUtilityServices
+    public static class SymbolUtilityServices
     {
         public static ObjectId GetBlockModelSpaceId(Database db) => ((BlockTable)db.BlockTableId.GetObject(OpenMode.ForRead))[BlockTableRecord.ModelSpace];
     }
@@ -173,10 +173,10 @@ namespace ZwSoft.ZwCAD.DatabaseServices
 
 namespace ZwSoft.ZwCAD.DatabaseServices.Filters
 {
-    public abstract partial class Filter : DBObject { }
+    public abstract class Filter : DBObject { }
 }
 
 namespace ZwSoft.ZwCAD.LayerFilters
 {
-    public partial class LayerFilter { }
+    public class LayerFilter { }
 }
