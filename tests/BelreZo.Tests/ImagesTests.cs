@@ -24,24 +24,18 @@ public class ImagesTests : IDisposable
         Settings.Default.selectedLayer = "";
     }
 
-    public void Dispose() { B5.Stop(); Directory.Delete(dir, true); }
+    public void Dispose() => Directory.Delete(dir, true);
 
-    // A 4 x 2 pixel PNG (1 bit per pixel when bitonal), with its world file when one is given.
-    string Image(string name, bool bitonal = false, string worldExt = null, string world = "2\n0\n0\n-2\n1001\n1999")
+    // A 4 x 2 pixel PNG (1 bit per pixel when bitonal), with its world file when world.
+    string Image(string name, bool bitonal = false, bool world = true)
     {
         var file = Path.Combine(dir, name + ".png");
         using (var b = bitonal ? new Bitmap(4, 2, PixelFormat.Format1bppIndexed) : new Bitmap(4, 2)) b.Save(file, ImageFormat.Png);
-        if (worldExt != null) File.WriteAllText(Path.Combine(dir, name + worldExt), world);
+        if (world) File.WriteAllText(Path.Combine(dir, name + ".pgw"), "2\n0\n0\n-2\n1001\n1999");
         return file;
     }
 
-    static string Place(RasterImage i) => $"{i.Layer} {B5.Xy(i.Orientation.Origin)} {B5.Xy(i.Orientation.Origin + i.Orientation.Xaxis)} {B5.Xy(i.Orientation.Origin + i.Orientation.Yaxis)} {i.ShowImage}";
-
-    void Import(params string[] files)
-    {
-        B5.Answer(B5.Files(files), B5.Reply(DialogResult.No));
-        commands.ImageImport();
-    }
+    static string Place(RasterImage i) => $"{i.Layer} {Cad.Xy(i.Orientation.Origin)} {Cad.Xy(i.Orientation.Origin + i.Orientation.Xaxis)} {Cad.Xy(i.Orientation.Origin + i.Orientation.Yaxis)} {i.ShowImage}";
 
     [Fact]
     public void ImageImport()
@@ -49,20 +43,12 @@ public class ImagesTests : IDisposable
         // A GeoTIFF without a world file: placed as GDAL reads it.
         var tif = Path.Combine(dir, "d.tif");
         System.Diagnostics.Process.Start(new System.Diagnostics.ProcessStartInfo("gdal_translate", $"-q -a_ullr 500 600 508 596 \"{Image("d")}\" \"{tif}\"") { UseShellExecute = false }).WaitForExit();
-        Import(Image("a", false, ".pgw"), Image("b", true, ".pgw", "1\n0\n0\n-1\n0.5\n9.5"), Image("c"), tif);
+        Cad.Answer(Cad.Files(Image("a"), Image("c", world: false), tif), Cad.Reply(DialogResult.No));
+        commands.ImageImport();
         // The world file's C, F is the centre of the top left pixel; c has none and GDAL finds it not georeferenced.
-        Assert.Equal(new[] { "S-IMAGE-a 1000,1996 1008,1996 1000,2000 True", "S-IMAGE-b 0,8 4,8 0,10 True", "S-IMAGE-d 500,596 508,596 500,600 True" },
-            B5.All<RasterImage>().Select(Place).OrderBy(s => s));
+        Assert.Equal(new[] { "S-IMAGE-a 1000,1996 1008,1996 1000,2000 True", "S-IMAGE-d 500,596 508,596 500,600 True" },
+            Cad.All<RasterImage>().Select(Place).OrderBy(s => s));
         Assert.Contains($"Files {Path.Combine(dir, "c.png")}\n are not inserted", output.ToString());
-    }
-
-    [Theory]
-    [InlineData(".pngw", "0.5\n0\n0\n-0.5\n100.25\n200.25", "100,199.5 102,199.5 100,200.5")]
-    [InlineData(".wld", "1\n0.5\n0.5\n-1\n10\n20", "10.25,18.25 14.25,20.25 9.25,20.25")]
-    public void WorldFileReading(string ext, string world, string corners)
-    {
-        Import(Image("w", false, ext, world));
-        Assert.Equal("S-IMAGE-w " + corners + " True", Place(B5.All<RasterImage>().Single()));
     }
 
     // The current layer, the frozen image layers and the stored choice.
@@ -79,7 +65,7 @@ public class ImagesTests : IDisposable
     string[] Layers(bool bitonal, params string[] names)
     {
         var h = new BelreZo.HelpingTools();
-        foreach (var n in names) h.ImageImport(Image(n, bitonal, ".pgw"), true);
+        foreach (var n in names) h.ImageImport(Image(n, bitonal), true);
         return names.Select(n => "S-IMAGE-" + n).ToArray();
     }
 

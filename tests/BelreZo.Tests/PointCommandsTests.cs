@@ -63,20 +63,7 @@ public class PointCommandsTests : IDisposable
 
     static LayerTableRecord Layer(string name) => (LayerTableRecord)((LayerTable)Active.Database.LayerTableId.GetObject(OpenMode.ForRead))[name].GetObject(OpenMode.ForWrite);
 
-    static void AnswerSettings(string height, string scale) => Cad.Answer<frmGeneralSettings>(f =>
-    {
-        f.Controls["txtTextHeight"].Text = height;
-        f.Controls["cmbScale"].Text = scale;
-        ((Button)f.Controls["btnOK"]).PerformClick();
-    });
-
-    /// <summary>Answers Mono's file dialog with the given title: the file name typed, Open or Save clicked.</summary>
-    static void AnswerFile(string title, string path) => Cad.Answer(title, f =>
-    {
-        var label = f.Controls.OfType<Label>().First(l => l.Text == "File name:");
-        f.Controls.OfType<ComboBox>().OrderBy(c => Math.Abs(c.Top - label.Top)).First().Text = path;
-        f.Controls.OfType<Button>().First(b => b.Text == "Open" || b.Text == "Save").PerformClick();
-    });
+    static Action<Form> Scale(string height, string scale) => Cad.Ok("txtTextHeight", height, "cmbScale", scale);
 
     string PointsFile(params string[] lines)
     {
@@ -89,8 +76,7 @@ public class PointCommandsTests : IDisposable
     public void Raport_AddsFilePointsToDrawnOnes_WithoutDuplicates_AtDialogHeightAndScale_AndZooms()
     {
         Draw("1 100 200 10.5 tree");
-        AnswerFile("Αρχείο σημείων", PointsFile("1,100,200,10.5,tree", "2\t110\t200\t11\ttree", "3 120 230 12.25 old wall", "1,105,200,10,tree"));
-        AnswerSettings("0.003", "1:200");
+        Cad.Answer(Cad.Files(PointsFile("1,100,200,10.5,tree", "2\t110\t200\t11\ttree", "3 120 230 12.25 old wall", "1,105,200,10,tree")), Scale("0.003", "1:200"));
 
         Run().Raport();
 
@@ -114,8 +100,7 @@ public class PointCommandsTests : IDisposable
     {
         Draw("1 100 200 10.5 tree");
         var before = Blocks().Single().ObjectId;
-        AnswerFile("Αρχείο σημείων", PointsFile("2,110,200,11,tree", "3,120,230,12,wall"));
-        AnswerSettings("0.002", "1:500");
+        Cad.Answer(Cad.Files(PointsFile("2,110,200,11,tree", "3,120,230,12,wall")), Scale("0.002", "1:500"));
 
         Run(2).Raport();
 
@@ -128,8 +113,7 @@ public class PointCommandsTests : IDisposable
     {
         Draw(Color.FromColorIndex(ColorMethod.ByAci, 30), "1 100 200 10 tree", "2 110 200 11 wall");
         Draw("3 120 200 12 tree");
-        AnswerFile("Αρχείο σημείων", PointsFile("4,130,200,13,tree"));
-        AnswerSettings("0.002", "1:500");
+        Cad.Answer(Cad.Files(PointsFile("4,130,200,13,tree")), Scale("0.002", "1:500"));
 
         Run().Raport();
 
@@ -145,7 +129,7 @@ public class PointCommandsTests : IDisposable
     {
         Draw("1 100 200 10.5 tree", "2 110 200 11 wall");
         Layer("TOPO_NAME").IsLocked = true;
-        AnswerSettings("0.004", "1:1000");
+        Cad.Answer(Scale("0.004", "1:1000"));
 
         Run().GeneralSettings();
 
@@ -162,7 +146,7 @@ public class PointCommandsTests : IDisposable
     {
         Draw("1 100 200 10.5 tree");
         var before = Blocks().Single().ObjectId;
-        AnswerSettings("0.002", "1:500");
+        Cad.Answer(Scale("0.002", "1:500"));
 
         Run().GeneralSettings();
 
@@ -271,16 +255,7 @@ public class PointCommandsTests : IDisposable
             tree.AppendEntity(new Circle(Point3d.Origin, Vector3d.ZAxis, 1));
             tr.Commit();
         }
-        void Answer(bool byCode, string names) => Cad.Answer<frmBlockPlacement>(f =>
-        {
-            ((ComboBox)f.Controls["cmbBlock"]).SelectedItem = "TREE";
-            ((ComboBox)f.Controls["cmbCode"]).SelectedItem = "tree";
-            ((ComboBox)f.Controls["cmbLayer"]).SelectedItem = "SYMBOLS";
-            ((RadioButton)f.Controls["rdbNames"]).Checked = !byCode;
-            f.Controls["txtNames"].Text = names;
-            f.Controls["txtScale"].Text = "2";
-            ((Button)f.Controls["btnOK"]).PerformClick();
-        });
+        void Answer(bool byCode, string names) => Cad.Answer(Cad.Ok("cmbBlock", "TREE", "cmbCode", "tree", "cmbLayer", "SYMBOLS", "rdbNames", !byCode, "txtNames", names, "txtScale", "2"));
 
         Answer(true, "");
         Run().BlockPlacement();
@@ -297,7 +272,7 @@ public class PointCommandsTests : IDisposable
     {
         Draw("1 100.5 200 10.25 tree", "2 110 200.125 11 wall");
         string file = Path.Combine(dir, "coords.txt");
-        AnswerFile("Αρχείο συντεταγμένων", file);
+        Cad.Answer(Cad.Files(file));
         Cad.Input(Block("2").Handle.ToString());
 
         Run().ExportToTxt();

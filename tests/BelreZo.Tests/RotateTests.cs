@@ -20,16 +20,16 @@ public class RotateTests
     [Fact]
     public void RotateTextToPolyline()
     {
-        var text = B5.Add(new DBText { TextString = "T1", Height = 2, Position = new Point3d(5, 5, 0) }, "TX");
-        var mtext = B5.Add(new MText { Contents = "M1", TextHeight = 2, Location = new Point3d(7, 7, 0) }, "TX");
-        var line = B5.Pline(false, 0, 0, 100, 100);
+        var text = Cad.Add(new DBText { TextString = "T1", Height = 2, Position = new Point3d(5, 5, 0) }, "TX");
+        var mtext = Cad.Add(new MText { Contents = "M1", TextHeight = 2, Location = new Point3d(7, 7, 0) }, "TX");
+        var line = Cad.Pline("L", false, 0, 0, 100, 100);
         // The text dragged to 40,60 sits on the line at 50,50 along it; the drag of the MText is cancelled.
         Cad.Input(text.H() + " " + mtext.H(), line.H(), "40,60", "ESC");
         commands.RotateTextToPolyline();
-        var t = B5.All<DBText>().Single();
-        Assert.Equal("T1 TX 50,50 45 2", $"{t.TextString} {t.Layer} {B5.Xy(t.AlignmentPoint)} {t.Rotation * 180 / Math.PI:0.###} {t.Height}");
+        var t = Cad.All<DBText>().Single();
+        Assert.Equal("T1 TX 50,50 45 2", $"{t.TextString} {t.Layer} {Cad.Xy(t.AlignmentPoint)} {t.Rotation * 180 / Math.PI:0.###} {t.Height}");
         Assert.NotEqual(text.Handle, t.Handle);
-        Assert.Equal("7,7", B5.Xy(B5.All<MText>().Single().Location));
+        Assert.Equal("7,7", Cad.Xy(Cad.All<MText>().Single().Location));
     }
 
     [Fact]
@@ -51,7 +51,7 @@ public class RotateTests
             using (var tr = Active.Database.TransactionManager.StartTransaction())
             {
                 var bt = (BlockTable)tr.GetObject(Active.Database.BlockTableId, OpenMode.ForRead);
-                var br = B5.Add(new BlockReference(new Point3d(x, 0, 0), bt["BLK"]));
+                var br = Cad.Add(new BlockReference(new Point3d(x, 0, 0), bt["BLK"]));
                 var a = new AttributeReference(new Point3d(x + 2, 0, 0), name, "NAME", ObjectId.Null) { Height = 1 };
                 br.AttributeCollection.AppendAttribute(a);
                 tr.Commit();
@@ -60,17 +60,17 @@ public class RotateTests
         }
         var b1 = Block(10, "P7");
         var b2 = Block(20, "P8");
-        var line = B5.Pline(false, 0, 0, 100, 100);
+        var line = Cad.Pline("L", false, 0, 0, 100, 100);
         Cad.Input(b1.H() + " " + b2.H(), line.H(), "40,60", "ESC");
         commands.RotateBlockToPolyline();
         // The first block along the line, its attribute rebuilt from the definition; the cancelled one erased.
-        var b = B5.All<BlockReference>().Single();
+        var b = Cad.All<BlockReference>().Single();
         Assert.Equal(b1.Handle, b.Handle);
-        Assert.Equal("50,50 45", $"{B5.Xy(b.Position)} {b.Rotation * 180 / Math.PI:0.###}");
+        Assert.Equal("50,50 45", $"{Cad.Xy(b.Position)} {b.Rotation * 180 / Math.PI:0.###}");
         using (var tr = Active.Database.TransactionManager.StartTransaction())
         {
             var atts = b.AttributeCollection.Cast<ObjectId>().Select(id => (AttributeReference)tr.GetObject(id, OpenMode.ForRead)).ToList();
-            Assert.Equal("P7 51.414,51.414 45", string.Join(";", atts.Select(a => $"{a.TextString} {B5.Xy(a.Position)} {a.Rotation * 180 / Math.PI:0.###}")));
+            Assert.Equal("P7 51.414,51.414 45", string.Join(";", atts.Select(a => $"{a.TextString} {Cad.Xy(a.Position)} {a.Rotation * 180 / Math.PI:0.###}")));
         }
     }
 }

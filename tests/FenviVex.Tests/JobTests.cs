@@ -2,12 +2,14 @@ using System;
 using System.Globalization;
 using System.IO;
 using System.Linq;
+using System.Reflection;
+using System.Windows.Forms;
 using FenviVex;
 using Sydevex.Maps.Dwg;
 using Xunit;
 using ZwSoft.ZwCAD.DatabaseServices;
 using ZwSoft.ZwCAD.Geometry;
-using static Ui;
+using static Cad;
 
 public class JobTests : IDisposable
 {
@@ -18,17 +20,33 @@ public class JobTests : IDisposable
 
     public JobTests()
     {
-        Cad.NewDrawing();
+        NewDrawing();
         CultureInfo.CurrentCulture = CultureInfo.InvariantCulture;
         Commands.PointLimit = 1000;
         Console.SetOut(output);
     }
 
-    public void Dispose()
+    public void Dispose() => Console.SetOut(stdout);
+
+    static DBPoint Point(double x, double y, double z, string layer) => Add(new DBPoint(new Point3d(x, y, z)), layer);
+
+    static Line Line(string layer, double x1, double y1, double x2, double y2) => Add(new Line(new Point3d(x1, y1, 0), new Point3d(x2, y2, 0)), layer);
+
+    /// <summary>5 x 5 points, 10 apart, on the plane z = 100 + x / 2 + y / 4.</summary>
+    static void Grid(string layer)
     {
-        Stop();
-        Console.SetOut(stdout);
+        for (int x = 0; x <= 40; x += 10)
+            for (int y = 0; y <= 40; y += 10) Point(x, y, 100 + x / 2.0 + y / 4.0, layer);
     }
+
+    static Action<Form> Layers(params string[] names) => Ok("clbLayers", names);
+
+    /// <summary>A terrain on the point and boundary layers, contours at 1 with majors at 5.</summary>
+    static Action<Form> Terrain(string points, string boundary = "", bool labels = false, bool triangles = false, string breaklines = "") =>
+        Ok("cmbName", "T", "clbPoints", new[] { points }, "clbBreaklines", new[] { breaklines }, "clbBoundary", new[] { boundary },
+           "chkFilterHeight", true, "txtMinHeight", "0", "txtMaxHeight", "3000", "txtIsodiastasi", "1", "txtIsoMajor", "5",
+           "chkLabelContours", labels, "chkLabelMinor", false, "chkLabelsOver", false, "txtScale", "1:200", "txtLabelDist", "0.25",
+           "txtLabelHeight", "0.003", "txtIsoNumDigits", "0", "chkDrawTriangles", triangles);
 
     static string[] Xy(Curve c, int n) => Enumerable.Range(0, n).Select(i => { var p = c.GetPointAtParameter(i); return $"{p.X:0.##},{p.Y:0.##},{p.Z:0.##}"; }).ToArray();
 
@@ -54,7 +72,7 @@ public class JobTests : IDisposable
         var line = Pline("C", false, 0, 0, 100, 0);
         line.ForWrite().Elevation = 12.5;
         Answer(Ok("cmbTerrain", 0, "chkLabelsOver", true, "txtScale", "1:200", "txtLabelDist", "0.25", "txtLabelHeight", "0.003", "txtIsoNumDigits", "1"), Layers());
-        Cad.Input(line.H());
+        Input(line.H());
         commands.LabelContours();
         var labels = All<DBText>("C");
         Assert.Equal(new[] { "12.5@25,0h0.6", "12.5@75,0h0.6" }, labels.Select(t => $"{t.TextString}@{t.AlignmentPoint.X},{t.AlignmentPoint.Y}h{t.Height:0.##}").OrderBy(t => t));
@@ -86,7 +104,7 @@ public class JobTests : IDisposable
         Answer(Terrain("PTS"));
         commands.DTMS();
         Answer(Layers(), Layers(), Layers());
-        Cad.Input(sec.H(), vis.H(), pt.H(), "100,0", "90");
+        Input(sec.H(), vis.H(), pt.H(), "100,0", "90");
         commands.DtmSection();
         var profile = All<Polyline>("0").Single();
         Assert.Equal(new[] { "100,13.75,0", "130,28.75,0" }, Xy(profile, profile.NumberOfVertices).Where((p, i) => i == 0 || i == profile.NumberOfVertices - 1));
@@ -105,10 +123,10 @@ public class JobTests : IDisposable
         var name = Add(new DBText { TextString = "Π1", Position = new Point3d(100, 0, 0), Height = 2 }, "B");
         Answer(f =>
         {
-            ((System.Windows.Forms.FolderBrowserDialog)f.GetType().GetField("owner", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).GetValue(f)).SelectedPath = folder;
-            f.Controls.OfType<System.Windows.Forms.Button>().First(b => b.Text == "OK").PerformClick();
+            ((FolderBrowserDialog)f.GetType().GetField("owner", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(f)).SelectedPath = folder;
+            f.Controls.OfType<Button>().First(b => b.Text == "OK").PerformClick();
         });
-        Cad.Input(sec.H(), bas.H(), name.H());
+        Input(sec.H(), bas.H(), name.H());
         commands.ExportSection();
         Assert.Equal(new[] { "10;1200", "20;1210.5" }, File.ReadAllLines(Path.Combine(folder, "Π1.txt")));
     }
@@ -123,11 +141,11 @@ public class JobTests : IDisposable
         Assert.Contains("Point limit reached", output.ToString());
         Commands.PointLimit = 25;
         Pline("BND", false, 0, 0, 40, 0, 40, 40);
-        Answer(Terrain("PTS", "BND"), CloseMessage);
+        Answer(Terrain("PTS", "BND"));
         commands.DTMS();
-        Assert.Contains("Οι γραμμές του ορίου δεν είναι κλειστές", Message);
+        Assert.Contains("Οι γραμμές του ορίου δεν είναι κλειστές", Cad.Message);
         Assert.Empty(All<Polyline>("CONTOUR_MINOR_T"));
-        Cad.Input(Pline("A", false, 1, 1, 29, 1, 29, 19).H());
+        Input(Pline("A", false, 1, 1, 29, 1, 29, 19).H());
         commands.GridSamplePoints();
         Assert.Contains("δεν είναι κλειστή", output.ToString());
     }
@@ -138,7 +156,7 @@ public class JobTests : IDisposable
         Line("L", 0, 0, 10, 10);
         Line("L", 0, 10, 10, 0);
         Answer(Layers("L"));
-        Cad.Input("ALL");
+        Input("ALL");
         commands.CheckIntersections();
         var p = All<DBPoint>().Single().Position;
         Assert.Equal((5.0, 5.0), (p.X, p.Y));
@@ -160,7 +178,7 @@ public class JobTests : IDisposable
         Point(10, 10, 2, "P");
         Point(5, 0.03, 3, "P");
         Answer(Layers("L"), Layers("P"));
-        Cad.Input("ALL", "ALL");
+        Input("ALL", "ALL");
     }
 
     [Fact]
@@ -179,7 +197,7 @@ public class JobTests : IDisposable
         Point(45, 5, 0, "P2");
         Active.CreateLayer("Z3");
         Answer(Layers("P2"), Layers(), Layers(), Layers("Z3"));
-        Cad.Input("ALL", "", "", Dem);
+        Input("ALL", "", "", Dem);
         commands.SamplePoints();
         Assert.Equal(new[] { "12,33,107", "45,5,104" }, All<DBPoint>("Z3").Select(p => $"{p.Position.X},{p.Position.Y},{p.Position.Z}").OrderBy(p => p));
     }
@@ -187,7 +205,7 @@ public class JobTests : IDisposable
     [Fact]
     public void ShowHeight()
     {
-        Cad.Input("12,33", Dem);
+        Input("12,33", Dem);
         commands.ShowHeight();
         Assert.Contains("ισούται με : 107.000", output.ToString());
     }
@@ -196,7 +214,7 @@ public class JobTests : IDisposable
     public void GridSamplePoints()
     {
         var area = Pline("A", true, 1, 1, 29, 1, 29, 19, 1, 19);
-        Cad.Input(area.H(), "10", Dem);
+        Input(area.H(), "10", Dem);
         commands.GridSamplePoints();
         Assert.Equal(new[] { "10,10,101", "20,10,102" }, All<DBPoint>("_SAMPLEPOINTS").Select(p => $"{p.Position.X},{p.Position.Y},{p.Position.Z}").OrderBy(p => p));
     }
@@ -206,7 +224,7 @@ public class JobTests : IDisposable
     {
         var sec = Line("SEC", 5, 5, 35, 5);
         Answer(Layers());
-        Cad.Input(sec.H(), Dem, "0,-50", "100");
+        Input(sec.H(), Dem, "0,-50", "100");
         commands.SampleSection();
         var profile = All<Polyline>("0").Single();
         Assert.Equal(new[] { "0,-50,0", "10,-49,0", "20,-48,0", "30,-47,0" }, Xy(profile, 4));
@@ -221,7 +239,7 @@ public class JobTests : IDisposable
         Point(4, 0, 20, "P");
         Active.CreateLayer("B3");
         Answer(Layers("L"), Layers("P"), Layers("B3"));
-        Cad.Input("ALL", "ALL");
+        Input("ALL", "ALL");
         commands.Create3dBreaklines();
         Assert.Equal(new[] { "0,0,10", "3,0,17.5", "4,0,20" }, Xy(All<Polyline3d>("B3").Single(), 3));
     }

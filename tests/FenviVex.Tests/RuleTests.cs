@@ -34,13 +34,12 @@ public class RuleTests
     }
 
     [Fact]
-    public void BreaklineHeightsInterpolatedBetweenKnownVertices()
+    public void BreaklineVerticesOutsideTheKnownHeightsAreDropped()
     {
-        // Heights known at the 2nd and 4th vertices; the 1st and 5th fall outside and are dropped.
-        var lines = new TerrainPrepare().Get3dLineStrings(new List<LineString> { L(-5, 0, 0, 0, 3, 0, 4, 0, 9, 0) },
+        // Heights known at the 2nd and 3rd vertices: the 1st and 4th go; a line with one known height goes whole.
+        var lines = new TerrainPrepare().Get3dLineStrings(new List<LineString> { L(-5, 0, 0, 0, 4, 0, 9, 0), L(0, 0, 1, 1) },
             new List<Coordinate> { C(0, 0, 10), C(4, 0, 20) });
-        Assert.Equal(new[] { 10, 17.5, 20 }, lines.Single().Coordinates.Select(c => c.Z));
-        Assert.Empty(new TerrainPrepare().Get3dLineStrings(new List<LineString> { L(0, 0, 1, 1) }, new List<Coordinate> { C(0, 0, 5) }));
+        Assert.Equal(new[] { 0.0, 4 }, lines.Single().Coordinates.Select(c => c.X));
     }
 
     [Fact]

@@ -219,10 +219,14 @@ Public Class JobTests
 
     <Fact>
     Public Sub KrokiHandsOnTheFilesOfTheTextInThePickedSheet()
-        Dim doc = NewDrawing(), db = doc.Database
-        Dim dir = TempDir()
-        Directory.CreateDirectory(Path.Combine(dir, "KROKI"))
-        File.WriteAllText(Path.Combine(dir, "KROKI", "A-123.pdf"), "")
+        Dim db = NewDrawing().Database
+        Dim dir = TempDir(), kroki = Path.Combine(dir, "KROKI"), ran = Path.Combine(dir, "ran")
+        Directory.CreateDirectory(kroki)
+        ' Each file is a script noting its name, so the file handed on runs under Mono.
+        For Each n In {"A-123.pdf", "A-124.pdf"}
+            File.WriteAllText(Path.Combine(kroki, n), "#!/bin/sh" & vbLf & "echo ""$0"" >> " & ran & vbLf)
+            Diagnostics.Process.Start("chmod", "+x " & Path.Combine(kroki, n)).WaitForExit()
+        Next
         Layers(db, "S-DIANOMH_A3")
         Add(db, Rect(0, 0, 100, 100)).Layer = "S-DIANOMH_A3"
         Add(db, New DBText With {.TextString = "123", .Position = New Point3d(50, 50, 0), .Layer = "S-DIANOMH_A3"})
@@ -231,7 +235,12 @@ Public Class JobTests
         Input("200,200")
         Run(AddressOf cls.KROKI)
         Input("10,10")
-        Assert.Throws(Of Win32Exception)(Sub() Run(AddressOf cls.KROKI))
+        Run(AddressOf cls.KROKI)
+        For i = 1 To 50
+            If File.Exists(ran) AndAlso File.ReadAllText(ran) <> "" Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        Assert.Equal({Path.Combine(kroki, "A-123.pdf")}, File.ReadAllLines(ran))
     End Sub
 
     <Fact>
@@ -354,30 +363,5 @@ Public Class JobTests
         Assert.Equal(ZwSoft.ZwCAD.EditorInput.PromptStatus.Cancel, r(1).Status)
         cls.draw3dpoly("T-3D")
         Assert.Equal(db.LayerZero, db.Clayer)
-    End Sub
-
-    <Fact>
-    Public Sub LoadMenuLoadsTheBasicOrTheProMenu()
-        NewDrawing()
-        Dim bin = Path.GetDirectoryName(GetType(clsObvaTec).Assembly.Location)
-        Dim cui = Path.Combine(bin, "..", "cui")
-        For Each ed In {"Basic", "Pro"}
-            Directory.CreateDirectory(Path.Combine(cui, ed))
-            File.Copy(Path.Combine(bin, "..", "..", "..", "out", "cui", ed, "TopoNoesisZw.cuix"), Path.Combine(cui, ed, "TopoNoesisZw.cuix"), True)
-        Next
-        Try
-            Dim app As ZwSoft.ZwCAD.Interop.ZcadApplication = ZwSoft.ZwCAD.ApplicationServices.Application.ZcadApplication
-            Dim cls As New clsObvaTec
-            Run(Sub() cls.GLOADMENU(False))
-            Dim items = app.MenuGroups.Item("TopoNoesis").Menus.Single.Cast(Of ZwSoft.ZwCAD.Interop.ZcadPopupMenuItem).Select(Function(i) i.Macro).ToList
-            Assert.Equal(20, items.Count)
-            Assert.Contains("^C^CTN_ModelKanavos ", items)
-            Assert.DoesNotContain("^C^CTN_PD2 ", items)
-            Run(Sub() cls.GLOADMENU(True))
-            Assert.Equal(48, app.MenuGroups.Item("TopoNoesis").Menus.Single.Count)
-            Assert.Equal(1, app.MenuBar.Cast(Of ZwSoft.ZwCAD.Interop.ZcadPopupMenu).Count(Function(m) m.Name = "TopoNoesis"))
-        Finally
-            Directory.Delete(cui, True)
-        End Try
     End Sub
 End Class

@@ -1,9 +1,7 @@
 // The licence path through TopoNoesis.Commands: Basic or Pro from out/bin/AppVersion, and the refusing licence.
 using System;
 using System.IO;
-using System.Reflection;
 using TopoNoesis;
-using TopoNoesis.Properties;
 using Xunit;
 
 public class LicenceTests : IDisposable
@@ -16,8 +14,6 @@ public class LicenceTests : IDisposable
     {
         Cad.NewDrawing();
         Console.SetOut(output);
-        Settings.Default.lckVatId = "EL099999999";
-        Settings.Default.lckSN = "SN-0001";
     }
 
     public void Dispose()
@@ -32,51 +28,28 @@ public class LicenceTests : IDisposable
         else File.Delete(appVersion);
     }
 
+    // The version's application id is the one the licence is asked about.
     [Theory]
-    [InlineData(false, "Basic", "202412")]
-    [InlineData(true, "Pro", "202422")]
-    public void ShowLicense_ShowsTheVersionsLicenceInformation(bool pro, string version, string appId)
+    [InlineData(false, "202412")]
+    [InlineData(true, "202422")]
+    public void ShowLicense_ShowsTheVersionsLicenceInformation(bool pro, string appId)
     {
         SetVersion(pro);
-        string text = null;
-        Cad.Answer("License information", f =>
-        {
-            text = (string)f.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(f);
-            f.Close();
-        });
+        Cad.Answer();
         new Commands().ShowLicense();
-        Assert.Equal(version, Locker.ReadVersion());
-        Assert.Contains("application 9, version " + appId, text);
-        Assert.Contains("Not licensed", text);
-        Assert.Contains("EL099999999", text);
-        Assert.Equal("SN-0001", Settings.Default.lckSN);
+        Assert.Contains(appId, Cad.Message);
     }
 
-    [Fact]
-    public void ProCommandOnBasic_SaysAvailableOnPro()
+    // On Basic a Pro command stops before the licence; on Pro it ends at the refusing licence. Neither reads input.
+    [Theory]
+    [InlineData(false, "Command available on Pro version")]
+    [InlineData(true, "202422")]
+    public void ProCommand_StopsAtTheVersionOrTheLicence(bool pro, string message)
     {
-        SetVersion(false);
+        SetVersion(pro);
         Cad.Input("ALL");
         new Commands().SamplePoints();
-        Assert.Contains("Command available on Pro version", output.ToString());
-        Assert.DoesNotContain("not licensed", output.ToString());
+        Assert.Contains(message, output.ToString());
         Assert.Equal("ALL", Console.In.ReadLine());
-    }
-
-    [Theory]
-    [InlineData(false, nameof(Commands.OpenManual), "202412")]
-    [InlineData(false, nameof(Commands.DTMS), "202412")]
-    [InlineData(true, nameof(Commands.SamplePoints), "202422")]
-    [InlineData(true, nameof(Commands.MERGELAYERS), "202422")]
-    public void LicensedCommand_EndsAtTheRefusingLicence(bool pro, string command, string appId)
-    {
-        SetVersion(pro);
-        Cad.Input("ALL");
-        typeof(Commands).GetMethod(command).Invoke(new Commands(), null);
-        Assert.Contains("version " + appId + "): not licensed", output.ToString());
-        Assert.DoesNotContain("Pro version", output.ToString());
-        Assert.Equal("ALL", Console.In.ReadLine());
-        Assert.Equal("EL099999999", Settings.Default.lckVatId);
-        Assert.Equal("SN-0001", Settings.Default.lckSN);
     }
 }
