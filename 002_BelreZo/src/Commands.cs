@@ -80,6 +80,7 @@ namespace BelreZo
                     // Saved in the same "1:N" form that Substring(2) expects when it is read back.
                     Settings.Default.defaultScale = $"1:{dwgScaleVal}";
                     Settings.Default.defaultTextHeight = frmGeneralSettings.ReturnBlTxtHeight;
+                    Settings.Default.Save();
                     // create blocks definition
                     helpingTools.InsertBlockTopoPoint(frmGeneralSettings.ReturnBlTxtHeight, dwgScaleVal);
                     foreach (var point in blocklist)
@@ -352,7 +353,14 @@ namespace BelreZo
             using (Transaction tr = Active.Document.TransactionManager.StartTransaction())
             {
                 var selIds = selRes.Value.GetObjectIds();
-                Polyline ls = (Polyline)resultpoly.ObjectId.GetObject(OpenMode.ForRead);
+                Polyline ls = resultpoly.ObjectId.GetObject(OpenMode.ForRead) as Polyline;
+                // A picked Line is taken as the straight two-vertex polyline it is.
+                if (resultpoly.ObjectId.GetObject(OpenMode.ForRead) is Line line)
+                {
+                    ls = new Polyline() { Elevation = line.StartPoint.Z };
+                    ls.AddVertexAt(0, new Point2d(line.StartPoint.X, line.StartPoint.Y), 0, 0, 0);
+                    ls.AddVertexAt(1, new Point2d(line.EndPoint.X, line.EndPoint.Y), 0, 0, 0);
+                }
                 foreach (var id in selIds)
                 {
                     if (id.ObjectClass.Name == "AcDbText")
@@ -493,12 +501,20 @@ namespace BelreZo
                         }
                     }
 
+                    Point3d oldPosition = blRef.Position;
+                    double oldRotation = blRef.Rotation;
                     BlockJig jig = new BlockJig(blRef, ls, attCollect);
-                    // When the drag is not accepted, the whole block reference is erased.
+                    // When the drag is not accepted, the block reference goes back to its place
+                    // and rotation and keeps its old attributes: the newly built ones are removed
+                    // in their stead.
                     if (Active.Editor.Drag(jig).Status != PromptStatus.OK)
-                        blRef.Erase();
-                    // The old attributes are removed in both cases. Only the newly built ones
-                    // remain.
+                    {
+                        blRef.Position = oldPosition;
+                        blRef.Rotation = oldRotation;
+                        attRef = attCollect.Keys.ToList();
+                    }
+                    // After an accepted drag the old attributes are removed. Only the newly built
+                    // ones remain.
                     foreach (var attRefTemp in attRef)
                     {
                         attRefTemp.Erase();
@@ -941,7 +957,7 @@ namespace BelreZo
             }
             else
             {
-                for (int i = 0; i < tempLayerLst.Count - 1; i++)
+                for (int i = 0; i < tempLayerLst.Count; i++)
                 {
                     if (im_layer == tempLayerLst[i]) n = i;
                 }
@@ -1000,7 +1016,7 @@ namespace BelreZo
             }
             else
             {
-                for (int i = 0; i < tempLayerLst.Count - 1; i++)
+                for (int i = 0; i < tempLayerLst.Count; i++)
                 {
                     if (im_layer == tempLayerLst[i]) n = i;
                 }

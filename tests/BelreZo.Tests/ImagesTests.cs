@@ -76,19 +76,28 @@ public class ImagesTests : IDisposable
         }
     }
 
+    // Bitonal images as scans come: 1-bit CCITT Group 4 TIFFs.
     string[] Layers(bool bitonal, params string[] names)
     {
         var h = new BelreZo.HelpingTools();
-        foreach (var n in names) h.ImageImport(Image(n, bitonal, ".pgw"), true);
+        foreach (var n in names)
+        {
+            var file = Image(n, bitonal, bitonal ? ".tfw" : ".pgw");
+            if (bitonal) System.Diagnostics.Process.Start(new System.Diagnostics.ProcessStartInfo("convert", $"\"{file}\" -monochrome -compress Group4 \"{Path.ChangeExtension(file, ".tif")}\"") { UseShellExecute = false }).WaitForExit();
+            h.ImageImport(bitonal ? Path.ChangeExtension(file, ".tif") : file, true);
+        }
         return names.Select(n => "S-IMAGE-" + n).ToArray();
     }
+
+    static void Thaw(string[] layers) { foreach (var l in layers) new BelreZo.HelpingTools().ActivateLayer(l); }
 
     [Fact]
     public void LayerNext()
     {
         var colour = Layers(false, "a", "b", "c");
         Layers(true, "d");
-        var states = Enumerable.Range(0, 4).Select(i => { commands.LayerNext(); return State(colour); });
+        // Before the last step every layer is thawed: the stored last layer still wraps to the first.
+        var states = Enumerable.Range(0, 4).Select(i => { if (i == 3) Thaw(colour); commands.LayerNext(); return State(colour); });
         Assert.Equal(new[] { "S-IMAGE-a [S-IMAGE-b,S-IMAGE-c] S-IMAGE-a", "S-IMAGE-b [S-IMAGE-a,S-IMAGE-c] S-IMAGE-b",
             "S-IMAGE-c [S-IMAGE-a,S-IMAGE-b] S-IMAGE-c", "S-IMAGE-a [S-IMAGE-b,S-IMAGE-c] S-IMAGE-a" }, states);
         Assert.Equal("S-IMAGE-a [] S-IMAGE-a", State("S-IMAGE-d"));
@@ -99,7 +108,7 @@ public class ImagesTests : IDisposable
     {
         var bitonal = Layers(true, "d", "e");
         Layers(false, "a");
-        var states = Enumerable.Range(0, 3).Select(i => { commands.RymoNext(); return State(bitonal); });
+        var states = Enumerable.Range(0, 3).Select(i => { if (i == 2) Thaw(bitonal); commands.RymoNext(); return State(bitonal); });
         Assert.Equal(new[] { "S-IMAGE-d [S-IMAGE-e] S-IMAGE-d", "S-IMAGE-e [S-IMAGE-d] S-IMAGE-e", "S-IMAGE-d [S-IMAGE-e] S-IMAGE-d" }, states);
     }
 

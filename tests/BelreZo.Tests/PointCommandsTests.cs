@@ -152,6 +152,7 @@ public class PointCommandsTests : IDisposable
         Assert.Equal(new[] { new Point3d(100, 200, 10.5), new Point3d(110, 200, 11) }, Blocks().Select(b => b.Position).OrderBy(p => p.X));
         Assert.Equal(new[] { "tree", "wall" }, Blocks().Select(b => Atts(b)["POINT_DESCRIPTION"].TextString).OrderBy(x => x));
         Assert.All(Blocks(), b => Assert.Equal(4.0, Atts(b)["POINT_NAME"].Height, 6));
+        Settings.Default.Reload();
         Assert.Equal("1:1000", Settings.Default.defaultScale);
         Assert.True(Layer("TOPO_NAME").IsLocked);
         Assert.False(Layer("TOPO_ELEVATION").IsLocked);

@@ -30,6 +30,11 @@ public class RotateTests
         Assert.Equal("T1 TX 50,50 45 2", $"{t.TextString} {t.Layer} {B5.Xy(t.AlignmentPoint)} {t.Rotation * 180 / Math.PI:0.###} {t.Height}");
         Assert.NotEqual(text.Handle, t.Handle);
         Assert.Equal("7,7", B5.Xy(B5.All<MText>().Single().Location));
+        // A Line serves as the two-vertex polyline it is.
+        Cad.Input(t.H(), B5.Add(new Line(Point3d.Origin, new Point3d(100, -100, 0)), "L").H(), "60,-40");
+        commands.RotateTextToPolyline();
+        t = B5.All<DBText>().Single();
+        Assert.Equal("50,-50 315", $"{B5.Xy(t.AlignmentPoint)} {t.Rotation * 180 / Math.PI:0.###}");
     }
 
     [Fact]
@@ -61,16 +66,16 @@ public class RotateTests
         var b1 = Block(10, "P7");
         var b2 = Block(20, "P8");
         var line = B5.Pline(false, 0, 0, 100, 100);
-        Cad.Input(b1.H() + " " + b2.H(), line.H(), "40,60", "ESC");
+        Cad.Input(b1.H() + " " + b2.H(), line.H(), "40,60", "MOVE 70,70", "ESC");
         commands.RotateBlockToPolyline();
-        // The first block along the line, its attribute rebuilt from the definition; the cancelled one erased.
-        var b = B5.All<BlockReference>().Single();
-        Assert.Equal(b1.Handle, b.Handle);
-        Assert.Equal("50,50 45", $"{B5.Xy(b.Position)} {b.Rotation * 180 / Math.PI:0.###}");
-        using (var tr = Active.Database.TransactionManager.StartTransaction())
-        {
-            var atts = b.AttributeCollection.Cast<ObjectId>().Select(id => (AttributeReference)tr.GetObject(id, OpenMode.ForRead)).ToList();
-            Assert.Equal("P7 51.414,51.414 45", string.Join(";", atts.Select(a => $"{a.TextString} {B5.Xy(a.Position)} {a.Rotation * 180 / Math.PI:0.###}")));
-        }
+        // Saved and opened again: the first block along the line, its attribute rebuilt from the definition;
+        // the cancelled one where it was, with its own attribute.
+        var file = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName());
+        Active.Database.SaveAs(file, DwgVersion.Current);
+        Cad.Open(file);
+        File.Delete(file);
+        string Angle(double a) => $"{a * 180 / Math.PI:0.###}";
+        Assert.Equal(new[] { $"{b1.H()} 50,50 45 P7 51.414,51.414 45", $"{b2.H()} 20,0 0 P8 22,0 0" }, B5.All<BlockReference>().Select(b => $"{b.H()} {B5.Xy(b.Position)} {Angle(b.Rotation)} "
+            + string.Join(";", b.AttributeCollection.Cast<ObjectId>().Select(id => (AttributeReference)id.GetObject(OpenMode.ForRead)).Select(a => $"{a.TextString} {B5.Xy(a.Position)} {Angle(a.Rotation)}"))));
     }
 }

@@ -124,6 +124,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
             var j = JObject.FromObject(o, serializer);
             if (withType) j.AddFirst(new JProperty("Type", o.GetType().Name));
             if (o is BlockTableRecord b) j["Entities"] = new JArray(b.entities.Where(e => !e.IsErased).Select(e => Obj(e, true)));
+            if (o is BlockReference r) j["Attributes"]?.Replace(new JArray(r.attributes.Where(a => !a.IsErased).Select(a => Obj(a, false))));
             if (o is DBDictionary d) j["Entries"] = new JObject(d.Entries.Where(e => !e.Value.IsErased).Select(e => new JProperty(e.Key, Obj(e.Value, true))));
             return j;
         }

@@ -253,27 +253,35 @@ namespace ZwSoft.ZwCAD.DatabaseServices
             }
             catch (ArgumentException)
             {
-                var p = System.Diagnostics.Process.Start(new System.Diagnostics.ProcessStartInfo("gdalinfo", "-json \"" + file + "\"") { UseShellExecute = false, RedirectStandardOutput = true });
-                var size = Newtonsoft.Json.Linq.JObject.Parse(p.StandardOutput.ReadToEnd())["size"];
-                p.WaitForExit();
+                var size = GdalInfo(file)["size"];
                 Size = new Vector2d((double)size[0], (double)size[1]);
             }
             IsLoaded = true;
         }
         public void Unload(bool modifyDatabase) => IsLoaded = false;
 
-        /// <summary>Bits per pixel of the image file (1 for a bitonal image); 24 when System.Drawing cannot read it.</summary>
+        /// <summary>Bits per pixel of the image file, as GDAL reads its bands (1 for a bitonal image); 24 when GDAL cannot read it.</summary>
         public int ColorDepth
         {
             get
             {
                 try
                 {
-                    using (var img = System.Drawing.Image.FromFile(ActiveFileName))
-                        return System.Drawing.Image.GetPixelFormatSize(img.PixelFormat);
+                    // Each band's NBITS, else the bits of its data type (Byte, UInt16, Float32, ...).
+                    return GdalInfo(ActiveFileName)["bands"].Sum(b => (int?)b["metadata"]?["IMAGE_STRUCTURE"]?["NBITS"]
+                        ?? ((string)b["type"] == "Byte" ? 8 : int.Parse(new string(((string)b["type"]).Where(char.IsDigit).ToArray()))));
                 }
                 catch (System.Exception) { return 24; }
             }
+        }
+
+        /// <summary>What gdalinfo -json tells of the file.</summary>
+        static Newtonsoft.Json.Linq.JObject GdalInfo(string file)
+        {
+            var p = System.Diagnostics.Process.Start(new System.Diagnostics.ProcessStartInfo("gdalinfo", "-json \"" + file + "\"") { UseShellExecute = false, RedirectStandardOutput = true });
+            var info = Newtonsoft.Json.Linq.JObject.Parse(p.StandardOutput.ReadToEnd());
+            p.WaitForExit();
+            return info;
         }
 
         public static ObjectId GetImageDictionary(Database db)
