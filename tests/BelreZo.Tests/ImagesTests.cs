@@ -27,10 +27,10 @@ public class ImagesTests : IDisposable
     public void Dispose() => Directory.Delete(dir, true);
 
     // A 4 x 2 pixel PNG (1 bit per pixel when bitonal), with its world file when world.
-    string Image(string name, bool bitonal = false, bool world = true)
+    string Image(string name, bool world = true)
     {
         var file = Path.Combine(dir, name + ".png");
-        using (var b = bitonal ? new Bitmap(4, 2, PixelFormat.Format1bppIndexed) : new Bitmap(4, 2)) b.Save(file, ImageFormat.Png);
+        using (var b = new Bitmap(4, 2)) b.Save(file, ImageFormat.Png);
         if (world) File.WriteAllText(Path.Combine(dir, name + ".pgw"), "2\n0\n0\n-2\n1001\n1999");
         return file;
     }
@@ -62,19 +62,34 @@ public class ImagesTests : IDisposable
         }
     }
 
+    // Bitonal images as scans come: 1-bit CCITT Group 4 TIFFs.
     string[] Layers(bool bitonal, params string[] names)
     {
         var h = new BelreZo.HelpingTools();
-        foreach (var n in names) h.ImageImport(Image(n, bitonal), true);
+        foreach (var n in names)
+        {
+            var file = Image(n);
+            // A bitonal scan as it usually comes: a 1-bit CCITT Group 4 TIFF with its world file.
+            if (bitonal)
+            {
+                System.Diagnostics.Process.Start(new System.Diagnostics.ProcessStartInfo("convert", $"\"{file}\" -monochrome -compress Group4 \"{Path.ChangeExtension(file, ".tif")}\"") { UseShellExecute = false }).WaitForExit();
+                File.Copy(Path.ChangeExtension(file, ".pgw"), Path.ChangeExtension(file, ".tfw"));
+                file = Path.ChangeExtension(file, ".tif");
+            }
+            h.ImageImport(file, true);
+        }
         return names.Select(n => "S-IMAGE-" + n).ToArray();
     }
+
+    static void Thaw(string[] layers) { foreach (var l in layers) new BelreZo.HelpingTools().ActivateLayer(l); }
 
     [Fact]
     public void LayerNext()
     {
         var colour = Layers(false, "a", "b", "c");
         Layers(true, "d");
-        var states = Enumerable.Range(0, 4).Select(i => { commands.LayerNext(); return State(colour); });
+        // Before the last step every layer is thawed: the stored last layer still wraps to the first.
+        var states = Enumerable.Range(0, 4).Select(i => { if (i == 3) Thaw(colour); commands.LayerNext(); return State(colour); });
         Assert.Equal(new[] { "S-IMAGE-a [S-IMAGE-b,S-IMAGE-c] S-IMAGE-a", "S-IMAGE-b [S-IMAGE-a,S-IMAGE-c] S-IMAGE-b",
             "S-IMAGE-c [S-IMAGE-a,S-IMAGE-b] S-IMAGE-c", "S-IMAGE-a [S-IMAGE-b,S-IMAGE-c] S-IMAGE-a" }, states);
         Assert.Equal("S-IMAGE-a [] S-IMAGE-a", State("S-IMAGE-d"));
@@ -85,7 +100,7 @@ public class ImagesTests : IDisposable
     {
         var bitonal = Layers(true, "d", "e");
         Layers(false, "a");
-        var states = Enumerable.Range(0, 3).Select(i => { commands.RymoNext(); return State(bitonal); });
+        var states = Enumerable.Range(0, 3).Select(i => { if (i == 2) Thaw(bitonal); commands.RymoNext(); return State(bitonal); });
         Assert.Equal(new[] { "S-IMAGE-d [S-IMAGE-e] S-IMAGE-d", "S-IMAGE-e [S-IMAGE-d] S-IMAGE-e", "S-IMAGE-d [S-IMAGE-e] S-IMAGE-d" }, states);
     }
 
