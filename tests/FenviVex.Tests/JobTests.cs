@@ -49,6 +49,20 @@ public class JobTests : IDisposable
     }
 
     [Fact]
+    public void DtmsKeepsBreaklineEdges()
+    {
+        for (int x = 0; x <= 100; x += 25)
+            for (int y = 0; y <= 100; y += 25) Point(x, y, 20 - 0.2 * Math.Abs(x - y), "PTS");
+        Pline("BND", true, 5, 5, 95, 5, 95, 95, 5, 95);
+        Add(new Polyline3d(Poly3dType.SimplePoly, new Point3dCollection(new[] { new Point3d(0, 0, 20), new Point3d(100, 100, 20) }), false), "BRK");
+        Answer(Terrain("PTS", "BND", triangles: true, breaklines: "BRK"));
+        commands.DTMS();
+        // On the ridge z = 20 - |x - y| / 5: no edge crosses the breakline, and the boundary's corners take their heights beside it.
+        Assert.All(All<Polyline3d>("TRIANGLES_T"), e => Assert.Equal(20 - Math.Abs(e.StartPoint.X + e.EndPoint.X - e.StartPoint.Y - e.EndPoint.Y) / 10, (e.StartPoint.Z + e.EndPoint.Z) / 2, 6));
+        Assert.Contains(20.0, All<Polyline>("CONTOUR_MAJOR_T").Select(p => p.Elevation));
+    }
+
+    [Fact]
     public void LabelContoursOfPickedLines()
     {
         var line = Pline("C", false, 0, 0, 100, 0);

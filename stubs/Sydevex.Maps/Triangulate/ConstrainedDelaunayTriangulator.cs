@@ -43,12 +43,16 @@ namespace Sydevex.Maps.Triangulate
         {
             get
             {
-                // Constraint segments are enforced once, when the triangles are first asked for.
+                // Constraint segments are enforced once, when the triangles are first asked for:
+                // the breaklines (ends on the model) first, then with the rest added, so a boundary
+                // drawn in 2D takes its heights from the model with the breaklines in.
                 if (!enforced)
                 {
-                    var ends = segments.SelectMany(s => new[] { s.Start, s.End }).Select(c => (NtsVertex)new NtsConstraintVertex(OnModel(c))).ToList();
-                    cdt.SetConstraints(segments, ends);
-                    cdt.EnforceConstraints();
+                    var set = segments.Where(s => InModel(s.Start) && InModel(s.End)).ToList();
+                    var rest = segments.Except(set).ToList();
+                    Enforce(set);
+                    set.AddRange(rest);
+                    Enforce(set);
                     enforced = true;
                 }
                 return cdt.Subdivision;
@@ -61,9 +65,7 @@ namespace Sydevex.Maps.Triangulate
         /// </summary>
         private Coordinate OnModel(Coordinate c)
         {
-            var env = new Envelope(c);
-            env.ExpandBy(tolerance);
-            if (cdt.KDT.Query(env).Count > 0)
+            if (InModel(c))
                 return c;
             var e = cdt.Subdivision.Locate(c);
             var t = new[] { e.Orig, e.Dest, e.LNext.Dest };
@@ -71,6 +73,47 @@ namespace Sydevex.Maps.Triangulate
                 ? vertices.OrderBy(v => v.Coordinate.Distance(c)).First().Z
                 : Triangle.InterpolateZ(c, t[0].Coordinate, t[1].Coordinate, t[2].Coordinate);
             return new CoordinateZ(c.X, c.Y, z);
+        }
+
+        private bool InModel(Coordinate c)
+        {
+            var env = new Envelope(c);
+            env.ExpandBy(tolerance);
+            return cdt.KDT.Query(env).Count > 0;
+        }
+
+        /// <summary>
+        /// Enforcing splits a segment only at a vertex strictly inside its circle; an edge between
+        /// vertices on that circle can still cross it. Each edge that crosses a constraint segment
+        /// is then swapped, where its two triangles make a convex quadrilateral, until none crosses.
+        /// </summary>
+        private void Enforce(List<NtsSegment> set)
+        {
+            var ends = set.SelectMany(s => new[] { s.Start, s.End }).Select(c => (NtsVertex)new NtsConstraintVertex(OnModel(c))).ToList();
+            cdt.SetConstraints(set, ends);
+            cdt.EnforceConstraints();
+            var lines = new STRtree<LineSegment>();
+            foreach (var s in cdt.ConstraintSegments)
+                lines.Insert(new Envelope(s.Start, s.End), s.LineSegment);
+            for (bool swapped = true; swapped;)
+            {
+                swapped = false;
+                foreach (var e in cdt.Subdivision.GetPrimaryEdges(false))
+                {
+                    var edge = new LineSegment(e.Orig.Coordinate, e.Dest.Coordinate);
+                    var other = new LineSegment(e.OPrev.Dest.Coordinate, e.Sym.OPrev.Dest.Coordinate);
+                    if (lines.Query(new Envelope(edge.P0, edge.P1)).Any(l => Crosses(l, edge)) && Crosses(other, edge))
+                    {
+                        NetTopologySuite.Triangulate.QuadEdge.QuadEdge.Swap(e);
+                        swapped = true;
+                    }
+                }
+            }
+        }
+
+        private bool Crosses(LineSegment a, LineSegment b)
+        {
+            return a.Distance(b) == 0 && new[] { a.Distance(b.P0), a.Distance(b.P1), b.Distance(a.P0), b.Distance(a.P1) }.Min() > tolerance;
         }
 
         public void FormInitialDelaunay()
