@@ -198,10 +198,8 @@ namespace FenviVex
                         if (geom.IsEmpty) continue;
                         for (int i = 0; i < geom.Coordinates.Length; i++)
                         {
-                            // The straight-line distance from the first vertex is used. This
-                            // equals the distance along the section only when the section is a
-                            // single straight segment.
-                            var gg = geom.Coordinates[i].Distance(item.Coordinates[0]);
+                            // The distance along the section, as for the visible points above.
+                            var gg = GetXU(item, geom.Coordinates[i]);
 
                             var ln = new Line(new Point3d(pt.X + gg, pt.Y, 0), new Point3d(pt.X + gg, pt.Y + 100, 0))
                             { Layer = linel.UserData.ToString() };

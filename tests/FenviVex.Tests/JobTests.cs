@@ -94,8 +94,8 @@ public class JobTests : IDisposable
     public void DtmSection()
     {
         Grid("PTS");
-        var sec = Line("SEC", 5, 5, 35, 5);
-        var vis = Line("VIS", 20, 0, 20, 10);
+        var sec = Pline("SEC", false, 5, 5, 35, 5, 35, 35);
+        var vis = Line("VIS", 30, 20, 40, 20);
         var pt = Point(10, 5, 50, "VP");
         Answer(Terrain("PTS"));
         commands.DTMS();
@@ -103,8 +103,9 @@ public class JobTests : IDisposable
         Cad.Input(sec.H(), vis.H(), pt.H(), "100,0", "90");
         commands.DtmSection();
         var profile = All<Polyline>("0").Single();
-        Assert.Equal(new[] { "100,13.75,0", "130,28.75,0" }, Xy(profile, profile.NumberOfVertices).Where((p, i) => i == 0 || i == profile.NumberOfVertices - 1));
-        Assert.Equal("115,0,0", Xy(All<Line>("VIS").Single(l => l.Length == 100), 1)[0]);
+        Assert.Equal(new[] { "100,13.75,0", "160,36.25,0" }, Xy(profile, profile.NumberOfVertices).Where((p, i) => i == 0 || i == profile.NumberOfVertices - 1));
+        // The tick of the crossing at 35,20 stands at its distance along the bent section.
+        Assert.Equal("145,0,0", Xy(All<Line>("VIS").Single(l => l.Length == 100), 1)[0]);
         Assert.Contains(All<DBPoint>("0"), p => p.Position.X == 105 && p.Position.Y == -40);
         Assert.Equal(2, All<DBText>("0").Count(t => t.TextString == "1"));
     }
