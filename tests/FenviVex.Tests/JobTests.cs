@@ -67,6 +67,20 @@ public class JobTests : IDisposable
     }
 
     [Fact]
+    public void DtmsKeepsBreaklineEdges()
+    {
+        for (int x = 0; x <= 100; x += 25)
+            for (int y = 0; y <= 100; y += 25) Point(x, y, 20 - 0.2 * Math.Abs(x - y), "PTS");
+        Pline("BND", true, 5, 5, 95, 5, 95, 95, 5, 95);
+        Add(new Polyline3d(Poly3dType.SimplePoly, new Point3dCollection(new[] { new Point3d(0, 0, 20), new Point3d(100, 100, 20) }), false), "BRK");
+        Answer(Terrain("PTS", "BND", triangles: true, breaklines: "BRK"));
+        commands.DTMS();
+        // On the ridge z = 20 - |x - y| / 5: no edge crosses the breakline, and the boundary's corners take their heights beside it.
+        Assert.All(All<Polyline3d>("TRIANGLES_T"), e => Assert.Equal(20 - Math.Abs(e.StartPoint.X + e.EndPoint.X - e.StartPoint.Y - e.EndPoint.Y) / 10, (e.StartPoint.Z + e.EndPoint.Z) / 2, 6));
+        Assert.Contains(20.0, All<Polyline>("CONTOUR_MAJOR_T").Select(p => p.Elevation));
+    }
+
+    [Fact]
     public void LabelContoursOfPickedLines()
     {
         var line = Pline("C", false, 0, 0, 100, 0);
@@ -98,8 +112,8 @@ public class JobTests : IDisposable
     public void DtmSection()
     {
         Grid("PTS");
-        var sec = Line("SEC", 5, 5, 35, 5);
-        var vis = Line("VIS", 20, 0, 20, 10);
+        var sec = Pline("SEC", false, 5, 5, 35, 5, 35, 35);
+        var vis = Line("VIS", 30, 20, 40, 20);
         var pt = Point(10, 5, 50, "VP");
         Answer(Terrain("PTS"));
         commands.DTMS();
@@ -107,8 +121,9 @@ public class JobTests : IDisposable
         Input(sec.H(), vis.H(), pt.H(), "100,0", "90");
         commands.DtmSection();
         var profile = All<Polyline>("0").Single();
-        Assert.Equal(new[] { "100,13.75,0", "130,28.75,0" }, Xy(profile, profile.NumberOfVertices).Where((p, i) => i == 0 || i == profile.NumberOfVertices - 1));
-        Assert.Equal("115,0,0", Xy(All<Line>("VIS").Single(l => l.Length == 100), 1)[0]);
+        Assert.Equal(new[] { "100,13.75,0", "160,36.25,0" }, Xy(profile, profile.NumberOfVertices).Where((p, i) => i == 0 || i == profile.NumberOfVertices - 1));
+        // The tick of the crossing at 35,20 stands at its distance along the bent section.
+        Assert.Equal("145,0,0", Xy(All<Line>("VIS").Single(l => l.Length == 100), 1)[0]);
         Assert.Contains(All<DBPoint>("0"), p => p.Position.X == 105 && p.Position.Y == -40);
         Assert.Equal(2, All<DBText>("0").Count(t => t.TextString == "1"));
     }
