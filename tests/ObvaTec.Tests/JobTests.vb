@@ -311,11 +311,17 @@ Public Class JobTests
         Input(H(b))
         Answer(Sub(f)
                    Dim d = CType(f, dlgKanavosParameters)
-                   d.txbScale.Text = "1000" : d.txbTextBorderDistance.Text = "2" : d.txbTextHeight.Text = "2.5"
+                   d.txbScale.Text = "abc" : d.txbTextBorderDistance.Text = "2" : d.txbTextHeight.Text = "2.5"
                    d.txbCrossSize.Text = "5" : d.txbCrossDistance.Text = "50" : d.rdbParallel.Checked = True
+                   ' The typo is refused; the dialog stays open with the values as typed, and only the scale is retyped.
+                   Answer(Click("OK"), Sub(g)
+                                           CType(g, dlgKanavosParameters).txbScale.Text = "1000"
+                                           d.btnOK.PerformClick()
+                                       End Sub)
                    d.btnOK.PerformClick()
                End Sub)
         Run(AddressOf cls.TwModelKanavos)
+        Assert.Equal("Μη αριθμητική τιμή", Messages.Single)
         Dim r = Space(db).OfType(Of BlockReference).Single
         Assert.Equal(New Point3d(1000, 2000, 0), r.Position)
         Dim btr As BlockTableRecord = r.BlockTableRecord.GetObject(OpenMode.ForRead)
