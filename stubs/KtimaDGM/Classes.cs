@@ -66,10 +66,10 @@ namespace KtimaDGM.Classes
                     var known = namedPts.FirstOrDefault(p => p.Coordinate.Distance(c) <= toler);
                     if (known == null)
                     {
-                        known = new Geometries.Point { Name = PointName(type, k++), Coordinate = c, TextHeight = textHeight };
+                        known = new Geometries.Point { Name = PointName(type, k++), Coordinate = c };
                         namedPts.Add(known);
                     }
-                    var pt = new Geometries.Point { Name = known.Name, Coordinate = c, TextHeight = textHeight };
+                    var pt = new Geometries.Point { Name = known.Name, Coordinate = c };
                     pt.LabelCoordinate = LabelAt(g.Poly, cs, i, poly != null, offset);
                     g.Points.Add(pt);
                 }

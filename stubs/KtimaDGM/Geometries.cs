@@ -8,6 +8,5 @@ namespace KtimaDGM.Geometries
         public string Name { get; set; }
         public Coordinate Coordinate { get; set; }
         public Coordinate LabelCoordinate { get; set; }
-        public double TextHeight { get; set; }
     }
 }

@@ -6,7 +6,7 @@ namespace ZwSoft.ZwCAD.Colors
 {
     public enum ColorMethod
     {
-        ByBlock = 0xC1, ByLayer = 0xC0, ByColor = 0xC2, ByAci = 0xC3, ByPen = 0xC4, Foreground = 0xC5, None = 0xC8
+        ByBlock = 0xC1, ByLayer = 0xC0, ByColor = 0xC2, ByAci = 0xC3
     }
 
     /// <summary>

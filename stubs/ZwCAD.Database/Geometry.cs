@@ -6,8 +6,7 @@ namespace ZwSoft.ZwCAD.Geometry
 {
     public class Tolerance
     {
-        public Tolerance(double equalVector, double equalPoint) { EqualVector = equalVector; EqualPoint = equalPoint; }
-        public double EqualVector { get; }
+        public Tolerance(double equalVector, double equalPoint) { EqualPoint = equalPoint; }
         public double EqualPoint { get; }
         public static Tolerance Global { get; set; } = new Tolerance(1e-12, 1e-10);
     }
@@ -17,11 +16,7 @@ namespace ZwSoft.ZwCAD.Geometry
         public Point2d(double x, double y) { X = x; Y = y; }
         public double X { get; }
         public double Y { get; }
-        public static Point2d Origin => new Point2d(0, 0);
         public double GetDistanceTo(Point2d p) => Math.Sqrt((p.X - X) * (p.X - X) + (p.Y - Y) * (p.Y - Y));
-        public static Point2d operator +(Point2d p, Vector2d v) => new Point2d(p.X + v.X, p.Y + v.Y);
-        public static Point2d operator -(Point2d p, Vector2d v) => new Point2d(p.X - v.X, p.Y - v.Y);
-        public static Vector2d operator -(Point2d a, Point2d b) => new Vector2d(a.X - b.X, a.Y - b.Y);
         public static bool operator ==(Point2d a, Point2d b) => a.X == b.X && a.Y == b.Y;
         public static bool operator !=(Point2d a, Point2d b) => !(a == b);
         public override bool Equals(object o) => o is Point2d p && p == this;
@@ -32,7 +27,6 @@ namespace ZwSoft.ZwCAD.Geometry
     public struct Point3d
     {
         public Point3d(double x, double y, double z) { X = x; Y = y; Z = z; }
-        public Point3d(double[] xyz) : this(xyz[0], xyz[1], xyz.Length > 2 ? xyz[2] : 0) { }
         public double X { get; }
         public double Y { get; }
         public double Z { get; }
@@ -72,7 +66,6 @@ namespace ZwSoft.ZwCAD.Geometry
         public Vector3d GetNormal() => this / Length;
         public double DotProduct(Vector3d v) => X * v.X + Y * v.Y + Z * v.Z;
         public Vector3d CrossProduct(Vector3d v) => new Vector3d(Y * v.Z - Z * v.Y, Z * v.X - X * v.Z, X * v.Y - Y * v.X);
-        public Vector3d TransformBy(Matrix3d m) => m * this;
         /// <summary>The angle of this vector projected on the plane, measured from the plane's X axis (arbitrary axis rule).</summary>
         public double AngleOnPlane(Plane plane)
         {
@@ -82,11 +75,7 @@ namespace ZwSoft.ZwCAD.Geometry
             var a = Math.Atan2(DotProduct(ay), DotProduct(ax));
             return a < 0 ? a + 2 * Math.PI : a;
         }
-        public static Vector3d operator +(Vector3d a, Vector3d b) => new Vector3d(a.X + b.X, a.Y + b.Y, a.Z + b.Z);
-        public static Vector3d operator -(Vector3d a, Vector3d b) => new Vector3d(a.X - b.X, a.Y - b.Y, a.Z - b.Z);
-        public static Vector3d operator -(Vector3d a) => new Vector3d(-a.X, -a.Y, -a.Z);
         public static Vector3d operator *(Vector3d a, double s) => new Vector3d(a.X * s, a.Y * s, a.Z * s);
-        public static Vector3d operator *(double s, Vector3d a) => a * s;
         public static Vector3d operator /(Vector3d a, double s) => new Vector3d(a.X / s, a.Y / s, a.Z / s);
         public static bool operator ==(Vector3d a, Vector3d b) => a.X == b.X && a.Y == b.Y && a.Z == b.Z;
         public static bool operator !=(Vector3d a, Vector3d b) => !(a == b);
@@ -111,15 +100,12 @@ namespace ZwSoft.ZwCAD.Geometry
         public Point3d Origin { get; }
         public Vector3d Xaxis { get; }
         public Vector3d Yaxis { get; }
-        public Vector3d Zaxis => Xaxis.CrossProduct(Yaxis).GetNormal();
     }
 
     public class Plane
     {
-        public Plane() : this(Point3d.Origin, Vector3d.ZAxis) { }
-        public Plane(Point3d origin, Vector3d normal) { PointOnPlane = origin; Normal = normal.GetNormal(); }
+        public Plane(Point3d origin, Vector3d normal) { Normal = normal.GetNormal(); }
         public Plane(Point3d origin, Vector3d uAxis, Vector3d vAxis) : this(origin, uAxis.CrossProduct(vAxis)) { }
-        public Point3d PointOnPlane { get; }
         public Vector3d Normal { get; }
         internal static Vector3d ArbitraryXAxis(Vector3d n) =>
             (Math.Abs(n.X) < 1.0 / 64 && Math.Abs(n.Y) < 1.0 / 64 ? Vector3d.YAxis.CrossProduct(n) : Vector3d.ZAxis.CrossProduct(n)).GetNormal();
@@ -134,8 +120,6 @@ namespace ZwSoft.ZwCAD.Geometry
         public double this[int row, int col] => M[row * 4 + col];
         public static Matrix3d Identity => new Matrix3d(new double[] { 1, 0, 0, 0, 0, 1, 0, 0, 0, 0, 1, 0, 0, 0, 0, 1 });
         public static Matrix3d Displacement(Vector3d v) => new Matrix3d(new double[] { 1, 0, 0, v.X, 0, 1, 0, v.Y, 0, 0, 1, v.Z, 0, 0, 0, 1 });
-        public static Matrix3d Scaling(double s, Point3d center) =>
-            Displacement(center - Point3d.Origin) * new Matrix3d(new double[] { s, 0, 0, 0, 0, s, 0, 0, 0, 0, s, 0, 0, 0, 0, 1 }) * Displacement(Point3d.Origin - center);
         public static Matrix3d Rotation(double angle, Vector3d axis, Point3d center)
         {
             var a = axis.GetNormal();
@@ -184,7 +168,6 @@ namespace ZwSoft.ZwCAD.Geometry
 
     public class Point2dCollection : Collection<Point2d>
     {
-        public Point2dCollection() { }
         public Point2dCollection(Point2d[] points) { foreach (var p in points) Add(p); }
     }
 }

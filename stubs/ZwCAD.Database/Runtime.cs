@@ -6,32 +6,21 @@ namespace ZwSoft.ZwCAD.Runtime
 {
     public enum ErrorStatus
     {
-        OK = 0, NotApplicable = 3, InvalidInput = 4, KeyNotFound = 6, InvalidExtents = 11, NullObjectId = 16, WasErased = 52,
+        InvalidInput = 4, KeyNotFound = 6, InvalidExtents = 11, NullObjectId = 16, WasErased = 52,
         DuplicateRecordName = 91, CannotBeErasedByCaller = 155
     }
 
     public class Exception : System.Exception
     {
-        public Exception() : this(ErrorStatus.NotApplicable) { }
-        public Exception(ErrorStatus status) : base("e" + status) { ErrorStatus = status; }
-        public Exception(ErrorStatus status, string message) : base(message) { ErrorStatus = status; }
-        public ErrorStatus ErrorStatus { get; }
-    }
-
-    [Flags]
-    public enum CommandFlags
-    {
-        Modal = 0, Transparent = 1, UsePickSet = 2, Redraw = 4, NoPerspective = 8, NoMultiple = 16, NoTileMode = 32,
-        NoPaperSpace = 64, NoInternalLock = 256, Session = 0x200000
+        public Exception(ErrorStatus status) : base("e" + status) { }
+        public Exception(ErrorStatus status, string message) : base(message) { }
     }
 
     [AttributeUsage(AttributeTargets.Method, AllowMultiple = true)]
     public class CommandMethodAttribute : Attribute
     {
-        public CommandMethodAttribute(string globalName) : this(globalName, CommandFlags.Modal) { }
-        public CommandMethodAttribute(string globalName, CommandFlags flags) { GlobalName = globalName; Flags = flags; }
+        public CommandMethodAttribute(string globalName) { GlobalName = globalName; }
         public string GlobalName { get; }
-        public CommandFlags Flags { get; }
     }
 
     public interface IExtensionApplication
@@ -42,15 +31,10 @@ namespace ZwSoft.ZwCAD.Runtime
 
     public class DisposableWrapper : IDisposable
     {
-        public bool IsDisposed { get; private set; }
-        public void Dispose() { IsDisposed = true; Dispose(true); }
-        protected virtual void Dispose(bool disposing) { }
+        public void Dispose() { }
     }
 
-    public class RXObject : DisposableWrapper
-    {
-        public RXClass GetRXClass() => RXClass.GetClass(GetType());
-    }
+    public class RXObject : DisposableWrapper { }
 
     /// <summary>Run-time class of a stand-in type: Name is the AcDb... name, DxfName the DXF type name.</summary>
     public class RXClass : RXObject
@@ -75,14 +59,12 @@ namespace ZwSoft.ZwCAD.Runtime
 
         RXClass(Type type)
         {
-            Type = type;
             var t = type;
             while (t != null && !names.ContainsKey(t.Name)) t = t.BaseType;
             var n = t != null ? names[t.Name] : new[] { "AcDb" + type.Name, type.Name.ToUpperInvariant() };
             Name = n[0];
             DxfName = n[1];
         }
-        public Type Type { get; }
         public string Name { get; }
         public string DxfName { get; }
         public static RXClass GetClass(Type type)

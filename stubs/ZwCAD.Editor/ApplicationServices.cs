@@ -14,30 +14,20 @@ namespace ZwSoft.ZwCAD.ApplicationServices
 {
     public static class Application
     {
-        static readonly Dictionary<string, object> variables = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase);
         public static DocumentCollection DocumentManager { get; } = new DocumentCollection();
         public static Version Version { get; } = new Version(24, 0, 0, 0);
         public static object ZcadApplication { get; } = new Interop.ZcadApplication();
-        public static object GetSystemVariable(string name) => variables.TryGetValue(name, out var value) ? value : null;
-        public static void SetSystemVariable(string name, object value) => variables[name] = value;
+        public static void SetSystemVariable(string name, object value) { }
         public static DialogResult ShowModalDialog(Form formToShow) => formToShow.ShowDialog();
-        public static DialogResult ShowModalDialog(IWin32Window owner, Form formToShow) => formToShow.ShowDialog(owner);
     }
 
     public delegate void DocumentCollectionEventHandler(object sender, DocumentCollectionEventArgs e);
-    public class DocumentCollectionEventArgs : EventArgs
-    {
-        internal DocumentCollectionEventArgs(Document document) { Document = document; }
-        public Document Document { get; }
-    }
+    public class DocumentCollectionEventArgs : EventArgs { }
 
-    public class DocumentCollection : IEnumerable
+    public class DocumentCollection
     {
-        readonly List<Document> documents = new List<Document>();
         Document active;
         public event DocumentCollectionEventHandler DocumentBecameCurrent;
-        public int Count => documents.Count;
-        public IEnumerator GetEnumerator() => documents.GetEnumerator();
 
         public Document MdiActiveDocument
         {
@@ -50,24 +40,23 @@ namespace ZwSoft.ZwCAD.ApplicationServices
             {
                 active = value;
                 HostApplicationServices.WorkingDatabase = value?.Database;
-                DocumentBecameCurrent?.Invoke(this, new DocumentCollectionEventArgs(value));
+                DocumentBecameCurrent?.Invoke(this, new DocumentCollectionEventArgs());
             }
         }
 
         /// <summary>A new drawing (layer 0, model space and one layout); the template is not read.</summary>
-        public Document Add(string templateFileName) => Show(new Document(new Database(true, false), "Drawing" + (documents.Count + 1) + ".dwg"));
+        public Document Add(string templateFileName) => Show(new Document(new Database(true, false)));
 
         /// <summary>Opens a drawing file (the stand-in's JSON) as the active document.</summary>
         public Document Open(string fileName, bool forReadOnly = false)
         {
             var db = new Database(false, true);
             db.ReadDwgFile(fileName, FileShare.Read, true, "");
-            return Show(new Document(db, Path.GetFullPath(fileName)));
+            return Show(new Document(db));
         }
 
         Document Show(Document document)
         {
-            documents.Add(document);
             MdiActiveDocument = document;
             return document;
         }
@@ -82,16 +71,14 @@ namespace ZwSoft.ZwCAD.ApplicationServices
 
     public class Document
     {
-        internal Document(Database database, string name)
+        internal Document(Database database)
         {
             Database = database;
-            Name = name;
             Editor = new Editor(this);
         }
 
         public Database Database { get; }
         public Editor Editor { get; }
-        public string Name { get; internal set; }
         public DatabaseServices.TransactionManager TransactionManager => Database.TransactionManager;
         public event CommandEventHandler CommandWillStart, CommandEnded, CommandCancelled;
         public DocumentLock LockDocument() => new DocumentLock();

@@ -25,7 +25,6 @@ namespace ZwSoft.ZwCAD.EditorInput
         public event PointMonitorEventHandler PointMonitor;
 
         public void WriteMessage(string message) => Console.Out.Write(message);
-        public void WriteMessage(string message, params object[] parameter) => Console.Out.Write(message, parameter);
         public void Regen() { }
         public void UpdateScreen() { }
 
@@ -93,7 +92,7 @@ namespace ZwSoft.ZwCAD.EditorInput
         {
             var node = Entities(Document.Database.CurrentSpaceId).OfType<DBPoint>()
                 .FirstOrDefault(d => new Point2d(d.Position.X, d.Position.Y).GetDistanceTo(new Point2d(point.X, point.Y)) <= Aperture);
-            var context = node == null ? new InputPointContext(point, point, 0, 0) : new InputPointContext(point, node.Position, ObjectSnapMasks.Node, PointHistory.ObjectSnapped);
+            var context = node == null ? new InputPointContext(point, 0, 0) : new InputPointContext(node.Position, ObjectSnapMasks.Node, PointHistory.ObjectSnapped);
             PointMonitor?.Invoke(this, new PointMonitorEventArgs(context));
         }
 
@@ -159,9 +158,7 @@ namespace ZwSoft.ZwCAD.EditorInput
             }
         }
 
-        public PromptSelectionResult GetSelection() => GetSelection(new PromptSelectionOptions(), null);
         public PromptSelectionResult GetSelection(SelectionFilter filter) => GetSelection(new PromptSelectionOptions(), filter);
-        public PromptSelectionResult GetSelection(PromptSelectionOptions options) => GetSelection(options, null);
         public PromptSelectionResult GetSelection(PromptSelectionOptions options, SelectionFilter filter)
         {
             while (true)
@@ -235,11 +232,9 @@ namespace ZwSoft.ZwCAD.EditorInput
 
         public PromptDoubleResult GetDouble(string message) => GetDouble(new PromptDoubleOptions(message));
         public PromptDoubleResult GetDouble(PromptDoubleOptions options) => Number(options, false, null);
-        public PromptDoubleResult GetDistance(string message) => GetDistance(new PromptDistanceOptions(message));
         /// <summary>A distance typed, or the distance from the base point to a point typed.</summary>
         public PromptDoubleResult GetDistance(PromptDistanceOptions options) => Number(options, true, options.UseBasePoint ? options.BasePoint : (Point3d?)null);
 
-        public PromptIntegerResult GetInteger(string message) => GetInteger(new PromptIntegerOptions(message));
         public PromptIntegerResult GetInteger(PromptIntegerOptions options)
         {
             var r = Number(options, false, null, true);

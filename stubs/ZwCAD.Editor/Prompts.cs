@@ -2,13 +2,12 @@
 using System;
 using System.Collections;
 using System.Collections.Generic;
-using System.Linq;
 using ZwSoft.ZwCAD.DatabaseServices;
 using ZwSoft.ZwCAD.Geometry;
 
 namespace ZwSoft.ZwCAD.EditorInput
 {
-    public enum PromptStatus { None = 5000, Modeless = 5027, Other = -5999, Keyword = -5005, Cancel = -5002, OK = 5100, Error = -5001 }
+    public enum PromptStatus { None = 5000, Keyword = -5005, Cancel = -5002, OK = 5100, Error = -5001 }
 
     public class Keyword
     {
@@ -20,11 +19,8 @@ namespace ZwSoft.ZwCAD.EditorInput
     public class KeywordCollection : IEnumerable<Keyword>
     {
         readonly List<Keyword> list = new List<Keyword>();
-        public int Count => list.Count;
-        public string Default { get; set; }
         public void Add(string globalName) => Add(globalName, globalName);
         public void Add(string globalName, string localName) => list.Add(new Keyword(globalName, localName));
-        public void Add(string globalName, string localName, string displayName) => Add(globalName, localName);
         public IEnumerator<Keyword> GetEnumerator() => list.GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => list.GetEnumerator();
     }
@@ -45,15 +41,12 @@ namespace ZwSoft.ZwCAD.EditorInput
     {
         public PromptPointOptions(string message) : base(message) { }
         public PromptPointOptions(string messageAndKeywords, string globalKeywords) : base(messageAndKeywords, globalKeywords) { }
-        public Point3d BasePoint { get; set; }
-        public bool UseBasePoint { get; set; }
     }
 
     public class PromptEntityOptions : PromptOptions
     {
         internal readonly Dictionary<Type, bool> Allowed = new Dictionary<Type, bool>();
         public PromptEntityOptions(string message) : base(message) { }
-        public PromptEntityOptions(string messageAndKeywords, string globalKeywords) : base(messageAndKeywords, globalKeywords) { }
         public string RejectMessage { get; private set; }
         public void SetRejectMessage(string message) => RejectMessage = message;
         public void AddAllowedClass(Type type, bool exactMatch) => Allowed[type] = exactMatch;
@@ -62,19 +55,16 @@ namespace ZwSoft.ZwCAD.EditorInput
     public class PromptStringOptions : PromptOptions
     {
         public PromptStringOptions(string message) : base(message) { }
-        public bool AllowSpaces { get; set; }
     }
 
     public class PromptKeywordOptions : PromptOptions
     {
-        public PromptKeywordOptions(string message) : base(message) { }
         public PromptKeywordOptions(string messageAndKeywords, string globalKeywords) : base(messageAndKeywords, globalKeywords) { }
     }
 
     public abstract class PromptNumericalOptions : PromptOptions
     {
         protected PromptNumericalOptions(string message) : base(message) { }
-        protected PromptNumericalOptions(string messageAndKeywords, string globalKeywords) : base(messageAndKeywords, globalKeywords) { }
         public bool AllowNegative { get; set; } = true;
         public bool AllowZero { get; set; } = true;
     }
@@ -82,19 +72,16 @@ namespace ZwSoft.ZwCAD.EditorInput
     public class PromptDoubleOptions : PromptNumericalOptions
     {
         public PromptDoubleOptions(string message) : base(message) { }
-        public PromptDoubleOptions(string messageAndKeywords, string globalKeywords) : base(messageAndKeywords, globalKeywords) { }
     }
 
     public class PromptIntegerOptions : PromptNumericalOptions
     {
         public PromptIntegerOptions(string message) : base(message) { }
-        public PromptIntegerOptions(string messageAndKeywords, string globalKeywords) : base(messageAndKeywords, globalKeywords) { }
     }
 
     public class PromptDistanceOptions : PromptNumericalOptions
     {
         public PromptDistanceOptions(string message) : base(message) { }
-        public PromptDistanceOptions(string messageAndKeywords, string globalKeywords) : base(messageAndKeywords, globalKeywords) { }
         public Point3d BasePoint { get; set; }
         public bool UseBasePoint { get; set; }
         public bool UseDashedLine { get; set; }
@@ -146,24 +133,14 @@ namespace ZwSoft.ZwCAD.EditorInput
     {
         readonly TypedValue[] values;
         public SelectionFilter(TypedValue[] value) { values = value; }
-        public TypedValue[] GetFilter() => values;
         internal bool Matches(Entity entity) => FilterMatch.Matches(entity, values);
     }
 
-    public class SelectedObject
-    {
-        internal SelectedObject(ObjectId id) { ObjectId = id; }
-        public ObjectId ObjectId { get; }
-    }
-
-    public class SelectionSet : IEnumerable
+    public class SelectionSet
     {
         readonly ObjectId[] ids;
         internal SelectionSet(ObjectId[] ids) { this.ids = ids; }
-        public int Count => ids.Length;
-        public SelectedObject this[int index] => new SelectedObject(ids[index]);
         public ObjectId[] GetObjectIds() => (ObjectId[])ids.Clone();
-        public IEnumerator GetEnumerator() => ids.Select(id => new SelectedObject(id)).GetEnumerator();
     }
 
     [Flags] public enum ObjectSnapMasks { Node = 8 }
@@ -171,12 +148,10 @@ namespace ZwSoft.ZwCAD.EditorInput
 
     public class InputPointContext
     {
-        internal InputPointContext(Point3d raw, Point3d snapped, ObjectSnapMasks mask, PointHistory history)
+        internal InputPointContext(Point3d snapped, ObjectSnapMasks mask, PointHistory history)
         {
-            RawPoint = raw; ComputedPoint = snapped; ObjectSnappedPoint = snapped; ObjectSnapMask = mask; History = history;
+            ObjectSnappedPoint = snapped; ObjectSnapMask = mask; History = history;
         }
-        public Point3d RawPoint { get; }
-        public Point3d ComputedPoint { get; }
         public Point3d ObjectSnappedPoint { get; }
         public ObjectSnapMasks ObjectSnapMask { get; }
         public PointHistory History { get; }
@@ -195,12 +170,8 @@ namespace ZwSoft.ZwCAD.EditorInput
 
     public class JigPromptPointOptions : PromptOptions
     {
-        public JigPromptPointOptions() : base("") { }
         public JigPromptPointOptions(string message) : base(message) { }
-        public JigPromptPointOptions(string messageAndKeywords, string globalKeywords) : base(messageAndKeywords, globalKeywords) { }
         public UserInputControls UserInputControls { get; set; }
-        public Point3d BasePoint { get; set; }
-        public bool UseBasePoint { get; set; }
     }
 
     public class JigPrompts
@@ -210,7 +181,6 @@ namespace ZwSoft.ZwCAD.EditorInput
         internal PromptResult Final;
         internal JigPrompts(Editor editor) { this.editor = editor; }
 
-        public PromptPointResult AcquirePoint(string message) => AcquirePoint(new JigPromptPointOptions(message));
         public PromptPointResult AcquirePoint(JigPromptPointOptions options)
         {
             while (true)
@@ -238,8 +208,7 @@ namespace ZwSoft.ZwCAD.EditorInput
 
     public abstract class EntityJig : Jig
     {
-        protected EntityJig(Entity entity) { Entity = entity; }
-        protected Entity Entity { get; }
+        protected EntityJig(Entity entity) { }
         protected abstract bool Update();
         internal override void Apply() => Update();
     }

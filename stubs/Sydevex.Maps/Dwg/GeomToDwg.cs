@@ -13,10 +13,7 @@ namespace Sydevex.Maps.Dwg
 
         public GeomToDwg(GeometryFactory factory)
         {
-            GeometryFactory = factory;
         }
-
-        public GeometryFactory GeometryFactory { get; }
 
         private static double Z(Coordinate c)
         {

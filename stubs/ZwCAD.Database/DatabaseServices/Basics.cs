@@ -9,7 +9,7 @@ using ZwSoft.ZwCAD.Runtime;
 
 namespace ZwSoft.ZwCAD.DatabaseServices
 {
-    public enum OpenMode { ForRead = 0, ForWrite = 1, ForNotify = 2 }
+    public enum OpenMode { ForRead = 0, ForWrite = 1 }
     public enum Intersect { OnBothOperands = 0, ExtendThis = 1, ExtendArgument = 2, ExtendBoth = 3 }
     public enum Poly3dType { SimplePoly = 0, QuadSplinePoly = 1, CubicSplinePoly = 2 }
     public enum TextHorizontalMode { TextLeft = 0, TextCenter = 1, TextRight = 2, TextAlign = 3, TextMid = 4, TextFit = 5 }
@@ -33,8 +33,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public Handle(long value) { Value = value; }
         public long Value { get; }
         public override string ToString() => Value.ToString("X");
-        public static bool operator ==(Handle a, Handle b) => a.Value == b.Value;
-        public static bool operator !=(Handle a, Handle b) => a.Value != b.Value;
         public override bool Equals(object o) => o is Handle h && h.Value == Value;
         public override int GetHashCode() => Value.GetHashCode();
     }
@@ -71,12 +69,10 @@ namespace ZwSoft.ZwCAD.DatabaseServices
     public class ObjectIdCollection : Collection<ObjectId>
     {
         public ObjectIdCollection() { }
-        public ObjectIdCollection(ObjectId[] ids) { foreach (var id in ids) Add(id); }
     }
 
     public struct TypedValue
     {
-        public TypedValue(int typeCode) : this(typeCode, null) { }
         public TypedValue(int typeCode, object value) { TypeCode = (short)typeCode; Value = value; }
         public short TypeCode { get; }
         public object Value { get; }
@@ -88,13 +84,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public Extents3d(Point3d min, Point3d max) { MinPoint = min; MaxPoint = max; }
         public Point3d MinPoint { get; private set; }
         public Point3d MaxPoint { get; private set; }
-        public void AddPoint(Point3d p)
-        {
-            bool empty = MinPoint == Point3d.Origin && MaxPoint == Point3d.Origin;
-            MinPoint = empty ? p : new Point3d(Math.Min(MinPoint.X, p.X), Math.Min(MinPoint.Y, p.Y), Math.Min(MinPoint.Z, p.Z));
-            MaxPoint = empty ? p : new Point3d(Math.Max(MaxPoint.X, p.X), Math.Max(MaxPoint.Y, p.Y), Math.Max(MaxPoint.Z, p.Z));
-        }
-        public void AddExtents(Extents3d e) { AddPoint(e.MinPoint); AddPoint(e.MaxPoint); }
         /// <summary>Moves the nearer side out by the vector on each axis (a negative component grows the minimum side).</summary>
         public void ExpandBy(Vector3d v)
         {

@@ -145,25 +145,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public bool Closed => IsClosedCurve;
         internal virtual bool IsClosedCurve => false;
         public double Length => Segs.Sum(s => s.Length);
-        /// <summary>The plan area enclosed (the curve taken as closed), arcs included.</summary>
-        public double Area
-        {
-            get
-            {
-                double a = 0;
-                foreach (var s in Segs)
-                {
-                    a += (s.A.X * s.B.Y - s.B.X * s.A.Y) / 2;
-                    if (Math.Abs(s.Bulge) > 1e-12)
-                    {
-                        double sweep = 4 * Math.Atan(s.Bulge), r = s.Length / Math.Abs(sweep);
-                        a += Math.Sign(s.Bulge) * r * r / 2 * (Math.Abs(sweep) - Math.Sin(Math.Abs(sweep)));
-                    }
-                }
-                if (Segs.Count > 0 && !IsClosedCurve) { var f = Segs[0].A; var l = Segs[Segs.Count - 1].B; a += (l.X * f.Y - f.X * l.Y) / 2; }
-                return Math.Abs(a);
-            }
-        }
         internal override IEnumerable<Point3d> ExtentPoints() => Segs.SelectMany(s => s.ExtentPoints());
 
         (Segment seg, double t) Nearest(Point3d p, bool extend)
@@ -180,13 +161,10 @@ namespace ZwSoft.ZwCAD.DatabaseServices
             var s = segs.FirstOrDefault(x => param < x.P1 - 1e-12) ?? segs[segs.Count - 1];
             return (s, (param - s.P0) / (s.P1 - s.P0));
         }
-        double DistBefore(Segment s) => Segs.TakeWhile(x => x.P0 < s.P0).Sum(x => x.Length);
 
         public Point3d GetClosestPointTo(Point3d givenPoint, bool extend) { var (s, t) = Nearest(givenPoint, extend); return s.At(t); }
         public double GetParameterAtPoint(Point3d point) { var (s, t) = Nearest(point, false); return s.Param(t); }
         public Point3d GetPointAtParameter(double value) { var (s, t) = AtParam(value); return s.At(t); }
-        public double GetDistanceAtParameter(double value) { var (s, t) = AtParam(value); return DistBefore(s) + s.Length * t; }
-        public double GetDistAtPoint(Point3d point) => GetDistanceAtParameter(GetParameterAtPoint(point));
         public double GetParameterAtDistance(double dist)
         {
             if (dist < -1e-9 || dist > Length + 1e-9) throw new Runtime.Exception(ErrorStatus.InvalidInput);
@@ -232,9 +210,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
 
     public class Arc : Curve
     {
-        public Arc() { }
-        public Arc(Point3d center, double radius, double startAngle, double endAngle) { Center = center; Radius = radius; StartAngle = startAngle; EndAngle = endAngle; }
-        public Arc(Point3d center, Vector3d normal, double radius, double startAngle, double endAngle) : this(center, radius, startAngle, endAngle) { Normal = normal; }
         [JsonProperty] public Point3d Center { get; set; }
         [JsonProperty] public double Radius { get; set; }
         [JsonProperty] public double StartAngle { get; set; }
@@ -309,12 +284,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         [JsonProperty] public Poly3dType PolyType { get; set; }
         [JsonProperty("Closed")] public new bool Closed { get; set; }
         internal override bool IsClosedCurve => Closed;
-        public ObjectId AppendVertex(PolylineVertex3d vertex)
-        {
-            vertices.Add(vertex);
-            vertex.OwnerId = ObjectId;
-            return Database?.Register(vertex) ?? ObjectId.Null;
-        }
         List<PolylineVertex3d> Live => vertices.Where(v => !v.IsErased).ToList();
         internal override IEnumerable<Segment> Segments()
         {

@@ -22,7 +22,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         internal string currentLayout = "Model";
         internal const long BlockTableHandle = 1, LayerTableHandle = 2, LinetypeTableHandle = 5, NamedObjectsHandle = 0xC;
 
-        public Database() : this(true, true) { }
         public Database(bool buildDefaultDrawing, bool noDocument)
         {
             TransactionManager = new TransactionManager(this);
@@ -114,10 +113,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
             o.Database = this;
             objects[handle] = o;
             foreach (var sub in o.OwnedObjects().ToList())
-            {
-                sub.OwnerId = o.ObjectId;
                 Register(sub);
-            }
             o.OnRegistered();
             return o.ObjectId;
         }
@@ -138,12 +134,10 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public Handle Handle { get; internal set; }
         public Database Database { get; internal set; }
         public ObjectId ObjectId => Database == null ? ObjectId.Null : new ObjectId(Database, Handle.Value);
-        public ObjectId OwnerId { get; internal set; }
         public bool IsErased { get; private set; }
         public bool IsWriteEnabled { get; private set; } = true;
 
         public void UpgradeOpen() => IsWriteEnabled = true;
-        public void DowngradeOpen() => IsWriteEnabled = false;
         public void Erase() => Erase(true);
         public virtual void Erase(bool erasing)
         {
@@ -163,15 +157,10 @@ namespace ZwSoft.ZwCAD.DatabaseServices
     public class TransactionManager
     {
         readonly Database db;
-        readonly List<Transaction> open = new List<Transaction>();
         internal TransactionManager(Database db) { this.db = db; }
-        public Transaction StartTransaction() { var t = new Transaction(this); open.Add(t); return t; }
-        public Transaction TopTransaction => open.LastOrDefault();
-        public DBObject GetObject(ObjectId id, OpenMode mode) => id.GetObject(mode);
-        public DBObject GetObject(ObjectId id, OpenMode mode, bool openErased) => id.GetObject(mode, openErased);
+        public Transaction StartTransaction() => new Transaction(this);
         public void QueueForGraphicsFlush() { }
         public void FlushGraphics() { }
-        internal void End(Transaction t) => open.Remove(t);
         internal Database Database => db;
     }
 
@@ -181,14 +170,13 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public TransactionManager TransactionManager { get; }
         public DBObject GetObject(ObjectId id, OpenMode mode) => id.GetObject(mode);
         public DBObject GetObject(ObjectId id, OpenMode mode, bool openErased) => id.GetObject(mode, openErased);
-        public DBObject GetObject(ObjectId id, OpenMode mode, bool openErased, bool forceOpenOnLockedLayer) => id.GetObject(mode, openErased);
         /// <summary>Puts an object made by the caller into the database if an owner has not already done so.</summary>
         public void AddNewlyCreatedDBObject(DBObject obj, bool add)
         {
             if (add && obj.Database == null) TransactionManager.Database.Register(obj);
         }
-        public void Commit() => TransactionManager.End(this);
-        public void Abort() => TransactionManager.End(this);
-        public void Dispose() => TransactionManager.End(this);
+        public void Commit() { }
+        public void Abort() { }
+        public void Dispose() { }
     }
 }

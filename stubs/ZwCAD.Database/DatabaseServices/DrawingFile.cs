@@ -12,7 +12,7 @@ using ZwSoft.ZwCAD.Geometry;
 
 namespace ZwSoft.ZwCAD.DatabaseServices
 {
-    public enum DwgVersion { Current = 29, Newest = 29, AC1015 = 23, AC1021 = 27, AC1024 = 29 }
+    public enum DwgVersion { Current = 29 }
 
     public partial class Database
     {

@@ -114,12 +114,9 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         readonly BlockReference owner;
         internal AttributeCollection(BlockReference owner) { this.owner = owner; }
         List<AttributeReference> Live => owner.attributes.Where(a => !a.IsErased).ToList();
-        public int Count => Live.Count;
-        public ObjectId this[int index] => Live[index].ObjectId;
         public ObjectId AppendAttribute(AttributeReference attribute)
         {
             owner.attributes.Add(attribute);
-            attribute.OwnerId = owner.ObjectId;
             return owner.Database?.Register(attribute) ?? ObjectId.Null;
         }
         public IEnumerator<ObjectId> GetEnumerator() => Live.Select(a => a.ObjectId).ToList().GetEnumerator();
@@ -135,7 +132,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         [JsonProperty] public Point3d Position { get; set; }
         [JsonProperty] public double Rotation { get; set; }
         [JsonProperty] public Scale3d ScaleFactors { get; set; } = new Scale3d(1);
-        public Vector3d Normal { get; set; } = Vector3d.ZAxis;
         public string Name => BlockTableRecord.IsNull ? "" : ((BlockTableRecord)BlockTableRecord.GetObject(OpenMode.ForRead)).Name;
         public AttributeCollection AttributeCollection => new AttributeCollection(this);
         /// <summary>Block coordinates to drawing coordinates: less the block origin, scaled, rotated, moved to Position.</summary>
@@ -200,8 +196,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
     /// <summary>An image placed by its lower-left corner (Orientation.Origin) and its full width and height vectors.</summary>
     public class RasterImage : Entity
     {
-        static bool reactors = true;
-        public static void EnableReactors(bool enable) => reactors = enable;
+        public static void EnableReactors(bool enable) { }
         [JsonProperty("ImageDef")] public ObjectId ImageDefId { get; set; }
         [JsonProperty("Origin")] Point3d origin;
         [JsonProperty("U")] Vector3d u = Vector3d.XAxis;
@@ -260,7 +255,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
             }
             IsLoaded = true;
         }
-        public void Unload(bool modifyDatabase) => IsLoaded = false;
 
         /// <summary>Bits per pixel of the image file (1 for a bitonal image); 24 when System.Drawing cannot read it.</summary>
         public int ColorDepth

@@ -14,11 +14,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         /// <summary>Null until set; an entity appended without a layer goes on the current layer.</summary>
         [JsonProperty("Layer", Order = -2)] internal string layer;
         public string Layer { get => layer ?? "0"; set => layer = value; }
-        public ObjectId LayerId
-        {
-            get { var lt = Database == null ? null : (LayerTable)Database.LayerTableId.GetObject(OpenMode.ForRead); return lt != null && lt.Has(Layer) ? lt[Layer] : ObjectId.Null; }
-            set => Layer = ((LayerTableRecord)value.GetObject(OpenMode.ForRead)).Name;
-        }
         [JsonProperty] public Color Color { get; set; } = Color.FromColorIndex(ColorMethod.ByLayer, 256);
         public int ColorIndex { get => Color.ColorIndex; set => Color = Color.FromColorIndex(ColorMethod.ByAci, (short)value); }
         [JsonProperty] public string Linetype { get; set; } = "ByLayer";
@@ -40,15 +35,10 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         internal virtual IEnumerable<Point3d> ExtentPoints() => Enumerable.Empty<Point3d>();
 
         public virtual void TransformBy(Matrix3d transform) { }
-        public Entity GetTransformedCopy(Matrix3d transform) { var e = (Entity)Clone(); e.TransformBy(transform); return e; }
 
         /// <summary>The straight and arc pieces the entity is drawn with (curves only), in the plane of the drawing.</summary>
         internal virtual IEnumerable<Segment> Segments() => Enumerable.Empty<Segment>();
 
-        public void IntersectWith(Entity entity, Intersect intersectType, Point3dCollection points, IntPtr thisGraphicSystemMarker, IntPtr otherGraphicSystemMarker) =>
-            IntersectWith(entity, intersectType, null, points, thisGraphicSystemMarker, otherGraphicSystemMarker);
-        public void IntersectWith(Entity entity, Intersect intersectType, Point3dCollection points, long thisGraphicSystemMarker, long otherGraphicSystemMarker) =>
-            IntersectWith(entity, intersectType, null, points, IntPtr.Zero, IntPtr.Zero);
         public void IntersectWith(Entity entity, Intersect intersectType, Plane projectPlane, Point3dCollection points, long thisGraphicSystemMarker, long otherGraphicSystemMarker) =>
             IntersectWith(entity, intersectType, projectPlane, points, IntPtr.Zero, IntPtr.Zero);
         /// <summary>Adds the points where the two entities cross, in plan (XY); extending applies to a single straight line.</summary>

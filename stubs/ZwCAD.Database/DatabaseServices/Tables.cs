@@ -77,7 +77,6 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public ObjectId AppendEntity(Entity entity)
         {
             entities.Add(entity);
-            entity.OwnerId = ObjectId;
             if (Database != null)
             {
                 entity.layer = entity.layer ?? Database.clayer;
@@ -90,15 +89,13 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         internal override IEnumerable<DBObject> OwnedObjects() => entities;
         internal override void OnRegistered() { foreach (var e in entities) e.layer = e.layer ?? Database.clayer; }
 
-        public bool HasAttributeDefinitions => entities.Any(e => !e.IsErased && e is AttributeDefinition);
         public bool IsLayout => Name.StartsWith(ModelSpace, StringComparison.OrdinalIgnoreCase) || Name.StartsWith(PaperSpace, StringComparison.OrdinalIgnoreCase);
         public bool IsAnonymous => Name.StartsWith("*");
     }
 
     public struct DBDictionaryEntry
     {
-        public DBDictionaryEntry(string key, ObjectId value) { Key = key; Value = value; }
-        public string Key { get; }
+        public DBDictionaryEntry(ObjectId value) { Value = value; }
         public ObjectId Value { get; }
     }
 
@@ -110,20 +107,16 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         IEnumerable<KeyValuePair<string, DBObject>> Live => Entries.Where(e => !e.Value.IsErased);
         public int Count => Live.Count();
         public bool Contains(string key) => Entries.TryGetValue(key, out var o) && !o.IsErased;
-        public bool Contains(ObjectId id) => Live.Any(e => e.Value.ObjectId == id);
         public ObjectId GetAt(string key) => Contains(key) ? Entries[key].ObjectId : throw new Runtime.Exception(ErrorStatus.KeyNotFound, "eKeyNotFound: " + key);
         public ObjectId SetAt(string key, DBObject value)
         {
             if (key == "*")
                 do key = "*A" + ++anonymous; while (Entries.ContainsKey(key));
             Entries[key] = value;
-            value.OwnerId = ObjectId;
             return Database?.Register(value) ?? ObjectId.Null;
         }
         public string NameAt(ObjectId id) => Live.First(e => e.Value.ObjectId == id).Key;
-        public void Remove(string key) { if (!Contains(key)) throw new Runtime.Exception(ErrorStatus.KeyNotFound); Entries.Remove(key); }
-        public void Remove(ObjectId id) => Remove(NameAt(id));
-        public IEnumerator<DBDictionaryEntry> GetEnumerator() => Live.Select(e => new DBDictionaryEntry(e.Key, e.Value.ObjectId)).ToList().GetEnumerator();
+        public IEnumerator<DBDictionaryEntry> GetEnumerator() => Live.Select(e => new DBDictionaryEntry(e.Value.ObjectId)).ToList().GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
         internal override IEnumerable<DBObject> OwnedObjects() => Entries.Values;
     }
@@ -132,13 +125,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
     public class Group : DBObject
     {
         [JsonProperty("Entities")] readonly List<ObjectId> ids = new List<ObjectId>();
-        public string Name => OwnerId.IsNull ? "" : ((DBDictionary)OwnerId.GetObject(OpenMode.ForRead)).NameAt(ObjectId);
-        public bool IsAnonymous => Name.StartsWith("*");
-        public void Append(ObjectId id) => ids.Add(id);
-        public void Append(ObjectIdCollection ids) { foreach (ObjectId id in ids) Append(id); }
         public void InsertAt(int index, ObjectId id) => ids.Insert(index, id);
-        public void Remove(ObjectId id) => ids.Remove(id);
-        public bool Has(Entity entity) => ids.Contains(entity.ObjectId);
         public ObjectId[] GetAllEntityIds() => ids.ToArray();
     }
 
@@ -161,22 +148,4 @@ namespace ZwSoft.ZwCAD.DatabaseServices
             set { if (!Layouts.Contains(value)) throw new Runtime.Exception(ErrorStatus.KeyNotFound, "eKeyNotFound: " + value); Db.currentLayout = Layouts.NameAt(Layouts.GetAt(value)); }
         }
     }
-}
-
-namespace ZwSoft.ZwCAD.DatabaseServices
-{
-    public static class SymbolUtilityServices
-    {
-        public static ObjectId GetBlockModelSpaceId(Database db) => ((BlockTable)db.BlockTableId.GetObject(OpenMode.ForRead))[BlockTableRecord.ModelSpace];
-    }
-}
-
-namespace ZwSoft.ZwCAD.DatabaseServices.Filters
-{
-    public abstract class Filter : DBObject { }
-}
-
-namespace ZwSoft.ZwCAD.LayerFilters
-{
-    public class LayerFilter { }
 }
