@@ -112,17 +112,15 @@ namespace ZwSoft.ZwCAD.Interop
         public ZcadMenuBar MenuBar { get; } = new ZcadMenuBar();
     }
 
-    public class ZcadMenuBar : IEnumerable
+    public class ZcadMenuBar
     {
         internal readonly List<ZcadPopupMenu> Menus = new List<ZcadPopupMenu>();
         public int Count => Menus.Count;
-        public IEnumerator GetEnumerator() => Menus.GetEnumerator();
     }
 
     public class ZcadMenuGroups : IEnumerable
     {
         readonly List<ZcadMenuGroup> groups = new List<ZcadMenuGroup>();
-        public ZcadMenuGroup Item(object index) => index is string name ? groups.First(g => g.Name == name) : groups[(int)index];
         public IEnumerator GetEnumerator() => groups.ToList().GetEnumerator();
 
         /// <summary>Reads the .cuix: its menu group's name, pop menus and their items with the macros they run.</summary>
@@ -168,7 +166,6 @@ namespace ZwSoft.ZwCAD.Interop
         readonly List<ZcadPopupMenuItem> items;
         internal ZcadPopupMenu(string name, IEnumerable<ZcadPopupMenuItem> items) { Name = name; this.items = items.ToList(); }
         public string Name { get; }
-        public int Count => items.Count;
         public IEnumerator GetEnumerator() => items.GetEnumerator();
         public bool OnMenuBar => MenuBar.Menus.Contains(this);
         static ZcadMenuBar MenuBar => ((ZcadApplication)ApplicationServices.Application.ZcadApplication).MenuBar;
