@@ -353,9 +353,10 @@ namespace BelreZo
             using (Transaction tr = Active.Document.TransactionManager.StartTransaction())
             {
                 var selIds = selRes.Value.GetObjectIds();
-                Polyline ls = resultpoly.ObjectId.GetObject(OpenMode.ForRead) as Polyline;
+                var picked = resultpoly.ObjectId.GetObject(OpenMode.ForRead);
+                Polyline ls = picked as Polyline;
                 // A picked Line is taken as the straight two-vertex polyline it is.
-                if (resultpoly.ObjectId.GetObject(OpenMode.ForRead) is Line line)
+                if (picked is Line line)
                 {
                     ls = new Polyline() { Elevation = line.StartPoint.Z };
                     ls.AddVertexAt(0, new Point2d(line.StartPoint.X, line.StartPoint.Y), 0, 0, 0);
