@@ -31,13 +31,13 @@ namespace BelreZo
             JigPromptPointOptions jigOpts = new JigPromptPointOptions("\nΣημείο τοποθέτησης του block: ");
             jigOpts.UserInputControls = (UserInputControls.Accept3dCoordinates | UserInputControls.UseBasePointElevation | UserInputControls.NullResponseAccepted);
             PromptPointResult pr = prompts.AcquirePoint(jigOpts);
-            if (pr.Value.IsEqualTo(this.dragPt))
-            {
-                return SamplerStatus.NoChange;
-            }
-            else if (pr.Status == PromptStatus.Cancel)
+            if (pr.Status == PromptStatus.Cancel)
             {
                 return SamplerStatus.Cancel;
+            }
+            else if (pr.Value.IsEqualTo(this.dragPt))
+            {
+                return SamplerStatus.NoChange;
             }
             else
             {

@@ -25,9 +25,10 @@ namespace BelreZo
                 //σημείο όπως θα πρέπει να εμφανίζεται
                 Point projectedPoint = new Point();
 
-                // X is the distance along the section from P0 to the foot of the perpendicular, so
-                // a point projecting 12.5 units from P0 is drawn at insertionPoint.X + 12.5.
-                projectedPoint.X = (insertionPoint.X + line.P0.Distance(projectedCoordinate));
+                // X is the signed distance along the section from P0 to the foot of the
+                // perpendicular, so a point projecting 12.5 units from P0 is drawn at
+                // insertionPoint.X + 12.5, and one whose foot lies 5 units before P0 at -5.
+                projectedPoint.X = (insertionPoint.X + line.ProjectionFactor(currentCoordinate) * line.Length);
                 // Elevations are drawn relative to projectionbase: with base 100 and elevation
                 // 103.2 the point sits 3.2 units above insertionPoint.Y.
                 projectedPoint.Y = insertionPoint.Y - projectionbase + currentPoint.BlockElevation;

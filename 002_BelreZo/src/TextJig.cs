@@ -71,15 +71,15 @@ namespace BelreZo
             JigPromptPointOptions jigOpts =  new JigPromptPointOptions("\nΣημείο τοποθέτησης του κειμένου: ");
             jigOpts.UserInputControls = (UserInputControls.Accept3dCoordinates |  UserInputControls.UseBasePointElevation |  UserInputControls.NullResponseAccepted);
             PromptPointResult pr = prompts.AcquirePoint(jigOpts);
-            // Returning NoChange for an unchanged point avoids redundant redraws while the cursor
-            // is still.
-            if (pr.Value.IsEqualTo(this.dragPt))
-            {
-                return SamplerStatus.NoChange;
-            }
-            else if (pr.Status == PromptStatus.Cancel)
+            if (pr.Status == PromptStatus.Cancel)
             {
                 return SamplerStatus.Cancel;
+            }
+            // Returning NoChange for an unchanged point avoids redundant redraws while the cursor
+            // is still.
+            else if (pr.Value.IsEqualTo(this.dragPt))
+            {
+                return SamplerStatus.NoChange;
             }
             else
             {

@@ -284,16 +284,17 @@ public class PointCommandsTests : IDisposable
     [Fact]
     public void ProjectPoints_DrawsThePointsAlongTheSectionAboveTheBase()
     {
-        Draw("1 10 5 103.2 tree", "2 40 -2 101 wall");
+        Draw("1 10 5 103.2 tree", "2 40 -2 101 wall", "3 -5 1 100 pole");
         var line = new Line(new Point3d(0, 0, 0), new Point3d(100, 0, 0));
         Active.AppendEntity(line);
         Cad.Input(line.Handle.ToString(), "ALL", "1000,500", "100");
 
         Run().ProjectPoints();
 
-        var drawn = Blocks().Where(b => b.Position.X >= 1000).OrderBy(b => b.Position.X).ToList();
-        Assert.Equal(new[] { new Point3d(1010, 503.2, 5), new Point3d(1040, 501, -2) }, drawn.Select(b => new Point3d(b.Position.X, Math.Round(b.Position.Y, 6), b.Position.Z)));
-        Assert.Equal(new[] { "1", "2" }, drawn.Select(b => Atts(b)["POINT_NAME"].TextString));
-        Assert.Equal((-2.0).ToString("F3"), Atts(drawn[1])["POINT_ELEVATION"].TextString);
+        // A point whose foot lies before the start of the section is drawn before the insertion point.
+        var drawn = Blocks().Where(b => b.Position.X >= 900).OrderBy(b => b.Position.X).ToList();
+        Assert.Equal(new[] { new Point3d(995, 500, 1), new Point3d(1010, 503.2, 5), new Point3d(1040, 501, -2) }, drawn.Select(b => new Point3d(b.Position.X, Math.Round(b.Position.Y, 6), b.Position.Z)));
+        Assert.Equal(new[] { "3", "1", "2" }, drawn.Select(b => Atts(b)["POINT_NAME"].TextString));
+        Assert.Equal((-2.0).ToString("F3"), Atts(drawn[2])["POINT_ELEVATION"].TextString);
     }
 }
