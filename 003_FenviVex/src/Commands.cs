@@ -110,9 +110,11 @@ namespace FenviVex
                     var plines = new List<Polyline>();
                     // The cast yields null for an object that is not a Polyline, but the selection
                     // filter allows only LWPOLYLINE.
-                    GetLines("Επιλέξτε τις polylines", "LWPOLYLINE").ForEach(f => plines.Add(f.GetObject(OpenMode.ForRead) as Polyline));
-                    if (plines != null)
+                    var ids = GetLines("Επιλέξτε τις polylines", "LWPOLYLINE");
+                    // GetLines returns null when the layer dialog or the selection is cancelled.
+                    if (ids != null)
                     {
+                        ids.ForEach(f => plines.Add(f.GetObject(OpenMode.ForRead) as Polyline));
                         plines.ForEach(x => Terrain.LabelContour(x, op, "", ""));
                     }
                     tr.Commit();
@@ -368,8 +370,10 @@ namespace FenviVex
             ipoints.Add(nPnt);
             var result = prepare.SamplePoints(ipoints, ilinestrings, nopoints, dem);
 
-            // The sampler is given one point and its first result is shown with three decimals. An
-            // empty result would throw here.
+            // The sampler is given one point and its first result is shown with three decimals. A
+            // point off the DEM gives an empty result and no height.
+            if (!result.Any())
+                return;
             Dwg.Active.Editor.WriteMessage(string.Format("\n Το υψόμετρο στο σημείο που ζητήσατε ισούται με : {0:F3}", result.FirstOrDefault().Z));
 
             Settings.Default.lastDem = dem;

@@ -364,9 +364,9 @@ namespace FenviVex
                 if (contourOptions.LabelContours)
                 {
                     // Only major contours are labelled unless minor labels are asked for. The
-                    // major test is the same exact modulo check WriteContours uses for layer
-                    // choice.
-                    polylines.Select(x => (Polyline)x.GetObject(ZwSoft.ZwCAD.DatabaseServices.OpenMode.ForRead)).Where(x => contourOptions.LabelMinorContours || (x.Elevation % contourOptions.IsoMajor) == 0).ToList().ForEach(x => LabelContour(x, contourOptions.ContourLabelOptions));
+                    // major test is the same multiple-of-IsoMajor check WriteContours uses for
+                    // layer choice.
+                    polylines.Select(x => (Polyline)x.GetObject(ZwSoft.ZwCAD.DatabaseServices.OpenMode.ForRead)).Where(x => contourOptions.LabelMinorContours || Math.Abs(Math.IEEERemainder(x.Elevation, contourOptions.IsoMajor)) < 1e-6).ToList().ForEach(x => LabelContour(x, contourOptions.ContourLabelOptions));
                 }
                 trans.Commit();
             }
@@ -599,9 +599,9 @@ namespace FenviVex
                 foreach (var countur in Contours)
                 {
                     var pline = writer.GetPolyline(countur);
-                    // A contour is major only when its elevation is an exact multiple of IsoMajor.
-                    // Floating-point leftovers such as 99.9999999 put it on the minor layer.
-                    if ((pline.Elevation % IsodiastasiMajor) == 0)
+                    // A contour is major when its elevation is a multiple of IsoMajor, within 1e-6 so
+                    // that floating-point leftovers such as 99.9999999 still count.
+                    if (Math.Abs(Math.IEEERemainder(pline.Elevation, IsodiastasiMajor)) < 1e-6)
                     {
                         pline.Layer = MajorContourLayer;
 

@@ -85,7 +85,8 @@ public class JobTests : IDisposable
     {
         var line = Pline("C", false, 0, 0, 100, 0);
         line.ForWrite().Elevation = 12.5;
-        Answer(Ok("cmbTerrain", 0, "chkLabelsOver", true, "txtScale", "1:200", "txtLabelDist", "0.25", "txtLabelHeight", "0.003", "txtIsoNumDigits", "1"), Layers());
+        var options = Ok("cmbTerrain", 0, "chkLabelsOver", true, "txtScale", "1:200", "txtLabelDist", "0.25", "txtLabelHeight", "0.003", "txtIsoNumDigits", "1");
+        Answer(options, Layers());
         Input(line.H());
         commands.LabelContours();
         var labels = All<DBText>("C");
@@ -93,6 +94,11 @@ public class JobTests : IDisposable
         Assert.Equal(2, All<Wipeout>("C").Count);
         using (var tr = Active.Database.TransactionManager.StartTransaction())
             Assert.Equal(2, ((DBDictionary)tr.GetObject(Active.Database.GroupDictionaryId, OpenMode.ForRead)).Count);
+        // A cancelled selection labels nothing.
+        Answer(options, Layers());
+        Input("ESC");
+        commands.LabelContours();
+        Assert.Equal(2, All<DBText>("C").Count);
     }
 
     [Fact]
@@ -223,6 +229,11 @@ public class JobTests : IDisposable
         Input("12,33", Dem);
         commands.ShowHeight();
         Assert.Contains("ισούται με : 107.000", output.ToString());
+        // A point off the DEM has no height to show.
+        output.GetStringBuilder().Clear();
+        Input("-50,-50", Dem);
+        commands.ShowHeight();
+        Assert.DoesNotContain("ισούται", output.ToString());
     }
 
     [Fact]
