@@ -67,9 +67,12 @@ Public Class TwKanavos
             Dim filterValue(0) As dbsrv.TypedValue
             filterValue(0) = New dbsrv.TypedValue(0, filterType)
             Dim SSFilter As New edInpt.SelectionFilter(filterValue)
-            Dim aiSelV() As dbsrv.ObjectId = oEditor.SelectWindow(New geom.Point3d(-50000, -50000, 0),
-                                                                  New geom.Point3d(50000, 50000, 0),
-                                                                  SSFilter).Value.GetObjectIds()
+            Dim selV = oEditor.SelectWindow(New geom.Point3d(-50000, -50000, 0),
+                                            New geom.Point3d(50000, 50000, 0),
+                                            SSFilter)
+            ' Without a viewport in the window there is nothing to build.
+            If selV.Status <> edInpt.PromptStatus.OK Then Exit Sub
+            Dim aiSelV() As dbsrv.ObjectId = selV.Value.GetObjectIds()
 
 
             For Each viewportId As dbsrv.ObjectId In aiSelV

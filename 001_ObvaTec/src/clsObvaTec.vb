@@ -262,6 +262,9 @@ Public Class clsObvaTec
                         tfwfile = imagefile.Substring(0, imagefile.Length - 3) & "bpw"
                     ElseIf imagefile.ToLower.EndsWith("png") = True Then
                         tfwfile = imagefile.Substring(0, imagefile.Length - 3) & "pgw"
+                    Else
+                        ' Any other extension, such as tiff or jpeg, gets a w appended: x.tiffw.
+                        tfwfile = imagefile & "w"
                     End If
 
                     ' FileClose with no argument closes every file opened with FileOpen, so file
@@ -500,9 +503,9 @@ Public Class clsObvaTec
             End Select
             If My.Settings.SetPin Then
                 ' The cp parameter takes latitude~longitude, so the transformed Y goes first.
-                Process.Start("http://maps.bing.com/?cp=" & c.Y & "~" & c.X & "&lvl=" & zoom & "&style=" & pts & "&rtp=pos." & c.Y & "_" & c.X)
+                Process.Start("http://maps.bing.com/?cp=" & c.Y.ToString(Globalization.CultureInfo.InvariantCulture) & "~" & c.X.ToString(Globalization.CultureInfo.InvariantCulture) & "&lvl=" & zoom & "&style=" & pts & "&rtp=pos." & c.Y.ToString(Globalization.CultureInfo.InvariantCulture) & "_" & c.X.ToString(Globalization.CultureInfo.InvariantCulture))
             Else
-                Process.Start("http://maps.bing.com/?cp=" & c.Y & "~" & c.X & "&lvl=" & zoom & "&style=" & pts)
+                Process.Start("http://maps.bing.com/?cp=" & c.Y.ToString(Globalization.CultureInfo.InvariantCulture) & "~" & c.X.ToString(Globalization.CultureInfo.InvariantCulture) & "&lvl=" & zoom & "&style=" & pts)
             End If
             My.Settings.Save()
         End If
@@ -523,6 +526,9 @@ Public Class clsObvaTec
             If fbd.ShowDialog = DialogResult.OK Then
                 My.Settings.lastpath = fbd.SelectedPath
                 My.Settings.Save()
+            Else
+                ' No folder to search in: the command ends.
+                Exit Sub
             End If
         End If
         Dim peo As New PromptEntityOptions(vbLf & String.Format("Επιλέξτε το text (enter για επιλογή φακέλου αναζήτησης):"))
@@ -689,6 +695,8 @@ Public Class clsObvaTec
             sr.Close()
 
             Dim ss = SelSetGetLayer("*", "TEXT")
+            ' No text in the drawing: nothing to replace.
+            If ss Is Nothing Then Exit Sub
             Dim ct As Integer
             Using trans = db.TransactionManager.StartTransaction()
                 For Each objid In ss.GetObjectIds
@@ -893,7 +901,7 @@ Public Class clsObvaTec
             ed.Document.SendStringToExecute(mylastcommand + " " + ChrW(27), False, False, True)
         End If
     End Sub
-    Private Sub md_CommandEnded(sender As Object, e As CommandEventArgs) Handles md.CommandEnded, md.CommandEnded
+    Private Sub md_CommandEnded(sender As Object, e As CommandEventArgs) Handles md.CommandEnded
         If e.GlobalCommandName = "3DPOLY" And my3dpoly1 = True And my3dpoly2 = True Then
             ed.Document.SendStringToExecute(mylastcommand + " " + ChrW(27), False, False, True)
         End If
@@ -901,8 +909,7 @@ Public Class clsObvaTec
 
     ''' <summary>
     ''' Back removes the last point and redraws. Picking a point adds it and ends the loop, keeping
-    ''' the polyline. Cancel erases the preview only when it has more than two points; with two
-    ''' points the preview is left in the drawing.
+    ''' the polyline. Cancel erases the preview, which is drawn from two points on.
     ''' </summary>
     Public Sub pd2()
         pois = New Point3dCollection
@@ -919,7 +926,7 @@ Public Class clsObvaTec
             ElseIf res.Status = PromptStatus.Cancel Then
                 Using lock = Application.DocumentManager.MdiActiveDocument.LockDocument
                     Using trans As Transaction = Application.DocumentManager.MdiActiveDocument.TransactionManager.StartTransaction()
-                        If pois.Count > 2 Then
+                        If pois.Count >= 2 Then
                             Dim l As Polyline = trans.GetObject(PolyId, OpenMode.ForWrite)
                             l.Erase(True)
                             PolyId = ObjectId.Null
@@ -953,7 +960,7 @@ Public Class clsObvaTec
             ElseIf res.Status = PromptStatus.Cancel Then
                 Using lock = Application.DocumentManager.MdiActiveDocument.LockDocument
                     Using trans As Transaction = Application.DocumentManager.MdiActiveDocument.TransactionManager.StartTransaction()
-                        If pois.Count > 2 Then
+                        If pois.Count >= 2 Then
                             Dim l As Polyline3d = trans.GetObject(PolyId, OpenMode.ForWrite)
                             l.Erase(True)
                             PolyId = ObjectId.Null

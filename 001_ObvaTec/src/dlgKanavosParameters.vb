@@ -39,8 +39,8 @@ Public Class dlgKanavosParameters
         textBoxes = {txbScale, txbTextBorderDistance, _
                      txbTextHeight, txbCrossSize, txbCrossDistance}
 
-        labels = {lblScale, lblCrossDistance, _
-                  lblTextHeight, lblTextBorderDistance, lblCrossSize}
+        labels = {lblScale, lblTextBorderDistance, _
+                  lblTextHeight, lblCrossSize, lblCrossDistance}
 
         If Not String.IsNullOrEmpty(userSettingValues) Then
             Dim values As String() = userSettingValues.Split(Delimeter.ToCharArray())
@@ -93,7 +93,7 @@ Public Class dlgKanavosParameters
     Private Function CheckNumericValues() As Boolean
         For index = 0 To textBoxes.Length - 1
             If Not IsNumeric(textBoxes(index).Text) Then
-                Dim message As String = "Μη αριθμητική τιμή"
+                Dim message As String = "Μη αριθμητική τιμή: {0}"
                 MsgBox(String.Format(message, labels(index).Text))
                 Return False
             End If
@@ -102,7 +102,7 @@ Public Class dlgKanavosParameters
     End Function
 
     Private Function CheckLegitValues() As Boolean
-        Dim message As String = "Μη έγκυρη τιμή"
+        Dim message As String = "Μη έγκυρη τιμή: {0}"
         ' Only scale, cross distance and text height must be positive. Border distance and cross
         ' size may be zero or negative.
         If String.IsNullOrEmpty(txbScale.Text) Or Convert.ToDouble(txbScale.Text) <= 0 Then
@@ -112,7 +112,7 @@ Public Class dlgKanavosParameters
             MsgBox(String.Format(message, lblCrossDistance.Text))
             Return False
         ElseIf String.IsNullOrEmpty(txbTextHeight.Text) Or Convert.ToDouble(txbTextHeight.Text) <= 0 Then
-            MsgBox(String.Format(message, lblCrossDistance.Text))
+            MsgBox(String.Format(message, lblTextHeight.Text))
             Return False
         End If
         Return True

@@ -27,9 +27,9 @@ Module modMaps
         Else
             viewContents = My.Settings.kmlView
         End If
-        viewContents = viewContents.Replace("[lat]", myY)
-        viewContents = viewContents.Replace("[lon]", myX)
-        viewContents = viewContents.Replace("[range]", fac)
+        viewContents = viewContents.Replace("[lat]", myY.ToString(Globalization.CultureInfo.InvariantCulture))
+        viewContents = viewContents.Replace("[lon]", myX.ToString(Globalization.CultureInfo.InvariantCulture))
+        viewContents = viewContents.Replace("[range]", fac.ToString(Globalization.CultureInfo.InvariantCulture))
 
         ' A GUID name keeps repeated calls from overwriting each other's file.
         Dim filename = IO.Path.Combine(IO.Path.GetTempPath, Guid.NewGuid.ToString & ".kml")
@@ -38,9 +38,9 @@ Module modMaps
         sw.Close()
         sw.Dispose()
 
-        ' Opens the file with the program registered for .kml.
+        ' Opens the file with the program registered for .kml; a failed launch is ignored.
         Try : Process.Start(filename)
-        Catch ex As ZwSoft.ZwCAD.Runtime.Exception
+        Catch ex As System.ComponentModel.Win32Exception
         End Try
 
     End Sub

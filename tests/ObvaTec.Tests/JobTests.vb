@@ -116,15 +116,19 @@ Public Class JobTests
     <Fact>
     Public Sub ExportTfwWritesTheWorldFileThatPlacedTheImage()
         Dim db = NewDrawing().Database
-        Dim png = JobTests.Png(Path.Combine(TempDir(), "a.png"), 8, 4, 0.5, 1000.25, 2001.75)
-        Dim before = File.ReadAllLines(Path.ChangeExtension(png, ".pgw")).Select(AddressOf Double.Parse).ToArray
-        Call New BelreZo.HelpingTools().ImageImport(png, True)
-        File.Delete(Path.ChangeExtension(png, ".pgw"))
         Dim cls As New clsObvaTec
-        Input(H(Space(db).OfType(Of RasterImage).Single))
-        Run(AddressOf cls.EXPORTTFW)
-        Dim after = File.ReadAllLines(Path.ChangeExtension(png, ".pgw")).Select(AddressOf Double.Parse).ToArray
-        Assert.Equal(before, after)
+        ' A png's world file is x.pgw; an extension outside the known ones, as jpeg, gets x.jpegw.
+        For Each name In {"a.png", "b.jpeg"}
+            Dim img = JobTests.Png(Path.Combine(TempDir(), name), 8, 4, 0.5, 1000.25, 2001.75)
+            Dim world = If(name = "a.png", Path.ChangeExtension(img, ".pgw"), img & "w")
+            If Not File.Exists(world) Then File.Move(Path.ChangeExtension(img, ".pgw"), world)
+            Dim before = File.ReadAllLines(world).Select(AddressOf Double.Parse).ToArray
+            Call New BelreZo.HelpingTools().ImageImport(img, True)
+            File.Delete(world)
+            Input(H(Space(db).OfType(Of RasterImage).Last))
+            Run(AddressOf cls.EXPORTTFW)
+            Assert.Equal(before, File.ReadAllLines(world).Select(AddressOf Double.Parse).ToArray)
+        Next
         Input(H(Add(db, New Line(Point3d.Origin, New Point3d(1, 1, 0)))))
         Assert.Contains("δεν είναι raster image", Run(AddressOf cls.EXPORTTFW))
     End Sub
@@ -204,6 +208,13 @@ Public Class JobTests
         S.Default.lastpath = dir
         Dim t1 = Add(db, New DBText With {.TextString = "K12"}), t2 = Add(db, New DBText With {.TextString = "K99"})
         Dim cls As New clsObvaTec
+        ' Without a search folder, cancelling its dialog ends the command.
+        S.Default.lastpath = ""
+        Answer(Click("Cancel"))
+        Input(H(t1))
+        Run(AddressOf cls.DISPLAYFILEBYNAME)
+        Assert.Equal("", S.Default.lastpath)
+        S.Default.lastpath = dir
         Answer(Click("OK"))
         Input(H(t1))
         Run(AddressOf cls.DISPLAYFILEBYNAME)
@@ -251,7 +262,14 @@ Public Class JobTests
         S.Default.SetPin = True
         Dim before = Directory.GetFiles(Path.GetTempPath, "*.kml")
         Input("476000,4202000")
-        Assert.Throws(Of Win32Exception)(Sub() Run(AddressOf cls.TwSetGEPoint))
+        ' Written the same in a culture with a decimal comma; the failed launch is ignored.
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("el-GR")
+        Try
+            Run(AddressOf cls.TwSetGEPoint)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
         Dim kml = File.ReadAllText(Directory.GetFiles(Path.GetTempPath, "*.kml").Except(before).Single)
         Assert.Matches("<longitude>23\.72846\d*</longitude>", kml)
         Assert.Matches("<latitude>37\.96789\d*</latitude>", kml)
@@ -283,6 +301,10 @@ Public Class JobTests
         Answer(FileName(txt))
         Run(AddressOf cls.ReplaceString)
         Assert.Equal({"OT-new", "K7"}, {t1.TextString, t2.TextString})
+        ' A drawing without texts has nothing to replace.
+        NewDrawing()
+        Answer(FileName(txt))
+        Run(AddressOf cls.ReplaceString)
     End Sub
 
     Private Shared Sub Nodes(db As Database)
@@ -330,7 +352,7 @@ Public Class JobTests
                    d.btnOK.PerformClick()
                End Sub)
         Run(AddressOf cls.TwModelKanavos)
-        Assert.Equal("Μη αριθμητική τιμή", Messages.Single)
+        Assert.Equal("Μη αριθμητική τιμή: Κλίμακα", Messages.Single)
         Dim r = Space(db).OfType(Of BlockReference).Single
         Assert.Equal(New Point3d(1000, 2000, 0), r.Position)
         Dim btr As BlockTableRecord = r.BlockTableRecord.GetObject(OpenMode.ForRead)
@@ -344,6 +366,9 @@ Public Class JobTests
     Public Sub ViewportKanavosPutsAGridInEachViewport()
         Dim doc = NewDrawing(), db = doc.Database
         LayoutManager.Current.CurrentLayout = "Layout1"
+        ' A layout without viewports gets nothing.
+        Call New TwKanavos(doc).ViewportKanavos()
+        Assert.Empty(Space(db))
         Add(db, New Viewport With {.CenterPoint = New Point3d(150, 100, 0), .Width = 200, .Height = 100, .ViewCenter = New Point2d(1100, 2100), .ViewHeight = 500})
         Call New TwKanavos(doc).ViewportKanavos()
         Dim r = Space(db).OfType(Of BlockReference).Single

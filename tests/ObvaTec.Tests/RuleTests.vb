@@ -61,7 +61,7 @@ Public Class RuleTests
         Assert.Equal(TwKanavos.KanavosDirection.VerticallyToBoundary, d.Direction)
         d = Ok("", "txbScale", "1000", "txbTextHeight", "2", "txbCrossDistance", "50")
         Assert.Equal("1000;0;2;0;50;parallel", d.UserNewSettingValues)
-        For Each bad In {({"txbCrossSize", "x"}, "Μη αριθμητική τιμή"), ({"txbScale", "0"}, "Μη έγκυρη τιμή"), ({"txbCrossDistance", "-5"}, "Μη έγκυρη τιμή")}
+        For Each bad In {({"txbCrossSize", "x"}, "Μη αριθμητική τιμή: Πλάτος σταυρών (mm)"), ({"txbScale", "0"}, "Μη έγκυρη τιμή: Κλίμακα"), ({"txbCrossDistance", "-5"}, "Μη έγκυρη τιμή: Διάστημα μεταξύ σταυρών (mm)")}
             d = Ok("500;2;2.5;5;100;parallel", bad.Item1)
             Assert.Equal(bad.Item2, Messages.Single)
             Assert.True(d.Visible)
