@@ -501,11 +501,13 @@ Public Class clsObvaTec
                 Case "Bird"
                     pts = "o"
             End Select
+            ' Invariant numbers, so the address reads the same in every culture.
+            Dim lat = c.Y.ToString(Globalization.CultureInfo.InvariantCulture), lon = c.X.ToString(Globalization.CultureInfo.InvariantCulture)
             If My.Settings.SetPin Then
                 ' The cp parameter takes latitude~longitude, so the transformed Y goes first.
-                Process.Start("http://maps.bing.com/?cp=" & c.Y.ToString(Globalization.CultureInfo.InvariantCulture) & "~" & c.X.ToString(Globalization.CultureInfo.InvariantCulture) & "&lvl=" & zoom & "&style=" & pts & "&rtp=pos." & c.Y.ToString(Globalization.CultureInfo.InvariantCulture) & "_" & c.X.ToString(Globalization.CultureInfo.InvariantCulture))
+                Process.Start("http://maps.bing.com/?cp=" & lat & "~" & lon & "&lvl=" & zoom & "&style=" & pts & "&rtp=pos." & lat & "_" & lon)
             Else
-                Process.Start("http://maps.bing.com/?cp=" & c.Y.ToString(Globalization.CultureInfo.InvariantCulture) & "~" & c.X.ToString(Globalization.CultureInfo.InvariantCulture) & "&lvl=" & zoom & "&style=" & pts)
+                Process.Start("http://maps.bing.com/?cp=" & lat & "~" & lon & "&lvl=" & zoom & "&style=" & pts)
             End If
             My.Settings.Save()
         End If

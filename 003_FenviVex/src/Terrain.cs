@@ -363,10 +363,9 @@ namespace FenviVex
                 var polylines=WriteContours(contours.SelectMany(x => x), contourOptions, progressMessage);
                 if (contourOptions.LabelContours)
                 {
-                    // Only major contours are labelled unless minor labels are asked for. The
-                    // major test is the same multiple-of-IsoMajor check WriteContours uses for
-                    // layer choice.
-                    polylines.Select(x => (Polyline)x.GetObject(ZwSoft.ZwCAD.DatabaseServices.OpenMode.ForRead)).Where(x => contourOptions.LabelMinorContours || Math.Abs(Math.IEEERemainder(x.Elevation, contourOptions.IsoMajor)) < 1e-6).ToList().ForEach(x => LabelContour(x, contourOptions.ContourLabelOptions));
+                    // Only major contours are labelled unless minor labels are asked for: those
+                    // WriteContours put on the major layer.
+                    polylines.Select(x => (Polyline)x.GetObject(ZwSoft.ZwCAD.DatabaseServices.OpenMode.ForRead)).Where(x => contourOptions.LabelMinorContours || x.Layer == MajorContourLayer).ToList().ForEach(x => LabelContour(x, contourOptions.ContourLabelOptions));
                 }
                 trans.Commit();
             }
