@@ -136,11 +136,10 @@ Public Class TwKanavos
         Dim dReader As New Sydevex.Maps.Dwg.DwgToGeom
         Dim boundaryGeom As NetTopologySuite.Geometries.Polygon
         Using objTrans As dbsrv.Transaction = db.TransactionManager.StartTransaction()
-            Dim obr As dbsrv.Curve = boundary
-            Dim line = dReader.GetGeometry(obr)
+            Dim line = dReader.GetGeometry(boundary)
             Dim coords = line.Coordinates.ToList()
             ' A LinearRing must end on its first coordinate, so an open outline is closed here.
-            If Not coords.First().Equals2D(coords.Last()) Then coords.Add(DirectCast(coords.First().Copy(), NetTopologySuite.Geometries.Coordinate))
+            If Not coords.First().Equals2D(coords.Last()) Then coords.Add(coords.First().Copy())
             boundaryGeom = New NetTopologySuite.Geometries.Polygon(New NetTopologySuite.Geometries.LinearRing(coords.ToArray()))
             objTrans.Commit()
         End Using
@@ -321,7 +320,6 @@ Public Class TwKanavos
 
                 dist += gridDist
             Loop
-            Dim moveVector = New geom.Matrix3dBuilder()
             ' Moves every entity so the extents' minimum lands on the block origin. This includes
             ' the cloned boundary.
             Dim m As geom.Matrix3d = geom.Matrix3d.Displacement(New geom.Vector3d(-ext.MinPoint.X,

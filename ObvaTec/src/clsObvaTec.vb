@@ -137,10 +137,10 @@ Public Class clsObvaTec
                 Using t = db.TransactionManager.StartTransaction
                     Dim bound As Polyline = per.ObjectId.GetObject(OpenMode.ForRead)
                     Dim d As New Sydevex.Maps.Dwg.DwgToGeom
-                    Dim boundrr As Geometry = d.GetGeometry(bound)
+                    Dim boundaryGeometry As Geometry = d.GetGeometry(bound)
                     ' A closed polyline becomes a polygon, so Intersects tests its area. An open
                     ' one stays a line, so only images that cross the line itself are inserted.
-                    If boundrr.Coordinates.First.Equals(boundrr.Coordinates.Last) Then boundrr = d.GeometryFactory.CreatePolygon(d.GeometryFactory.CreateLinearRing(boundrr.Coordinates))
+                    If boundaryGeometry.Coordinates.First.Equals(boundaryGeometry.Coordinates.Last) Then boundaryGeometry = d.GeometryFactory.CreatePolygon(d.GeometryFactory.CreateLinearRing(boundaryGeometry.Coordinates))
                     Dim patterns = {"jpg", "ecw", "jp2", "tif", "bmp", "png"}
                     Dim files As New List(Of String)
                     For Each imp In dlg.ImagePaths.Where(Function(x) x.Enabled And Directory.Exists(x.Path))
@@ -150,7 +150,7 @@ Public Class clsObvaTec
                             files.AddRange(Directory.GetFiles(imp.Path, "*." & pattern, If(imp.SearchInSubdirectories, SearchOption.AllDirectories, SearchOption.TopDirectoryOnly)))
                         Next
                     Next
-                    Dim imungrid = boundrr.EnvelopeInternal
+                    Dim boundaryEnvelope = boundaryGeometry.EnvelopeInternal
                     ' Name-pattern mode computes each tile's extent from its file name instead of
                     ' reading every file. The X and Y runs in the pattern text mark where the
                     ' digits sit in the name. Every tile is assumed to have the same width and
@@ -158,10 +158,10 @@ Public Class clsObvaTec
                     If dlg.chkNamePattern.Checked Then
                         Dim one = files.FirstOrDefault
                         Dim oneenv As Envelope = GdalUtil.FromGdalDataset(one)
-                        Dim resizeSymbol As Integer = dlg.cmbPattern.Text.IndexOf("X")
-                        Dim resizeSymbol2 As Integer = dlg.cmbPattern.Text.LastIndexOf("X")
-                        Dim resizeSymbol3 As Integer = dlg.cmbPattern.Text.IndexOf("Y")
-                        Dim resizeSymbol4 As Integer = dlg.cmbPattern.Text.LastIndexOf("Y")
+                        Dim xStart As Integer = dlg.cmbPattern.Text.IndexOf("X")
+                        Dim xEnd As Integer = dlg.cmbPattern.Text.LastIndexOf("X")
+                        Dim yStart As Integer = dlg.cmbPattern.Text.IndexOf("Y")
+                        Dim yEnd As Integer = dlg.cmbPattern.Text.LastIndexOf("Y")
                         Dim filevalue As String = Path.GetFileNameWithoutExtension(one)
                         Dim lenfactorx As Integer = 0
                         Dim lenfactory As Integer = 0
@@ -170,13 +170,13 @@ Public Class clsObvaTec
                             ' file name into the real coordinate. For example, MinX 452000 with
                             ' name digits "452" gives 452000/452 = 1000, log10 = 3, factor 1000.
                             ' If parsing fails the factor stays 0.
-                            lenfactorx = 10 ^ Math.Round(Math.Log10(oneenv.MinX / CDbl(filevalue.Substring(resizeSymbol, (resizeSymbol2 - resizeSymbol) + 1))), 0)
+                            lenfactorx = 10 ^ Math.Round(Math.Log10(oneenv.MinX / CDbl(filevalue.Substring(xStart, (xEnd - xStart) + 1))), 0)
 
                         Catch
 
                         End Try
                         Try
-                            lenfactory = 10 ^ Math.Round(Math.Log10(oneenv.MinY / CDbl(filevalue.Substring(resizeSymbol3, (resizeSymbol4 - resizeSymbol3) + 1))), 0)
+                            lenfactory = 10 ^ Math.Round(Math.Log10(oneenv.MinY / CDbl(filevalue.Substring(yStart, (yEnd - yStart) + 1))), 0)
                         Catch
 
                         End Try
@@ -191,12 +191,12 @@ Public Class clsObvaTec
                             ' real extent.
                             Dim tupleenvelope = files.Select(Function(x)
                                                                  Dim fname As String = Path.GetFileNameWithoutExtension(x)
-                                                                 Dim minx As Double = lenfactorx * CDbl(fname.Substring(resizeSymbol, (resizeSymbol2 - resizeSymbol) + 1))
-                                                                 Dim miny As Double = lenfactory * CDbl(fname.Substring(resizeSymbol3, (resizeSymbol4 - resizeSymbol3) + 1))
+                                                                 Dim minx As Double = lenfactorx * CDbl(fname.Substring(xStart, (xEnd - xStart) + 1))
+                                                                 Dim miny As Double = lenfactory * CDbl(fname.Substring(yStart, (yEnd - yStart) + 1))
                                                                  Dim maxx As Double = minx + oneenv.Width
                                                                  Dim maxy As Double = miny + oneenv.Height
                                                                  Return New Tuple(Of String, Envelope)(x, New Envelope(minx, maxx, miny, maxy))
-                                                             End Function).Where(Function(x) x.Item2.Intersects(imungrid))
+                                                             End Function).Where(Function(x) x.Item2.Intersects(boundaryEnvelope))
 
                             files = (From x In tupleenvelope Select x.Item1).ToList
                         Else
@@ -213,7 +213,7 @@ Public Class clsObvaTec
                     For Each f In files
                         Dim genv As Envelope = GdalUtil.FromGdalDataset(f)
                         Dim rectfoundpolygon As Geometry = New Polygon(New LinearRing(New Coordinate() {New Coordinate(genv.MinX, genv.MinY), New Coordinate(genv.MinX, genv.MaxY), New Coordinate(genv.MaxX, genv.MaxY), New Coordinate(genv.MaxX, genv.MinY), New Coordinate(genv.MinX, genv.MinY)}))
-                        If boundrr.Intersects(rectfoundpolygon) Then
+                        If boundaryGeometry.Intersects(rectfoundpolygon) Then
                             ht.ImageImport(f, True)
                             countimages += 1
                         End If
@@ -318,8 +318,7 @@ Public Class clsObvaTec
                     If en.Linetype = "ByLayer" Then
                         en.Linetype = ltr.Name
                     End If
-                    ' Lineweight -1 is ByLayer.
-                    If en.LineWeight = -1 Then
+                    If en.LineWeight = LineWeight.ByLayer Then
                         en.LineWeight = lr.LineWeight
                     End If
                     ' This must come after the property copies, which read the layer the entity
@@ -339,7 +338,7 @@ Public Class clsObvaTec
         Dim db As Database = Application.DocumentManager.MdiActiveDocument.Database
         Dim ed As Editor = Application.DocumentManager.MdiActiveDocument.Editor
 
-        Dim all As String = "Layer" & Chr(9) + "Color" & Chr(9) + "Linetype" & Chr(9) + "Lineweight" & Chr(9) + "Elevation/Z" & Chr(9) + "Object types / counts" & Chr(13) & Chr(10)
+        Dim all As String = "Layer" & vbTab & "Color" & vbTab & "Linetype" & vbTab & "Lineweight" & vbTab & "Elevation/Z" & vbTab & "Object types / counts" & vbCrLf
 
         UnlockUnfreezeLayer("*")
         Using trans = db.TransactionManager.StartTransaction
@@ -351,26 +350,26 @@ Public Class clsObvaTec
                 Dim layer As LayerTableRecord = idlayer.GetObject(OpenMode.ForRead)
                 Dim ss As SelectionSet = SelSetGetLayer(layer.Name, "*")
                 ' A SortedList, so object types appear in alphabetical order within each row.
-                Dim soty As New SortedList(Of String, Long)
+                Dim typeCounts As New SortedList(Of String, Long)
                 Dim colorValue As String = "ByLayer"
                 Dim linetype As String = "ByLayer"
                 Dim lineweightValue As String = "ByLayer"
                 Dim elevation As String = "0"
                 If ss IsNot Nothing Then
-                    Dim imunges() = ss.GetObjectIds
-                    For Each idobj In imunges
+                    Dim ids() = ss.GetObjectIds
+                    For Each idobj In ids
                         Dim obj As Entity = idobj.GetObject(OpenMode.ForRead)
-                        If soty.ContainsKey(TypeName(obj)) Then
-                            soty(TypeName(obj)) += 1
+                        If typeCounts.ContainsKey(TypeName(obj)) Then
+                            typeCounts(TypeName(obj)) += 1
                         Else
-                            soty.Add(TypeName(obj), 1)
+                            typeCounts.Add(TypeName(obj), 1)
                         End If
                         ' A column shows *VARIES* as soon as any one entity on the layer overrides
                         ' the ByLayer value. Elevation is checked only for the five types listed
                         ' below.
                         If obj.Color <> ColorByLayerORIGINAL Then colorValue = "*VARIES*"
                         If obj.Linetype <> "ByLayer" Then linetype = "*VARIES*"
-                        If obj.LineWeight <> -1 Then lineweightValue = "*VARIES*"
+                        If obj.LineWeight <> LineWeight.ByLayer Then lineweightValue = "*VARIES*"
                         Select Case TypeName(obj)
                             Case "Polyline"
                                 If TryCast(obj, Polyline).Elevation <> 0.0 Then elevation = "*VARIES*"
@@ -389,8 +388,8 @@ Public Class clsObvaTec
                 ' commit below keeps those erasures.
                 ss = SelSetGetLayer(layer.Name, "TEXT")
                 If ss IsNot Nothing Then
-                    Dim imunges() = ss.GetObjectIds
-                    For Each idobj In imunges
+                    Dim ids() = ss.GetObjectIds
+                    For Each idobj In ids
                         Dim obj As DBText = trans.GetObject(idobj, OpenMode.ForWrite)
                         If obj.TextString = "" Then obj.Erase(True)
 
@@ -399,8 +398,8 @@ Public Class clsObvaTec
 
                 all += layer.Name & vbTab & colorValue & vbTab & linetype & vbTab & lineweightValue & vbTab & elevation
 
-                For idx As Long = 0 To soty.Count - 1
-                    all += vbTab & soty.Keys(idx) & ":" & soty.Values(idx)
+                For idx As Long = 0 To typeCounts.Count - 1
+                    all += vbTab & typeCounts.Keys(idx) & ":" & typeCounts.Values(idx)
                 Next
 
                 all += vbCrLf
@@ -418,7 +417,7 @@ Public Class clsObvaTec
     Public Sub ChangeImageLocation()
         Dim db As Database = Application.DocumentManager.MdiActiveDocument.Database
         Dim ed As Editor = Application.DocumentManager.MdiActiveDocument.Editor
-        Dim ImrasterList As New List(Of fImage)
+        Dim imageDefs As New List(Of fImage)
         Using acTrans As Transaction = db.TransactionManager.StartTransaction()
             Dim cdid As ObjectId = Nothing
             ' Handseed is the next handle to be issued, so this visits every handle the drawing
@@ -428,10 +427,10 @@ Public Class clsObvaTec
                 If cdid <> ObjectId.Null And Not cdid.IsErased Then
                     If cdid.ObjectClass.Name = "AcDbRasterImageDef" Then
                         ' Keeps each image definition once in the list.
-                        If Not ImrasterList.Any(Function(x) x.ObjectId = cdid) Then
+                        If Not imageDefs.Any(Function(x) x.ObjectId = cdid) Then
                             Dim rid As RasterImageDef = cdid.GetObject(OpenMode.ForRead)
 
-                            ImrasterList.Add(New fImage(rid))
+                            imageDefs.Add(New fImage(rid))
                         End If
                     End If
                 End If
@@ -439,7 +438,7 @@ Public Class clsObvaTec
             acTrans.Commit()
         End Using
 
-        Dim dlg As New frmChangeImageLocation(ImrasterList)
+        Dim dlg As New frmChangeImageLocation(imageDefs)
         If Application.ShowModalDialog(dlg) = DialogResult.OK Then
 
             Using acTrans As Transaction = db.TransactionManager.StartTransaction()
@@ -449,7 +448,7 @@ Public Class clsObvaTec
                 For Each row As DataGridViewRow In dlg.dgvImages.Rows
                     Dim f As fImage = row.DataBoundItem
                     If f.IsModified Then
-                        Dim rid As RasterImageDef = CType(row.DataBoundItem, fImage).ObjectId.GetObject(OpenMode.ForRead)
+                        Dim rid As RasterImageDef = f.ObjectId.GetObject(OpenMode.ForRead)
                         rid.UpgradeOpen()
                         ' A modified row with an empty new path keeps its old source and is only
                         ' reloaded.
@@ -580,12 +579,12 @@ Public Class clsObvaTec
 
             Dim dbpoint As Point3d = ppr.Value
             UnlockUnfreezeLayer(layerschema)
-            Dim selim As SelectionSet = SelSetGetLayer(layerschema, "LWPOLYLINE,TEXT")
-            If selim Is Nothing = False Then
+            Dim ss As SelectionSet = SelSetGetLayer(layerschema, "LWPOLYLINE,TEXT")
+            If ss Is Nothing = False Then
                 Using trans = db.TransactionManager.StartTransaction
                     Dim selectedpoly As Polyline
-                    Dim ims() = selim.GetObjectIds
-                    For Each idobj In ims
+                    Dim ids() = ss.GetObjectIds
+                    For Each idobj In ids
                         If idobj.ObjectClass.Name = "AcDbPolyline" Then
                             Dim poly As Polyline = idobj.GetObject(OpenMode.ForRead)
                             If (poly.GeometricExtents.MinPoint.X <= dbpoint.X) Then
@@ -606,7 +605,7 @@ Public Class clsObvaTec
                     Dim selectedtext As String
                     If selectedpoly Is Nothing = False Then
 
-                        For Each idobj As ObjectId In selim.GetObjectIds
+                        For Each idobj As ObjectId In ss.GetObjectIds
                             If idobj.ObjectClass.Name = "AcDbText" Then
                                 Dim entext As DBText = idobj.GetObject(OpenMode.ForRead)
                                 If selectedpoly.GeometricExtents.MinPoint.X <= entext.Position.X Then
@@ -625,12 +624,11 @@ Public Class clsObvaTec
 
 
                     End If
-                    Dim doc As Document = Application.DocumentManager.MdiActiveDocument
                     If Not String.IsNullOrEmpty(selectedtext) Then
-                        Dim kros As String = IO.Path.Combine(Path.GetDirectoryName(db.Filename), "KROKI")
-                        If Directory.Exists(kros) Then
-                            Dim files() = Directory.GetFiles(kros, String.Format("*{0}*.pdf", selectedtext))
-                            Dim jpg() = Directory.GetFiles(kros, String.Format("*{0}*.jpg", selectedtext))
+                        Dim krokiFolder As String = IO.Path.Combine(Path.GetDirectoryName(db.Filename), "KROKI")
+                        If Directory.Exists(krokiFolder) Then
+                            Dim files() = Directory.GetFiles(krokiFolder, String.Format("*{0}*.pdf", selectedtext))
+                            Dim jpg() = Directory.GetFiles(krokiFolder, String.Format("*{0}*.jpg", selectedtext))
                             For Each fi In jpg
                                 Process.Start(fi)
                             Next
@@ -725,23 +723,23 @@ Public Class clsObvaTec
             Dim pemline As New PromptEntityOptions("Επιλέξτε την polyline")
             pemline.SetRejectMessage("Δεν επιλάξατε polyline")
             pemline.AddAllowedClass(GetType(Polyline), True)
-            Dim perslca As PromptEntityResult = ed.GetEntity(pemline)
-            If perslca.Status <> PromptStatus.OK Then ed.WriteMessage(vbCrLf & String.Format("Δεν επιλέξατε polyline")) : Exit Sub
+            Dim per As PromptEntityResult = ed.GetEntity(pemline)
+            If per.Status <> PromptStatus.OK Then ed.WriteMessage(vbCrLf & String.Format("Δεν επιλέξατε polyline")) : Exit Sub
 
             Dim dialog As New dlgKanavosParameters(My.Settings.KanavosParameters)
 
             If dialog.ShowDialog = DialogResult.OK Then
-                Dim poly As Polyline = perslca.ObjectId.GetObject(OpenMode.ForRead)
+                Dim poly As Polyline = per.ObjectId.GetObject(OpenMode.ForRead)
 
                 Dim kano As New TwKanavos(Application.DocumentManager.MdiActiveDocument)
                 Dim blockid = kano.Kanavos(poly, dialog.MapScale, dialog.TextBorderDistance, dialog.TextHeight, dialog.CrossSize, dialog.CrossDistance, dialog.Direction)
 
-                Dim blockrAfid As BlockTable = db.BlockTableId.GetObject(OpenMode.ForRead)
-                Dim modelidr As BlockTableRecord = trans.GetObject(blockrAfid(BlockTableRecord.ModelSpace), OpenMode.ForWrite, False)
+                Dim bt As BlockTable = db.BlockTableId.GetObject(OpenMode.ForRead)
+                Dim btr As BlockTableRecord = trans.GetObject(bt(BlockTableRecord.ModelSpace), OpenMode.ForWrite, False)
                 ' The generated block is inserted at the minimum corner of the polyline's extents.
                 Dim blkref As BlockReference = New BlockReference(New Point3d(0, 0, 0), blockid) With {.Position = poly.GeometricExtents.MinPoint}
 
-                modelidr.AppendEntity(blkref)
+                btr.AppendEntity(blkref)
                 trans.AddNewlyCreatedDBObject(blkref, True)
 
                 My.Settings.KanavosParameters = dialog.UserNewSettingValues
@@ -779,7 +777,6 @@ Public Class clsObvaTec
         Dim pt As Point3d = e.Context.ObjectSnappedPoint
         If pt.DistanceTo(Point3d.Origin) = 0 Then Return
         If Not pois.Contains(pt) AndAlso (e.Context.History And PointHistory.ObjectSnapped) <> 0 Then
-            Dim doc = Application.DocumentManager.MdiActiveDocument
             pois.Add(pt)
 
             If isDrawing3 Then

@@ -122,7 +122,7 @@ Public Class dlgKanavosParameters
     ''' Runs on every close, Cancel included. Settings are saved only when non-empty, and any error
     ''' is ignored so closing never fails.
     ''' </summary>
-    Private Sub frmKanavosParameters_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
+    Private Sub dlgKanavosParameters_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
         Try
 
             ' Save current user setting values.

@@ -24,7 +24,7 @@ Public Class frmImagePathDb
         BindingSource1.DataSource = ImagePaths
 
     End Sub
-    Private Sub DataGridView1_CellContentDoubleClick(sender As Object, e As DataGridViewCellEventArgs) _
+    Private Sub DataGridView1_CellClick(sender As Object, e As DataGridViewCellEventArgs) _
         Handles DataGridView1.CellClick
         ' Column 1 is the "..." button column, and a negative RowIndex means the header was
         ' clicked.

@@ -156,10 +156,6 @@ namespace ZwSoft.ZwCAD.Geometry
         internal double RotationAngle { get { var x = this * Vector3d.XAxis; return Math.Atan2(x.Y, x.X); } }
     }
 
-    public class Matrix3dBuilder
-    {
-    }
-
     public class Point3dCollection : Collection<Point3d>
     {
         public Point3dCollection() { }
