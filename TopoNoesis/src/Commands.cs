@@ -21,8 +21,7 @@ namespace TopoNoesis
         {
             string strSrcName = "TopoNoesis.pdf";
             if (!Locker.CheckLicense(Product.TopoNoesis)) { return; }
-            var strLibraryFileName = "";
-            strLibraryFileName = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location), @"..\", "Help", strSrcName);
+            var strLibraryFileName = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location), @"..\", "Help", strSrcName);
             if (System.IO.File.Exists(strLibraryFileName))
             {
                 System.Diagnostics.Process.Start(strLibraryFileName);
@@ -313,7 +312,7 @@ namespace TopoNoesis
         }
 
         [CommandMethod("TN_SetBMPoint")]
-        public void ML()
+        public void SetBMPoint()
         {
             ObvaTecCommands(Product.TopoNoesisPro)?.TwSetBMPoint();
         }
@@ -343,7 +342,7 @@ namespace TopoNoesis
         }
 
         [CommandMethod("TN_SetGEPoint")]
-        public void GL()
+        public void SetGEPoint()
         {
             ObvaTecCommands(Product.TopoNoesis)?.TwSetGEPoint();
         }
