@@ -587,7 +587,7 @@ namespace FenviVex
             {
                 var config = new ExternalProcessDriver.PConfigForSampleSection()
                 {
-                    LStrings = lstrings.Cast<LineString>().ToList(),
+                    LStrings = lstrings,
                     Filename = dem,
                     MethodName = "GetSampleSection",
                     ProcessFile = file

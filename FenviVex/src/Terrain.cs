@@ -168,7 +168,7 @@ namespace FenviVex
             Dictionary<LinearRing, List<LinearRing>> polys = new Dictionary<LinearRing, List<LinearRing>>();
             // Area comes from a temporary polygon because a ring's own area is taken as a line's,
             // which is zero.
-            rings = new List<LinearRing>(rings).OrderByDescending(r => new Polygon((LinearRing)r).Area).ToArray();
+            rings = new List<LinearRing>(rings).OrderByDescending(r => new Polygon(r).Area).ToArray();
             foreach (var hole in rings)
             {
                 bool added = false;
@@ -177,7 +177,7 @@ namespace FenviVex
                     // A ring inside an earlier outer ring becomes its hole. Only outer rings are
                     // keys, so a ring inside a hole still becomes a hole of that outer ring, not a
                     // new island.
-                    if (new Polygon((LinearRing)poly).Contains(hole))
+                    if (new Polygon(poly).Contains(hole))
                     {
                         polys[poly].Add(hole);
                         added = true;
@@ -424,8 +424,7 @@ namespace FenviVex
                     // upside down. A vertical tangent gives ±infinity and so ±90 degrees.
                     double angle = Math.Atan(deriv.Y / deriv.X);
 
-                    var layer = pline.Layer;
-                    layer = string.IsNullOrEmpty(labellayer) ? pline.Layer : labellayer;
+                    var layer = string.IsNullOrEmpty(labellayer) ? pline.Layer : labellayer;
                     DBText label = new DBText
                     {
                         TextString = pline.Elevation.ToString("F" + numDigits),

@@ -19,7 +19,7 @@ namespace FenviVex.PrepareData
             lineIntersector.PrecisionModel = pm;
 
             var segments = GetSegments(lineStrings).ToArray();
-            var quadtree = GetQuadree(segments);
+            var quadtree = GetQuadtree(segments);
             var intersections = new List<Coordinate>();
             foreach (LineSegment segment in segments)
             {
@@ -77,7 +77,7 @@ namespace FenviVex.PrepareData
             {
                 // The quadtree is rebuilt for every point. A zero-size envelope returns segments
                 // whose envelopes contain the point.
-                var quad = GetQuadree(segments).Query(new Envelope(point,point));
+                var quad = GetQuadtree(segments).Query(new Envelope(point,point));
 
                 // The 0.05 tolerance is in coordinate units. A point that is a segment's own end
                 // vertex is never flagged.
@@ -198,7 +198,7 @@ namespace FenviVex.PrepareData
                     Filename = fname,
                     Points = points,
                     ExcludePoints = ExcludePoints ?? new List<Coordinate>(),
-                    LStrings = lineStrings == null ? new List<LineString>() : lineStrings.Cast<LineString>().ToList(),
+                    LStrings = lineStrings ?? new List<LineString>(),
                     ProcessFile = gdalProcFname,
                     MethodName = "GetSamplePoints"
                 };
@@ -233,7 +233,7 @@ namespace FenviVex.PrepareData
             return kdTree;
         }
 
-        private Quadtree<LineSegment> GetQuadree(IEnumerable<LineSegment> segments)
+        private Quadtree<LineSegment> GetQuadtree(IEnumerable<LineSegment> segments)
         {
             Quadtree<LineSegment> segQT = new Quadtree<LineSegment>();
             foreach (var segment in segments)
