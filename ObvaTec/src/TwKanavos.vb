@@ -65,7 +65,7 @@ Public Class TwKanavos
             ' inside the ±50000 window.
             Dim filterType As String = "VIEWPORT"
             Dim filterValue(0) As dbsrv.TypedValue
-            filterValue(0) = New dbsrv.TypedValue(0, filterType)
+            filterValue(0) = New dbsrv.TypedValue(dbsrv.DxfCode.Start, filterType)
             Dim SSFilter As New edInpt.SelectionFilter(filterValue)
             Dim selV = oEditor.SelectWindow(New geom.Point3d(-50000, -50000, 0),
                                             New geom.Point3d(50000, 50000, 0),
